@@ -1,0 +1,63 @@
+Imports System.Data
+
+'**  消息： 0015202 -- 生成关键字时发生错误！
+Public Class IDGenerator
+    Private Shared Function GetColIDData(ByVal SysParams As String(), ByVal ColID As String) As DataSet
+        Dim SQL As String
+        SQL = "SELECT IDF_PREFIX, IDF_SUFFIX, IDF_LENGTH, IDF_VALUE, IDF_STEP "
+        SQL += " FROM TIDF "
+        SQL += " WHERE IDF_SITE = '{0}' AND"
+        SQL += " IDF_COL = '{1}' "
+        SQL = String.Format(SQL, Replace(SysParams(0), "'", "''"), Replace(ColID, "'", "''"))
+        Return dbutil.GetDataSet(SysParams, SQL)
+    End Function
+
+    Private Shared Sub UpdateData(ByVal SysParams As String(), ByVal ColID As String, ByVal Sequence As Integer)
+        Dim SQL As String
+        ' 处理各种关键字情况(新增、已有旧值等)，更新关键字
+        SQL = "UPDATE TIDF"
+        SQL += " SET IDF_VALUE  = {0} "
+        SQL += " WHERE IDF_SITE = '{1}' AND"
+        SQL += " IDF_COL = '{2}'"
+        SQL = String.Format(SQL, Sequence, Replace(SysParams(0), "'", "''"), Replace(ColID, "'", "''"))
+        If DBUtil.ExecuteSql(SysParams, SQL) <> 1 Then
+            Throw New ACException(sysParams, "01.001.00008") '生成关键字时发生错误！
+        End If
+    End Sub
+
+    '功能：获得指定数据项的关键字
+    Public Shared Function GenerateID(ByVal SysParams As String(), ByVal ColID As String) As String
+        Dim ds As DataSet
+        Dim length As Integer
+        Dim prefix As String = String.Empty
+        Dim suffix As String = String.Empty
+        Dim step1 As Integer
+        Dim icount As Integer
+
+        step1 = 1
+        length = 4
+        icount = 1
+        ds = GetColIDData(SysParams, ColID)
+        If ds.Tables(0).Rows.Count > 0 Then
+            Dim dr As DataRow = ds.Tables(0).Rows(0)
+            prefix = dr("IDF_PREFIX").ToString().Trim() '关键字前缀
+            suffix = dr("IDF_SUFFIX").ToString().Trim() '关键字后缀
+            step1 = Convert.ToInt32(dr("IDF_STEP").ToString().Trim()) '关键字步伐
+            length = Convert.ToInt32(dr("IDF_LENGTH").ToString().Trim()) '关键字长度
+            icount = Convert.ToInt32(dr("IDF_VALUE").ToString().Trim())
+
+            UpdateData(SysParams, ColID, icount + step1)
+        End If
+
+        Dim result As String = String.Empty
+        If prefix.Trim() <> "" Then
+            result += prefix.Trim()
+        End If
+        result += (icount + step1).ToString().PadLeft(length, "0"c)
+
+        If suffix.Trim <> "" Then
+            result += suffix.Trim
+        End If
+        Return result
+    End Function
+End Class
