@@ -371,7 +371,7 @@ Public Class AppDB
             End If
             fld.FldValue = KeyValue
             fc.Add(fld)
-            Dim sqlWhere As String = BuildSql.BuildAndSqlWhere(sysParams, fc)
+            Dim sqlWhere As String = DbUtil.BuildAndSqlWhere(sysParams, fc)
             Dim strsql As String = "select * from " & Table & " WHERE " & sqlWhere
             Dim ds As DataSet = Nothing
             Dim sFlag As String = sysParams(6)
@@ -543,7 +543,7 @@ Public Class AppDB
     ''' <remarks>基于查询条件的记录更新</remarks>
     Public Shared Function UpdateData(ByVal sysParams() As String, ByVal Table As String, ByVal fc As FieldCollection, ByVal FieldAndValue() As String, Optional ByRef WS As localhost.WebService = Nothing) As DataSet
         Try
-            Dim sqlWhere As String = BuildSql.BuildAndSqlWhere(sysParams, fc)
+            Dim sqlWhere As String = DbUtil.BuildAndSqlWhere(sysParams, fc)
             Dim strsql As String = "select * from " & Table & " WHERE " & sqlWhere
             Dim ds As DataSet = Nothing
             Dim sFlag As String = sysParams(6)
@@ -973,7 +973,7 @@ Public Class AppDB
         Try
             sqlWhere = ""
             If Not conCol Is Nothing Then
-                sqlWhere = BuildSql.BuildSqlByConditionCollection(sysParams, conCol)
+                sqlWhere = DbUtil.BuildSqlByConditionCollection(sysParams, conCol)
             End If
             If sqlTop = "" Then sqlTop = "*"
             sqlPart = "Select " & " " & sqlTop & "  From " & Table

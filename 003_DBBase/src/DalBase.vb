@@ -29,16 +29,16 @@ Public Class DalBase
 
     ' 初始化相关信息--------------------
     Protected Overridable Sub Initialize(ByVal sysParams() As String)
-        If (Not m_pkBusinessFileds Is Nothing) & m_sqlSelect.ToString & "" & m_tableName.ToString & "" Then Exit Sub
+        If (Not m_pkBusinessFileds Is Nothing) And m_sqlSelect.ToString <> "" And m_tableName.ToString <> "" Then Exit Sub
 
         m_sqlSelect = GetSqlSelect()
 
-        If m_tableName & "TUI" & m_tableName & "TUI_LANG" & m_tableName.Trim.Substring(0, 1).ToUpper & "V" Then
+        If m_tableName <> "TUI" And m_tableName <> "TUI_LANG" And m_tableName.Trim.Substring(0, 1).ToUpper <> "V" Then
             m_pkBusinessFileds = GetpkBusinessFileds(sysParams)
             m_pkFileds = GetpkFileds(sysParams)
 
             m_RecordIDField = GetRecordIDField(sysParams)
-            If m_RecordIDField.Trim & "" Then
+            If m_RecordIDField.Trim <> "" Then
                 m_NeedRecordID = True
             End If
         End If
@@ -242,7 +242,7 @@ Public Class DalBase
         Dim sWhere As String = DbUtil.BuildAndSqlWhere(sysParams, fldCol)
         Dim sql As String = "DELETE FROM " & m_tableName & " WHERE " & sWhere
         Dim sqlSelect As String = "Select * FROM " & m_tableName & " WHERE " & sWhere
-        Me.WriteSysLog(sysParams, "DELETE", AppDB.getDataSet(sysParams, sqlSelect, Nothing), m_tableName)
+        Me.WriteSysLog(sysParams, "DELETE", AppDB.getDataSet(sysParams, sqlSelect), m_tableName)
         count = DbUtil.ExecuteSql(sysParams, sql.ToString)
         Return True
     End Function
@@ -405,7 +405,7 @@ Public Class DalBase
                 sSql = sSql & " WHERE " & m_RecordIDField & " in (" & GetHSsystem(sysParams) & ")"
             End If
         End If
-        Return AppDB.getDataSet(sysParams, sSql, m_tableName, pageSize, pageNo, "", Nothing)
+        Return DbUtil.GetDataSetPage(sysParams, AppDB.getDataSet(sysParams, sSql), pageSize, pageNo)
     End Function
 
     '查询所有记录分页显示
@@ -425,7 +425,7 @@ Public Class DalBase
                 sSql = sSql & " WHERE " & m_RecordIDField & " in (" & GetHSsystem(sysParams) & ")"
             End If
         End If
-        Return AppDB.getDataSet(sysParams, sSql, m_tableName, pageSize, pageNo, "", Nothing)
+        Return DbUtil.GetDataSetPage(sysParams, AppDB.getDataSet(sysParams, sSql), pageSize, pageNo)
     End Function
 
 
@@ -444,7 +444,7 @@ Public Class DalBase
     '查询 分页显示
     Public Overridable Function Query(ByVal sysParams() As String, ByVal sqlWhere As String, ByVal pageSize As Integer, ByVal pageNo As Integer) As DataSet
         Dim sql As String = m_sqlSelect.Trim & " WHERE " & sqlWhere
-        Return AppDB.getDataSet(sysParams, sql, m_tableName, pageSize, pageNo, "", Nothing)
+        Return DbUtil.GetDataSetPage(sysParams, AppDB.getDataSet(sysParams, sql), pageSize, pageNo)
     End Function
 
     '判断是否可以删除
@@ -461,7 +461,7 @@ Public Class DalBase
             Dim ctable As String = ck.TableName
             Dim cWhere As String = DbUtil.BuildAndSqlWhere(sysParams, ck.Fields)
             Dim sql As String = "SELECT 1 FROM " & ctable & " WHERE " & cWhere
-            ds = AppDB.getDataSet(sysParams, sql, Nothing)
+            ds = AppDB.getDataSet(sysParams, sql)
             If ds.Tables(0).Rows.Count > 0 Then
                 Return False
             End If
@@ -508,53 +508,53 @@ Public Class DalBase
     End Function
 
     Public Overridable Function Search(ByVal sysParams() As String, ByVal conCol As ConditionCollection) As DataSet
-        Dim sWhere As String = ""
+        Dim sWhere As String = DbUtil.BuildSqlByConditionCollection(sysParams, conCol)
         Return Query(sysParams, sWhere)
     End Function
 
     Public Overridable Function Search(ByVal sysParams() As String, ByVal conCol As ConditionCollection, ByVal pageSize As Integer, ByVal pageNo As Integer) As DataSet
-        Dim sWhere As String = ""
+        Dim sWhere As String = DbUtil.BuildSqlByConditionCollection(sysParams, conCol)
         Return Query(sysParams, sWhere, pageSize, pageNo)
     End Function
 
     Public Overridable Function Search(ByVal sysParams() As String, ByVal colNames As String, ByVal conCol As ConditionCollection) As DataSet
-        Dim sWhere As String = ""
+        Dim sWhere As String = DbUtil.BuildSqlByConditionCollection(sysParams, conCol)
         Dim sql As String = m_sqlSelect.Trim.Replace("*", " " & colNames & " ") & " WHERE " & sWhere
         Return AppDB.getDataSet(sysParams, sql, m_tableName, "", "", "", Nothing)
     End Function
     Public Overridable Function Search(ByVal sysParams() As String, ByVal colNames As String, ByVal ordercolNames As String, ByVal conCol As ConditionCollection) As DataSet
-        Dim sWhere As String = ""
+        Dim sWhere As String = DbUtil.BuildSqlByConditionCollection(sysParams, conCol)
         Dim sql As String = m_sqlSelect.Trim.Replace("*", " " & colNames & " ") & " WHERE " & sWhere & " ORDER BY " & ordercolNames
         Return AppDB.getDataSet(sysParams, sql, m_tableName, "", "", "", Nothing)
     End Function
 
     Public Overridable Function Search(ByVal sysParams() As String, ByVal colNames As String, ByVal conCol As ConditionCollection, ByVal pageSize As Integer, ByVal pageNo As Integer) As DataSet
-        Dim sWhere As String = ""
+        Dim sWhere As String = DbUtil.BuildSqlByConditionCollection(sysParams, conCol)
         Dim sql As String = m_sqlSelect.Trim.Replace("*", " " & colNames & " ") & " WHERE " & sWhere
-        Return AppDB.getDataSet(sysParams, sql, m_tableName, pageSize, pageNo, "", Nothing)
+        Return DbUtil.GetDataSetPage(sysParams, AppDB.getDataSet(sysParams, sql), pageSize, pageNo)
     End Function
     Public Overridable Function Search(ByVal sysParams() As String, ByVal colNames As String, ByVal ordercolNames As String, ByVal conCol As ConditionCollection, ByVal pageSize As Integer, ByVal pageNo As Integer) As DataSet
-        Dim sWhere As String = ""
+        Dim sWhere As String = DbUtil.BuildSqlByConditionCollection(sysParams, conCol)
         Dim sql As String = m_sqlSelect.Trim.Replace("*", " " & colNames & " ") & " WHERE " & sWhere & " ORDER BY " & ordercolNames
-        Return AppDB.getDataSet(sysParams, sql, m_tableName, pageSize, pageNo, "", Nothing)
+        Return DbUtil.GetDataSetPage(sysParams, AppDB.getDataSet(sysParams, sql), pageSize, pageNo)
     End Function
 
     '取得记录数
     Public Overridable Function GetRecordCount(ByVal sysParams() As String) As Integer
         Dim sql As String = "SELECT COUNT(*) FROM " & m_tableName
-        Dim ds As DataSet = AppDB.getDataSet(sysParams, sql, Nothing)
+        Dim ds As DataSet = AppDB.getDataSet(sysParams, sql)
         Return CInt(ds.Tables(0).Rows(0).Item(0))
     End Function
 
     '取得记录数
     Public Overridable Function GetRecordCount(ByVal sysParams() As String, ByVal conCol As ConditionCollection) As Integer
         Dim sql As String = "SELECT COUNT(*) FROM " & m_tableName
-        Dim sWhere As String = ""
+        Dim sWhere As String = DbUtil.BuildSqlByConditionCollection(sysParams, conCol)
 
         If "" & sWhere.Trim <> "" Then
             sql &= " WHERE " & sWhere
         End If
-        Dim ds As DataSet = AppDB.getDataSet(sysParams, sql, Nothing)
+        Dim ds As DataSet = AppDB.getDataSet(sysParams, sql)
         Return CInt(ds.Tables(0).Rows(0).Item(0))
     End Function
 

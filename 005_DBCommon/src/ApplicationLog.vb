@@ -42,7 +42,7 @@ Public NotInheritable Class ApplicationLog
     ''' <param name="methodDesc">操作描述</param>
     ''' <param name="additionalInformation">附加信息</param>
     ''' <remarks></remarks>
-    Public Shared Sub WriteToFile(ByVal sysParams As String(), ByVal ex As Exception, ByVal methodDesc As String, ByVal additionalInformation As Specialized.NameValueCollection)
+    Public Shared Sub WriteToFile(ByVal sysParams As String(), ByVal ex As Exception, ByVal methodDesc As String, Optional ByVal additionalInformation As Specialized.NameValueCollection = Nothing)
         Try
             Dim msg As String = BuildErrorMessage(ex, methodDesc, additionalInformation)
 

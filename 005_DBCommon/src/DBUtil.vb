@@ -159,6 +159,32 @@ Public NotInheritable Class DbUtil
         Return ds
     End Function
 
+    Public Shared Function GetDataSetTable(ByVal sysParams As String(), ByVal sql As String, ByVal tName As String) As DataSet
+        Return GetDataSet(sysParams, sql, tName)
+    End Function
+
+    Public Shared Function GetDataSetSql(ByVal sysParams As String(), ByVal sql As String) As DataSet
+        Return GetDataSet(sysParams, sql)
+    End Function
+
+    '功能：执行以"|"分隔的多条语句，结果依次放入以"|"分隔的表名中
+    Public Shared Function GetDataSetSql(ByVal sysParams As String(), ByVal sql As String, ByVal tName As String) As DataSet
+        Dim sqls() As String = sql.Split("|"c)
+        Dim tNames() As String = tName.Split("|"c)
+        Dim ds As DataSet = New DataSet
+        Dim conn As SqlConnection = New SqlConnection(sysParams(2))
+        Try
+            conn.Open()
+            For i As Integer = 0 To sqls.Length - 1
+                Dim adp As SqlDataAdapter = New SqlDataAdapter(sqls(i), conn)
+                adp.Fill(ds, tNames(i))
+            Next
+        Finally
+            conn.Close()
+        End Try
+        Return ds
+    End Function
+
     '**  消息： 0017201 -- 提交数据库时发生错误！
     Public Shared Function GetDataReader(ByVal sysParams As String(), ByVal sql As String) As IDataReader
         '建立数据库连接
@@ -475,11 +501,20 @@ Public NotInheritable Class DbUtil
 
     ' 生成and fld1="val1" and fld2="val2" 字符串
     Public Shared Function BuildAndSqlWhere(ByVal sysParams As String(), ByVal fldCol As FieldCollection) As String
+        Return BuildAndSqlWhere(sysParams, fldCol, "=")
+    End Function
+
+    ' 生成and fld1!="val1" and fld2!="val2" 字符串
+    Public Shared Function BuildAndSqlWhereNotEqual(ByVal sysParams As String(), ByVal fldCol As FieldCollection) As String
+        Return BuildAndSqlWhere(sysParams, fldCol, "!=")
+    End Function
+
+    Private Shared Function BuildAndSqlWhere(ByVal sysParams As String(), ByVal fldCol As FieldCollection, ByVal op As String) As String
         Dim fldStr As New Text.StringBuilder(100)
         For Each fld As Field In fldCol
             fldStr.Append(" AND ")
             fldStr.Append(fld.FldName)
-            fldStr.Append("=")
+            fldStr.Append(op)
             fldStr.Append(GetFieldValue(fld.FldDataType, fld.FldValue.ToString, ""))
         Next
         fldStr.Remove(0, 5)

@@ -8,16 +8,16 @@ Public NotInheritable Class ResourceCenter
 
     End Sub
     ''' <summary>
-    ''' sysParams(3) is the language code and sysParams(5) the base folder. A missing code is
+    ''' sysParams(4) is the language code and sysParams(3) the root folder. A missing code is
     ''' set to "EN" in the caller's own array. For "EN" this loads ErrorMessage.EN.dll from the
     ''' _Rem subfolder and reads resources named "ErrorMessage.EN".
     ''' </summary>
     Public Shared Function ReadErrorMessage(ByVal sysParams() As String, ByVal errorCode As String) As String
-        If sysParams(3) Is Nothing Then
-            sysParams(3) = "EN"
+        If sysParams(4) Is Nothing Then
+            sysParams(4) = "EN"
         End If
-        Dim fileName As String = sysParams(5) & "\_Rem\ErrorMessage." & sysParams(3) & ".dll"
-        Dim resName As String = "ErrorMessage." & sysParams(3).ToUpper().Trim()
+        Dim fileName As String = sysParams(3) & "\_Rem\ErrorMessage." & sysParams(4) & ".dll"
+        Dim resName As String = "ErrorMessage." & sysParams(4).ToUpper().Trim()
 
         ' A missing file or a missing message returns fixed English text instead of throwing.
         If Not File.Exists(fileName) Then
@@ -35,15 +35,15 @@ Public NotInheritable Class ResourceCenter
     End Function
 
     ''' <summary>
-    ''' Same lookup, but based on sysParams(6). It covers codes "02.001.00001" to
+    ''' Same lookup. It covers codes "02.001.00001" to
     ''' "02.001.00099".
     ''' </summary>
     Public Shared Function ReadWebErrorMessage(ByVal sysParams() As String) As String
-        If sysParams(3) Is Nothing Then
-            sysParams(3) = "EN"
+        If sysParams(4) Is Nothing Then
+            sysParams(4) = "EN"
         End If
-        Dim fileName As String = sysParams(6) & "\_REM\ErrorMessage." & sysParams(3).ToUpper.Trim() & ".dll"
-        Dim resName As String = "ErrorMessage." & sysParams(3).ToUpper.Trim()
+        Dim fileName As String = sysParams(3) & "\_REM\ErrorMessage." & sysParams(4).ToUpper.Trim() & ".dll"
+        Dim resName As String = "ErrorMessage." & sysParams(4).ToUpper.Trim()
 
         If Not File.Exists(fileName) Then
             ReadWebErrorMessage = "The error resource file is not found!"
