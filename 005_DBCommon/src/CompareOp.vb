@@ -21,4 +21,8 @@ Public Enum CompareOp
     NotIn = 9
     '**  消息： 0016009 -- 不像 
     NotLike = 10
+    '空值按空串比较：等于
+    IsNull = 11
+    '空值按空串比较：不等于
+    NotEquNull = 12
 End Enum

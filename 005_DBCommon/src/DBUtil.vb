@@ -388,7 +388,11 @@ Public NotInheritable Class DbUtil
 
         result = GetLogicString(conItem.LogicOp)
         result += GetLeftBracket(conItem.LeftBracket)
-        result += conItem.FldName
+        If conItem.CompareOp = CompareOp.IsNull OrElse conItem.CompareOp = CompareOp.NotEquNull Then
+            result += "ISNULL(" & conItem.FldName & ",'')"
+        Else
+            result += conItem.FldName
+        End If
         result += GetCompareString(conItem.CompareOp)
         Dim sFormat As String = ""
         If conItem.CompareOp = CompareOp.Like Then
@@ -437,7 +441,7 @@ Public NotInheritable Class DbUtil
     Private Shared Function GetLogicString(ByVal op As LogicOp) As String
         Dim result As String = ""
         Select Case op
-            Case LogicOp.And
+            Case LogicOp.And, LogicOp.None
                 result = " AND "
             Case LogicOp.Or
                 result = "  OR "
@@ -468,6 +472,10 @@ Public NotInheritable Class DbUtil
                 result = " IN "
             Case CompareOp.NotIn
                 result = " Not IN "
+            Case CompareOp.IsNull
+                result = " = "
+            Case CompareOp.NotEquNull
+                result = " <> "
         End Select
         Return result
     End Function
