@@ -34,7 +34,7 @@ Public Class BillNoGenerator
 
         ' Exactly one row must change. No matching site/system row, or several, throws.
         If DBBase.AppDB.ExecuteSql(SysParams, strSql) <> 1 Then
-            Throw New DBBase.ACException(SysParams, "01.001.00008")
+            Throw New DBCommon.ACException(SysParams, "01.001.00008")
         End If
     End Sub
     '更新申请单号部分
@@ -47,7 +47,7 @@ Public Class BillNoGenerator
         strSql = String.Format(strSql, Sequence, Replace(SysParams(0), "'", "''"), Replace(HSsystem, "'", "''"))
 
         If DBBase.AppDB.ExecuteSql(SysParams, strSql) <> 1 Then
-            Throw New DBBase.ACException(SysParams, "01.001.00008")
+            Throw New DBCommon.ACException(SysParams, "01.001.00008")
         End If
     End Sub
 
@@ -164,7 +164,7 @@ Public Class BillNoGenerator
         strSql = String.Format(strSql, Sequence, Replace(SysParams(0), "'", "''"), Replace(HSsystem, "'", "''"))
 
         If DBBase.AppDB.ExecuteSql(SysParams, strSql) <> 1 Then
-            Throw New DBBase.ACException(SysParams, "01.001.00008")
+            Throw New DBCommon.ACException(SysParams, "01.001.00008")
         End If
     End Sub
 End Class

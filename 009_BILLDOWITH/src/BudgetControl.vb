@@ -313,52 +313,52 @@ Public Class BudgetControl
         ' A flag outside this list adds no name to the note.
         Select Case type.Trim.ToUpper
             Case "DPT"
-                str = str & dptName.Trim & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00101")
+                str = str & dptName.Trim & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00101")
             Case "PRJ"
-                str = str & prjName.Trim & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00102")
+                str = str & prjName.Trim & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00102")
             Case "PER"
-                str = str & userName.Trim & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00100")
+                str = str & userName.Trim & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00100")
             Case "DPT-PRJ"
-                str = str & dptName.Trim & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00101")
-                str = str & prjName.Trim & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00102")
+                str = str & dptName.Trim & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00101")
+                str = str & prjName.Trim & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00102")
             Case "DPT-PER"
-                str = str & dptName.Trim & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00101")
-                str = str & userName.Trim & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00100")
+                str = str & dptName.Trim & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00101")
+                str = str & userName.Trim & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00100")
             Case "PRJ-PER"
-                str = str & prjName.Trim & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00102")
-                str = str & userName.Trim & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00100")
+                str = str & prjName.Trim & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00102")
+                str = str & userName.Trim & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00100")
             Case "DPT-PRJ-PER"
-                str = str & dptName.Trim & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00101")
-                str = str & prjName.Trim & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00102")
-                str = str & userName.Trim & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00100")
+                str = str & dptName.Trim & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00101")
+                str = str & prjName.Trim & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00102")
+                str = str & userName.Trim & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00100")
         End Select
         ' Period code: 0 is the year, 1 to 12 a month, 13 to 16 a quarter shown as month - 12.
         ' Rolling periods get a different label from fixed ones: RollType 1 or 2 for months,
         ' RollType 3 for quarters.
         Select Case month
             Case 0
-                str = str & year.ToString & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00105")
-                str = str & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00106") & ":"
+                str = str & year.ToString & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00105")
+                str = str & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00106") & ":"
             Case 1 To 12
-                str = str & month.ToString & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00103")
+                str = str & month.ToString & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00103")
                 Select Case RollType
                     Case 1, 2
-                        str = str & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00112") & ":"
+                        str = str & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00112") & ":"
                     Case Else
-                        str = str & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00106") & ":"
+                        str = str & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00106") & ":"
                 End Select
             Case 13 To 16
-                str = str & (month - 12).ToString & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00104")
+                str = str & (month - 12).ToString & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00104")
                 If RollType = 3 Then
-                    str = str & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00112") & ":"
+                    str = str & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00112") & ":"
                 Else
-                    str = str & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00106") & ":"
+                    str = str & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00106") & ":"
                 End If
 
         End Select
-        str = str & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00107") & dataAmount.ToString & ","
-        str = str & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00108") & Amount.ToString & ","
-        str = str & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00109") & billAmount.ToString
+        str = str & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00107") & dataAmount.ToString & ","
+        str = str & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00108") & Amount.ToString & ","
+        str = str & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00109") & billAmount.ToString
         ' A zero budget cannot be a divisor, so any bill against it is shown in red as over budget
         ' and fails.
         If dataAmount <> 0 Then
@@ -367,7 +367,7 @@ Public Class BudgetControl
             ' green at or below. Example: budget 1000, spent 700, bill 400 gives 1100 / 1000 =
             ' 1.1, so the note is orange and the result is False.
             If (billAmount + Amount) > dataAmount Then
-                str = str & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00110")
+                str = str & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00110")
                 If (billAmount + Amount) / dataAmount > 1.2 Then
                     Tipmessage = "<span style='color:#ff0000'>" & str & "</span><br>"
                 Else
@@ -383,7 +383,7 @@ Public Class BudgetControl
                 Return True
             End If
         Else
-            str = str & DBBase.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00110")
+            str = str & DBCommon.ResourceCenter.ReadErrorMessage(sysParams, "01.002.00110")
             Tipmessage = "<span style='color:#ff0000'>" & str & "</span><br>"
             Return False
         End If
