@@ -1560,7 +1560,7 @@ Public Class BillDowith
         ' temp row. The new rows are stored before the temp deletions are applied.
         Dim ATT_TEMP_DS As DataSet
         Dim strSQL As String = "select * from TBILL_ATTACHMENT_TEMP where BILLATT_BILL_ID='" & QuoteSql(BillID) & "'"
-        ATT_TEMP_DS = AppDB.getDataSet(sysParams, strSQL, G_WS)
+        ATT_TEMP_DS = AppDB.GetStruct(sysParams, "TBILL_ATTACHMENT_TEMP", strSQL, G_WS)
         BillDS.Tables.Add(ATT_TEMP_DS.Tables(0).Copy())
         If isChanger = True Then
             If ATT_TEMP_DS.Tables(0).Rows.Count > 0 Then

@@ -402,7 +402,7 @@ Public Class BudgetControl
     Private Function GetBudgetCCbyBudgetType(ByVal sysParams() As String, ByVal BillID As String, ByVal BillHS As String, ByVal subBudget As String, ByVal type As String, ByVal year As Integer, ByVal month As Integer, ByVal dpt As String, ByVal prj As String, ByVal user As String, ByVal RollType As Integer, ByVal G_WS As DBBase.localhost.WebService) As Decimal
         Dim strsql As String
         Dim budgetdata As DataSet
-        strsql = "select * from VBILL_BUDGET_CONTROL where BILL_ID='" & SqlText(BillID) & "' and BILL_HS_SYSTEM='" & SqlText(BillHS) & "' and BILLB_SUBJECT_BUDGET='" & SqlText(BillHS) & "' and BILLB_SUBJECT_BUDGET='" & SqlText(subBudget) & "'"
+        strsql = "select * from VBILL_BUDGET_CONTROL where BILL_ID='" & SqlText(BillID) & "' and BILL_HS_SYSTEM='" & SqlText(BillHS) & "' and BILLB_SUBJECT_BUDGET='" & SqlText(subBudget) & "'"
 
         Select Case type.Trim.ToUpper
             Case "DPT"
@@ -473,12 +473,10 @@ Public Class BudgetControl
         End Select
         budgetdata = DBBase.AppDB.getDataSet(sysParams, strsql, G_WS)
 
-        ' A blank first cell, as when nothing has been spent, gives 0.
-        If budgetdata.Tables(0).Rows(0)(0).ToString.Trim <> "" Then
-            Return budgetdata.Tables(0).Rows(0)(0)
-        Else
-            Return 0
-        End If
+        ' The spending is the first column summed over the rows found: no rows, or blank cells, give 0.
+        For Each spentDR As DataRow In budgetdata.Tables(0).Rows
+            If spentDR(0).ToString.Trim <> "" Then GetBudgetCCbyBudgetType += spentDR(0)
+        Next
 
     End Function
 
