@@ -4,6 +4,10 @@ set -eu
 cd "$(dirname "$0")"
 dotnet build Enterprise.sln -v q -nologo
 export MONO_IOMAP=all MONO_EVENTLOG_TYPE=local:$PWD/.eventlog
+stubs/stop.sh
+stubs/start-sqlserver.sh >/dev/null
+stubs/start-webservice.sh
+trap stubs/stop.sh EXIT
 runner=$(ls -d "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 set +e
 xvfb-run -a mono "$runner" tests/bin/Debug/Tests.dll -noshadow -parallel none "$@" | tee .test.log
