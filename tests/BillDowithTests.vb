@@ -32,14 +32,14 @@ Module Bills
         Return x.Append("</SaveTable></XmlData>").ToString()
     End Function
 
-    Function Draft(ByVal xml As String, ByRef saved As String) As String
+    Function Draft(ByVal xml As String, ByRef saved As String, Optional ByVal mode As String = "0") As String
         Dim id As String = ""
-        BillDowith.BillAdd(Sys.Params(), "", xml, "", "FV01", "T-C", id, saved, "", "", "", Nothing)
+        BillDowith.BillAdd(Sys.Params(mode), "", xml, "", "FV01", "T-C", id, saved, "", "", "", Nothing)
         Return id
     End Function
 
-    Function Submit(ByVal id As String, ByVal xml As String, ByVal booBudget As String, ByRef tip As String, ByRef ok As Boolean) As DataSet
-        Return New BillDowith().BillSubmit(Sys.Params(), id, xml, False, True, tip, ok, "", "T-C", booBudget, "NEW", "", Nothing)
+    Function Submit(ByVal id As String, ByRef xml As String, ByVal booBudget As String, ByRef tip As String, ByRef ok As Boolean, Optional ByVal mode As String = "0") As DataSet
+        Return New BillDowith().BillSubmit(Sys.Params(mode), id, xml, False, True, tip, ok, "", "T-C", booBudget, "NEW", "", Nothing)
     End Function
 
     ' A subject of its own (type 1: by department, roll 0, by year) with a 2024 budget for dept.
@@ -195,6 +195,19 @@ End Class
 
 ' The rules the jobs rest on.
 Public Class BillRuleTests
+
+    <Fact>
+    Public Sub SubmitInClientServerModeGoesThroughTheWebService()
+        AddBudget("TSBC", "TFC", "Y", "TDCS", 1000)
+        Dim saved As String = "", tip As String = "", ok As Boolean
+        Dim id As String = Draft(BillXml("TDCS", "U0001", "HSS01", "TFC", 300), saved, "1")
+        Submit(id, saved, "Y", tip, ok, "1")
+        Assert.True(ok, tip)
+        Assert.Equal("NEW", Rows("select BILL_FLAG from TBILL where BILL_ID='" & id & "'")(0)(0))
+        Assert.Equal(1, Count("TBILL_OUTGO", "BILLO_BILL_ID", id))
+        Assert.Equal(1, Count("TBILL_ITEM", "BILLI_BILL_ID", id))
+        Assert.Equal(1, Count("TBUDGET_EXECUTE", "BDE_BILL_ID", id))
+    End Sub
 
     <Fact>
     Public Sub BillNumberPaddingNeverTruncatesAndAMissingRowGivesTheDefault()
