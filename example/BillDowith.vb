@@ -28,8 +28,16 @@ Module BillJobs
                 Console.WriteLine("draft " & id)
                 Show(sp, "TBILL", "BILL_ID", id)
             Case "B2"
-                Dim id As String = Submit(sp, Input(args, "bill.xml"), "Y")
-                For Each t As String In {"TBILL_CONTENT.BILLC_BILL_ID", "TBILL_HANDLER.BILLH_BILL_ID", "TBILL_OUTGO.BILLO_BILL_ID", "TBILL_ITEM.BILLI_BILL_ID", "TBUDGET_EXECUTE.BDE_BILL_ID", "TBILL_ATTACHMENT.BILLATT_BILL_ID", "TBILL_ATTACHMENT_TEMP.BILLATT_BILL_ID"}
+                Dim xml As String = Input(args, "bill.xml")
+                Dim id As String = Submit(sp, xml, "Y")
+                ' The accountant's audit submit, with 300 of an earlier loan repaid: the
+                ' repayment moves to TBILL_LOAN_PAY and the payee gets the rest.
+                AppDB.ExecuteSql(sp, "insert into TBILL_LOAN_PAY_TEMP (BILLLP_ID, BILLLP_BILL, BILLLP_LOAN_BILL, BILLLP_AMOUNT) values ('L" & id & "', '" & id & "', 'B-LOAN-1', 300)")
+                Dim tip As String = "", ok As Boolean
+                Call New BillDowith().BillSubmit(sp, id, xml, True, True, tip, ok, "", "T-C", "N", "NEW", "", Nothing)
+                Console.WriteLine("BillSubmit (audit) " & id & ": isSuccess=" & ok & " TipMessage=" & tip)
+                Show(sp, "TBILL", "BILL_ID", id)
+                For Each t As String In {"TBILL_LOAN_PAY.BILLLP_BILL", "TBILL_LOAN_PAY_TEMP.BILLLP_BILL", "TBILL_CONTENT.BILLC_BILL_ID", "TBILL_HANDLER.BILLH_BILL_ID", "TBILL_OUTGO.BILLO_BILL_ID", "TBILL_ITEM.BILLI_BILL_ID", "TBUDGET_EXECUTE.BDE_BILL_ID", "TBILL_ATTACHMENT.BILLATT_BILL_ID", "TBILL_ATTACHMENT_TEMP.BILLATT_BILL_ID"}
                     Show(sp, t.Split("."c)(0), t.Split("."c)(1), id)
                 Next
             Case "B3"
@@ -75,14 +83,16 @@ Module BillJobs
         Return True
     End Function
 
-    ' Saves the bill XML as a draft (B1), puts an attachment beside it and submits it (B2);
+    ' Saves the bill XML as a draft (B1), puts an attachment beside it and submits it (B2), xml
+    ' coming back as the submit returns it;
     ' storeBudget stores the budget lines the submit returns, as the host does.
-    Private Function Submit(ByVal sp() As String, ByVal xml As String, ByVal booBudget As String, Optional ByVal storeBudget As Boolean = False) As String
+    Private Function Submit(ByVal sp() As String, ByRef xml As String, ByVal booBudget As String, Optional ByVal storeBudget As Boolean = False) As String
         Dim id As String = "", saved As String = ""
         BillDowith.BillAdd(sp, "", xml, "", "FV01", "T-C", id, saved, "", "", "", Nothing)
         AppDB.ExecuteSql(sp, "insert into TBILL_ATTACHMENT_TEMP (BILLATT_ID, BILLATT_BILL_ID, BILLATT_NAME, BILLATT_PATH) values ('A" & id & "', '" & id & "', '发票.pdf', 'upload/" & id & "/发票.pdf')")
         Dim tip As String = "", ok As Boolean
         Dim ds As DataSet = New BillDowith().BillSubmit(sp, id, saved, False, True, tip, ok, "", "T-C", booBudget, "NEW", "", Nothing)
+        xml = saved
         Console.WriteLine("BillSubmit " & id & ": isSuccess=" & ok & " TipMessage=" & tip)
         Dim bill As DataRow = AppDB.getDataSet(sp, "select BILL_NO, BILL_FLAG, BILL_BARCODE, BILL_SUBMIT_USER from TBILL where BILL_ID='" & id & "'").Tables(0).Rows.Cast(Of DataRow)().FirstOrDefault()
         If bill IsNot Nothing Then Console.WriteLine("  TBILL: " & String.Join(" ", bill.ItemArray))

@@ -197,6 +197,22 @@ End Class
 Public Class BillRuleTests
 
     <Fact>
+    Public Sub AuditSubmitMovesTheLoanRepaymentsAndPaysTheRest()
+        Dim saved As String = "", tip As String = "", ok As Boolean
+        Dim id As String = Draft(BillXml("TDL", "U0001", "HSS01", "F02", 500), saved)
+        Submit(id, saved, "N", tip, ok)
+        Assert.True(ok, tip)
+        Exec("insert into TBILL_LOAN_PAY_TEMP (BILLLP_ID, BILLLP_BILL, BILLLP_LOAN_BILL, BILLLP_AMOUNT) values ('TL', '" & id & "', 'B-LOAN', 300)")
+        Call New BillDowith().BillSubmit(Sys.Params(), id, saved, True, True, tip, ok, "", "T-C", "N", "NEW", "", Nothing)
+        Assert.True(ok, tip)
+        Assert.Equal(300D, CDec(Rows("select BILL_STRICK_AMOUNT from TBILL where BILL_ID='" & id & "'")(0)(0)))
+        Assert.Equal(0, Count("TBILL_LOAN_PAY_TEMP", "BILLLP_BILL", id))
+        Assert.Equal(300D, CDec(Rows("select BILLLP_AMOUNT from TBILL_LOAN_PAY where BILLLP_BILL='" & id & "'")(0)(0)))
+        Assert.Equal(200D, CDec(Rows("select BILLI_AMOUNT from TBILL_ITEM where BILLI_BILL_ID='" & id & "'")(0)(0)))
+        Assert.Equal(1, Count("TBILL_CONTENT", "BILLC_BILL_ID", id))
+    End Sub
+
+    <Fact>
     Public Sub SubmitInClientServerModeGoesThroughTheWebService()
         AddBudget("TSBC", "TFC", "Y", "TDCS", 1000)
         Dim saved As String = "", tip As String = "", ok As Boolean
