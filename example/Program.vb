@@ -10,13 +10,18 @@ Module Program
         Dim job As String = args(0).ToUpper()
         Dim rest() As String = args.Skip(1).ToArray()
         Try
-            If ExApply.Run(job, rest) Then Return 0
+            If ExApply.Run(job, rest) OrElse Data.Run(job, rest) Then Return 0
         Catch ex As Exception
             Console.WriteLine("error: " & ex.ToString())
             Return 1
         End Try
         Console.WriteLine("unknown job: " & job)
         Return 2
+    End Function
+
+    ''' <summary>The sysParams a host passes: everything on this machine; the root folder is the program's.</summary>
+    Function SysParams() As String()
+        Return New String() {"S0001", "U0001", "Data Source=127.0.0.1,1433;Initial Catalog=ERP;User ID=sa;Password=sa;Enlist=false", AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c), "GB", "HSS01", "0", "http://127.0.0.1:8080/WebService.asmx"}
     End Function
 
     ''' <summary>Reads a tab-separated file (first line: column names) into a DataTable.</summary>

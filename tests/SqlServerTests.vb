@@ -62,10 +62,12 @@ Public Class SqlServerTests
     <Fact>
     Public Sub ScopeWithoutCompleteLeavesNoRow()
         Dim t As String = NewTable("TST_SCOPE")
+        Dim enlisted() As String = Sys.Params()
+        enlisted(2) = enlisted(2).Replace(";Enlist=false", "")
         Try
             Using scope As New TransactionScope()
-                DbUtil.ExecuteSql(Sys.Params(), "INSERT INTO " & t & " (ID) VALUES ('a')")
-                DbUtil.ExecuteSql(Sys.Params(), "INSERT INTO " & t & " (ID) VALUES ('b')")
+                DbUtil.ExecuteSql(enlisted, "INSERT INTO " & t & " (ID) VALUES ('a')")
+                DbUtil.ExecuteSql(enlisted, "INSERT INTO " & t & " (ID) VALUES ('b')")
             End Using
         Catch ex As ObjectDisposedException
             ' Mono 6.8: SqlClient's transaction clone, disposed while its rollback runs, rolls back again.

@@ -781,6 +781,8 @@ Public Class AppDB
                 ds = WS.GetDataSetSql(sysParams, sql)
             End If
         End If
+        '结果表以所查表名命名，以便提交时生成语句
+        If tTable <> "" Then ds.Tables(0).TableName = tTable
         Return ds
 
     End Function
