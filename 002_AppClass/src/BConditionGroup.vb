@@ -40,23 +40,23 @@ Public Class BConditionGroup
 
             oCond = New ConditionItem
             oCond.FldName = "BTCONDITION_G_PC_ID"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = strPROCESS_C_ID
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
 
             oCond = New ConditionItem
             oCond.FldName = "BTCONDITION_G_FLAG"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = "0"
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
             '可以按照排序号检索数据
-            dstResult = Me.Search(sysParams, oCondColl, "*", , "order by BTCONDITION_G_INDEX,BTCONDITION_G_LAST_DATETIME")
+            dstResult = Me.Search(sysParams, oCondColl, "*", "", "order by BTCONDITION_G_INDEX,BTCONDITION_G_LAST_DATETIME")
 
         Catch ex As Exception
             Dim strMsgCode As String = "public Get_CONDITION_GROUP(sysParams,strPROCESS_C_ID) as DataSet"
@@ -83,30 +83,30 @@ Public Class BConditionGroup
             oCond = New ConditionItem
             oCond = New ConditionItem
             oCond.FldName = "BTCONDITION_G_PC_ID"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = strPROCESS_C_ID
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
 
             oCond = New ConditionItem
             oCond.FldName = "BTCONDITION_G_FLAG"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = "0"
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
             oCond = New ConditionItem
             oCond.FldName = "BTCONDITION_G_STATUS"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = strStatus
             oCond.CompareOp = CompareOp.IsNull
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
             '可以按照排序号检索数据
-            dstResult = Me.Search(sysParams, oCondColl, "*", , "order by BTCONDITION_G_INDEX,BTCONDITION_G_LAST_DATETIME")
+            dstResult = Me.Search(sysParams, oCondColl, "*", "", "order by BTCONDITION_G_INDEX,BTCONDITION_G_LAST_DATETIME")
 
         Catch ex As Exception
             Dim strMsgCode As String = "public Get_CONDITION_GROUP(sysParams,strPROCESS_C_ID) as DataSet"
@@ -134,10 +134,10 @@ Public Class BConditionGroup
 
             oCond = New ConditionItem
             oCond.FldName = "KEYDATA_ID"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = strID
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
             dstResult = Me.Search(sysParams, oCondColl)
@@ -214,14 +214,14 @@ Public Class BConditionGroup
             oCond = New ConditionItem
 
             oCond.FldName = "BTCONDITION_G_PC_ID"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = strPC_ID
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
             '取得最大排序号
-            dstResult = Me.Search(sysParams, oCondColl, "max(BTCONDITION_G_INDEX) as maxIndex", , "")
+            dstResult = Me.Search(sysParams, oCondColl, "max(BTCONDITION_G_INDEX) as maxIndex", "", "")
 
 
             If dstResult.Tables(0).Rows.Count > 0 Then
@@ -256,10 +256,10 @@ Public Class BConditionGroup
             oCond = New ConditionItem
 
             oCond.FldName = "BTCONDITION_G_ID"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = TCONDITION_G_ID
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
             '取得相应条件组的排序号
@@ -297,7 +297,7 @@ Public Class BConditionGroup
 
             FldItem = New Field
             FldItem.FldName = "BTCONDITION_G_ID"
-            FldItem.FldDataType = FieldDataType.String
+            FldItem.FldDataType = FieldDataType.FldString
             FldItem.FldValue = TCONDITION_G_ID
             FldColl.Add(FldItem)
 
@@ -339,7 +339,7 @@ Public Class BConditionGroup
 
             FldItem = New Field
             FldItem.FldName = "BTCONDITION_G_ID"
-            FldItem.FldDataType = FieldDataType.String
+            FldItem.FldDataType = FieldDataType.FldString
             FldItem.FldValue = TCONDITION_G_ID
             FldColl.Add(FldItem)
 
@@ -382,27 +382,27 @@ Public Class BConditionGroup
             Dim conditionItem As New ConditionItem
 
             conditionItem.FldName = "BTCONDITION_G_PC_ID"
-            conditionItem.FldDataType = FieldDataType.String
+            conditionItem.FldDataType = FieldDataType.FldString
             conditionItem.FldValue = strPC_ID
             conditionItem.CompareOp = CompareOp.Equal
-            conditionItem.LogicOp = LogicOp.aAnd
+            conditionItem.LogicOp = LogicOp.And
             conditionColl.Add(conditionItem)
 
             conditionItem = New ConditionItem
             conditionItem.FldName = "BTCONDITION_G_FLAG"
-            conditionItem.FldDataType = FieldDataType.String
+            conditionItem.FldDataType = FieldDataType.FldString
             conditionItem.FldValue = "0"
             conditionItem.CompareOp = CompareOp.Equal
-            conditionItem.LogicOp = LogicOp.aAnd
+            conditionItem.LogicOp = LogicOp.And
             conditionColl.Add(conditionItem)
 
             If booDesc = False Then
-                dstResult = Me.Search(sysParams, conditionColl, "*", , "order by BTCONDITION_G_INDEX,BTCONDITION_G_LAST_DATETIME")
+                dstResult = Me.Search(sysParams, conditionColl, "*", "", "order by BTCONDITION_G_INDEX,BTCONDITION_G_LAST_DATETIME")
             Else
                 ' "desc" applies only to BTCONDITION_G_LAST_DATETIME. Indexes still ascend, but
                 ' among equal indexes the row with the later time comes first and gets the lower
                 ' new number.
-                dstResult = Me.Search(sysParams, conditionColl, "*", , "order by BTCONDITION_G_INDEX,BTCONDITION_G_LAST_DATETIME desc")
+                dstResult = Me.Search(sysParams, conditionColl, "*", "", "order by BTCONDITION_G_INDEX,BTCONDITION_G_LAST_DATETIME desc")
 
             End If
 
@@ -452,18 +452,18 @@ Public Class BConditionGroup
             oCond = New ConditionItem
 
             oCond.FldName = "BTCONDITION_G_PC_ID"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = TCONDITION_G_PC_ID
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
             oCond = New ConditionItem
             oCond.FldName = "BTCONDITION_G_NAME"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = TCONDITION_G_NAME
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
             dstResult = Me.Search(sysParams, oCondColl)
@@ -502,7 +502,7 @@ Public Class BConditionGroup
 
             FldItem = New Field
             FldItem.FldName = "BTCONDITION_G_ID"
-            FldItem.FldDataType = FieldDataType.String
+            FldItem.FldDataType = FieldDataType.FldString
             FldItem.FldValue = TCONDITION_G_ID
             FldColl.Add(FldItem)
 
@@ -552,18 +552,18 @@ Public Class BConditionGroup
 
             oCond = New ConditionItem
             oCond.FldName = "BTCONDITION_G_PC_ID"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = TCONDITION_G_PC_ID
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
             oCond = New ConditionItem
             oCond.FldName = "BTCONDITION_G_STATUS"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = ""
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
             dstResult = Me.Search(sysParams, oCondColl)

@@ -38,22 +38,22 @@ Public Class BConditionList
 
             oCond = New ConditionItem
             oCond.FldName = "BCONDITION_L_CG_ID"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = strCG_ID
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
             oCond = New ConditionItem
             oCond.FldName = "BCONDITION_L_FLAG"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = "0"
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
             '可以按照排序号检索数据
-            dstResult = Me.Search(sysParams, oCondColl, "*", , "order by BCONDITION_L_INDEX,BCONDITION_L_LAST_DATETIME")
+            dstResult = Me.Search(sysParams, oCondColl, "*", "", "order by BCONDITION_L_INDEX,BCONDITION_L_LAST_DATETIME")
 
         Catch ex As Exception
             Dim strMsgCode As String = "public Get_CONDITION_LIST(sysParams,strCG_ID) as DataSet"
@@ -76,29 +76,29 @@ Public Class BConditionList
 
             oCond = New ConditionItem
             oCond.FldName = "BCONDITION_L_CG_ID"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = strCG_ID
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
             oCond = New ConditionItem
             oCond.FldName = "BCONDITION_L_FLAG"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = "0"
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
             oCond = New ConditionItem
             oCond.FldName = "BCONDITION_L_STATUS"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = strStatus
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
             '可以按照排序号检索数据
-            dstResult = Me.Search(sysParams, oCondColl, "*", , "order by BCONDITION_L_INDEX,BCONDITION_L_LAST_DATETIME")
+            dstResult = Me.Search(sysParams, oCondColl, "*", "", "order by BCONDITION_L_INDEX,BCONDITION_L_LAST_DATETIME")
 
         Catch ex As Exception
             Dim strMsgCode As String = "public Get_CONDITION_LIST(sysParams,strCG_ID) as DataSet"
@@ -122,15 +122,15 @@ Public Class BConditionList
 
             oCond = New ConditionItem
             oCond.FldName = "BCONDITION_L_CG_ID"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = strCG_ID
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
 
             '取得最大排序号
-            dstResult = Me.Search(sysParams, oCondColl, "max(BCONDITION_L_INDEX) as maxIndex", , "")
+            dstResult = Me.Search(sysParams, oCondColl, "max(BCONDITION_L_INDEX) as maxIndex", "", "")
 
             If dstResult.Tables(0).Rows.Count > 0 Then
 
@@ -158,10 +158,10 @@ Public Class BConditionList
 
             oCond = New ConditionItem
             oCond.FldName = "BCONDITION_L_ID"
-            oCond.FldDataType = FieldDataType.String
+            oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = CONDITION_L_ID
             oCond.CompareOp = CompareOp.Equal
-            oCond.LogicOp = LogicOp.aAnd
+            oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
 
@@ -240,7 +240,7 @@ Public Class BConditionList
 
             FldItem = New Field
             FldItem.FldName = "BCONDITION_L_ID"
-            FldItem.FldDataType = FieldDataType.String
+            FldItem.FldDataType = FieldDataType.FldString
             FldItem.FldValue = CONDITION_L_ID
             FldColl.Add(FldItem)
 
@@ -284,26 +284,26 @@ Public Class BConditionList
             Dim conditionItem As New ConditionItem
 
             conditionItem.FldName = "BCONDITION_L_CG_ID"
-            conditionItem.FldDataType = FieldDataType.String
+            conditionItem.FldDataType = FieldDataType.FldString
             conditionItem.FldValue = strCG_ID
             conditionItem.CompareOp = CompareOp.Equal
-            conditionItem.LogicOp = LogicOp.aAnd
+            conditionItem.LogicOp = LogicOp.And
             conditionColl.Add(conditionItem)
 
             conditionItem = New ConditionItem
             conditionItem.FldName = "BCONDITION_L_FLAG"
-            conditionItem.FldDataType = FieldDataType.String
+            conditionItem.FldDataType = FieldDataType.FldString
             conditionItem.FldValue = "0"
             conditionItem.CompareOp = CompareOp.Equal
-            conditionItem.LogicOp = LogicOp.aAnd
+            conditionItem.LogicOp = LogicOp.And
             conditionColl.Add(conditionItem)
 
             If booDesc = False Then
-                dstResult = Me.Search(sysParams, conditionColl, "*", , "order by BCONDITION_L_INDEX,BCONDITION_L_LAST_DATETIME")
+                dstResult = Me.Search(sysParams, conditionColl, "*", "", "order by BCONDITION_L_INDEX,BCONDITION_L_LAST_DATETIME")
             Else
                 ' "desc" applies only to BCONDITION_L_LAST_DATETIME, so among equal indexes the
                 ' later-changed condition is numbered first.
-                dstResult = Me.Search(sysParams, conditionColl, "*", , "order by BCONDITION_L_INDEX,BCONDITION_L_LAST_DATETIME desc")
+                dstResult = Me.Search(sysParams, conditionColl, "*", "", "order by BCONDITION_L_INDEX,BCONDITION_L_LAST_DATETIME desc")
 
             End If
 

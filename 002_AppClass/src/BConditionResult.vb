@@ -22,20 +22,20 @@ Public Class BConditionResult
             Dim strConditionItem As DBCommon.ConditionItem = New DBCommon.ConditionItem
 
             strConditionItem.FldName = "BCONDITION_R_CG_ID"
-            strConditionItem.FldDataType = DBCommon.FieldDataType.String
+            strConditionItem.FldDataType = DBCommon.FieldDataType.FldString
             strConditionItem.FldValue = strCG_ID
 
             strConditionItem.CompareOp = DBCommon.CompareOp.Equal
-            strConditionItem.LogicOp = DBCommon.LogicOp.LogicAnd
+            strConditionItem.LogicOp = DBCommon.LogicOp.And
             strConditionItems.Add(strConditionItem)
 
             strConditionItem = New DBCommon.ConditionItem
             strConditionItem.FldName = "BCONDITION_R_FLAG"
-            strConditionItem.FldDataType = DBCommon.FieldDataType.String
+            strConditionItem.FldDataType = DBCommon.FieldDataType.FldString
             strConditionItem.FldValue = "0"    '0未删除   1.已删除
 
             strConditionItem.CompareOp = DBCommon.CompareOp.Equal
-            strConditionItem.LogicOp = DBCommon.LogicOp.LogicAnd
+            strConditionItem.LogicOp = DBCommon.LogicOp.And
             strConditionItems.Add(strConditionItem)
 
             ' Both conditions are joined with AND, so only rows of this group whose flag is "0"
@@ -140,7 +140,7 @@ Public Class BConditionResult
 
             fldtemp = New DBCommon.Field
             fldtemp.FldName = "BCONDITION_R_ID"
-            fldtemp.FldDataType = DBCommon.FieldDataType.String
+            fldtemp.FldDataType = DBCommon.FieldDataType.FldString
             fldtemp.FldValue = CONDITION_R_ID
             fldcolPK.Add(fldtemp)
 
@@ -179,7 +179,7 @@ Public Class BConditionResult
 
             fldtemp = New DBCommon.Field
             fldtemp.FldName = "BCONDITION_R_ID"
-            fldtemp.FldDataType = DBCommon.FieldDataType.String
+            fldtemp.FldDataType = DBCommon.FieldDataType.FldString
             fldtemp.FldValue = CONDITION_R_ID
             fldcolPK.Add(fldtemp)
 
@@ -211,11 +211,11 @@ Public Class BConditionResult
             Dim strConditionItem As DBCommon.ConditionItem = New DBCommon.ConditionItem
 
             strConditionItem.FldName = "BCONDITION_R_CG_ID"
-            strConditionItem.FldDataType = DBCommon.FieldDataType.String
+            strConditionItem.FldDataType = DBCommon.FieldDataType.FldString
             strConditionItem.FldValue = CONDITION_R_CG_ID
 
             strConditionItem.CompareOp = DBCommon.CompareOp.Equal
-            strConditionItem.LogicOp = DBCommon.LogicOp.LogicAnd
+            strConditionItem.LogicOp = DBCommon.LogicOp.And
             strConditionItems.Add(strConditionItem)
 
             ' In Visual Basic, Nothing compares equal to "", so both an empty and a Nothing value
@@ -223,21 +223,21 @@ Public Class BConditionResult
             If CONDITION_R_VALUE <> "" Then
                 strConditionItem = New DBCommon.ConditionItem
                 strConditionItem.FldName = "BCONDITION_R_VALUE"
-                strConditionItem.FldDataType = DBCommon.FieldDataType.String
+                strConditionItem.FldDataType = DBCommon.FieldDataType.FldString
                 strConditionItem.FldValue = CONDITION_R_VALUE
 
                 strConditionItem.CompareOp = DBCommon.CompareOp.Equal
-                strConditionItem.LogicOp = DBCommon.LogicOp.LogicAnd
+                strConditionItem.LogicOp = DBCommon.LogicOp.And
                 strConditionItems.Add(strConditionItem)
             End If
 
             strConditionItem = New DBCommon.ConditionItem
             strConditionItem.FldName = "BCONDITION_R_FLAG"
-            strConditionItem.FldDataType = DBCommon.FieldDataType.String
+            strConditionItem.FldDataType = DBCommon.FieldDataType.FldString
             strConditionItem.FldValue = "0"    '0未删除   1.已删除
 
             strConditionItem.CompareOp = DBCommon.CompareOp.Equal
-            strConditionItem.LogicOp = DBCommon.LogicOp.LogicAnd
+            strConditionItem.LogicOp = DBCommon.LogicOp.And
             strConditionItems.Add(strConditionItem)
 
             Dim ds As DataSet = MyBase.Search(sysParams, strConditionItems)
@@ -273,7 +273,7 @@ Public Class BConditionResult
 
             fldtemp = New DBCommon.Field
             fldtemp.FldName = "BCONDITION_R_ID"
-            fldtemp.FldDataType = DBCommon.FieldDataType.String
+            fldtemp.FldDataType = DBCommon.FieldDataType.FldString
             fldtemp.FldValue = CONDITION_R_ID
             fldcolPK.Add(fldtemp)
 

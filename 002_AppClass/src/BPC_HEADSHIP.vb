@@ -18,10 +18,10 @@ Public Class BPC_HEADSHIP
             If PC_HEADSHIP_PC_ID <> "" Then
                 Con = New DBCommon.ConditionItem
                 Con.FldName = "BPC_HEADSHIP_PC_ID"
-                Con.FldDataType = DBCommon.FieldDataType.DatString
+                Con.FldDataType = DBCommon.FieldDataType.FldString
                 Con.FldValue = PC_HEADSHIP_PC_ID
                 Con.CompareOp = DBCommon.CompareOp.Equal
-                Con.LogicOp = DBCommon.LogicOp.LogicAnd
+                Con.LogicOp = DBCommon.LogicOp.And
                 Cons.Add(Con)
             End If
             Return Me.Search(sysParams, Cons)
@@ -61,17 +61,17 @@ Public Class BPC_HEADSHIP
             Dim Con As New DBCommon.ConditionItem
             Con = New DBCommon.ConditionItem
             Con.FldName = "BPC_HEADSHIP_PC_ID"
-            Con.FldDataType = DBCommon.FieldDataType.DatString
+            Con.FldDataType = DBCommon.FieldDataType.FldString
             Con.FldValue = PC_HEADSHIP_PC_ID
             Con.CompareOp = DBCommon.CompareOp.Equal
-            Con.LogicOp = DBCommon.LogicOp.LogicAnd
+            Con.LogicOp = DBCommon.LogicOp.And
             Cons.Add(Con)
             Con = New DBCommon.ConditionItem
             Con.FldName = "BPC_HEADSHIP_HS_ID"
-            Con.FldDataType = DBCommon.FieldDataType.DatString
+            Con.FldDataType = DBCommon.FieldDataType.FldString
             Con.FldValue = PC_HEADSHIP_HS_ID
             Con.CompareOp = DBCommon.CompareOp.Equal
-            Con.LogicOp = DBCommon.LogicOp.LogicAnd
+            Con.LogicOp = DBCommon.LogicOp.And
             Cons.Add(Con)
             Return Me.Search(sysParams, Cons)
 
@@ -92,7 +92,7 @@ Public Class BPC_HEADSHIP
             Dim FieldCol As New DBCommon.FieldCollection
             Field = New DBCommon.Field
             Field.FldName = "BPC_HEADSHIP_ID"
-            Field.FldDataType = DBCommon.FieldDataType.DatString
+            Field.FldDataType = DBCommon.FieldDataType.FldString
             Field.FldValue = PC_HEADSHIP_ID
             FieldCol.Add(Field)
             Return Me.Delete(sysParams, FieldCol)
@@ -113,10 +113,10 @@ Public Class BPC_HEADSHIP
             Dim Con As New DBCommon.ConditionItem
             Con = New DBCommon.ConditionItem
             Con.FldName = "BPC_HEADSHIP_PC_ID"
-            Con.FldDataType = DBCommon.FieldDataType.DatString
+            Con.FldDataType = DBCommon.FieldDataType.FldString
             Con.FldValue = PC_HEADSHIP_PC_ID
             Con.CompareOp = DBCommon.CompareOp.Equal
-            Con.LogicOp = DBCommon.LogicOp.LogicAnd
+            Con.LogicOp = DBCommon.LogicOp.And
             Cons.Add(Con)
             Dim ds As DataSet = Me.Search(sysParams, Cons)
             If ds.Tables(0).Rows.Count > 0 Then

@@ -21,62 +21,62 @@ Public Class BProcess
             Dim CondItem As New ConditionItem
 
             CondItem.FldName = "BPROCESS_FLAG"
-            CondItem.FldDataType = FieldDataType.Number
+            CondItem.FldDataType = FieldDataType.FldNumber
             CondItem.FldValue = "0"
             CondItem.CompareOp = CompareOp.NotEqual
-            CondItem.LogicOp = LogicOp.AndOp
+            CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
 
 
             If strType <> "" Then
                 CondItem = New ConditionItem
                 CondItem.FldName = "BPROCESS_TYPE"
-                CondItem.FldDataType = FieldDataType.Char
+                CondItem.FldDataType = FieldDataType.FldString
                 CondItem.FldValue = strType
                 CondItem.CompareOp = CompareOp.Equal
-                CondItem.LogicOp = LogicOp.AndOp
+                CondItem.LogicOp = LogicOp.And
                 Conds.Add(CondItem)
             End If
 
             If BPROCESS_ID <> "" Then
                 CondItem = New ConditionItem
                 CondItem.FldName = "BPROCESS_ID"
-                CondItem.FldDataType = FieldDataType.Char
+                CondItem.FldDataType = FieldDataType.FldString
                 CondItem.FldValue = BPROCESS_ID
                 ' NotIn excludes the ids given in BPROCESS_ID. The In condition on the same field
                 ' below can narrow the result further. If both are given, a row must be in
                 ' selfBPROCESS_ID and not in BPROCESS_ID.
                 CondItem.CompareOp = CompareOp.NotIn
-                CondItem.LogicOp = LogicOp.AndOp
+                CondItem.LogicOp = LogicOp.And
                 Conds.Add(CondItem)
             End If
 
             If selfBPROCESS_ID <> "" Then
                 CondItem = New ConditionItem
                 CondItem.FldName = "BPROCESS_ID"
-                CondItem.FldDataType = FieldDataType.Char
+                CondItem.FldDataType = FieldDataType.FldString
                 CondItem.FldValue = selfBPROCESS_ID
                 CondItem.CompareOp = CompareOp.In
-                CondItem.LogicOp = LogicOp.AndOp
+                CondItem.LogicOp = LogicOp.And
                 Conds.Add(CondItem)
             End If
 
             If SITE_ID <> "" Then
                 CondItem = New ConditionItem
                 CondItem.FldName = "BPROCESS_SITE_ID"
-                CondItem.FldDataType = FieldDataType.Char
+                CondItem.FldDataType = FieldDataType.FldString
                 CondItem.FldValue = SITE_ID
                 CondItem.CompareOp = CompareOp.Equal
-                CondItem.LogicOp = LogicOp.AndOp
+                CondItem.LogicOp = LogicOp.And
                 Conds.Add(CondItem)
             End If
             If HSSYSTEM_ID <> "" Then
                 CondItem = New ConditionItem
                 CondItem.FldName = "BPROCESS_HSSYSTEM_ID"
-                CondItem.FldDataType = FieldDataType.Char
+                CondItem.FldDataType = FieldDataType.FldString
                 CondItem.FldValue = HSSYSTEM_ID
                 CondItem.CompareOp = CompareOp.Equal
-                CondItem.LogicOp = LogicOp.AndOp
+                CondItem.LogicOp = LogicOp.And
                 Conds.Add(CondItem)
             End If
             Return MyBase.Search(sysParams, Conds)
@@ -99,19 +99,19 @@ Public Class BProcess
 
 
             CondItem.FldName = "BPROCESS_FLAG"
-            CondItem.FldDataType = FieldDataType.Number
+            CondItem.FldDataType = FieldDataType.FldNumber
             CondItem.FldValue = "0"
             CondItem.CompareOp = CompareOp.NotEqual
-            CondItem.LogicOp = LogicOp.AndOp
+            CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
 
             If BPROCESS_ID <> "" Then
                 CondItem = New ConditionItem
                 CondItem.FldName = "BPROCESS_ID"
-                CondItem.FldDataType = FieldDataType.Char
+                CondItem.FldDataType = FieldDataType.FldString
                 CondItem.FldValue = BPROCESS_ID
                 CondItem.CompareOp = CompareOp.Equal
-                CondItem.LogicOp = LogicOp.AndOp
+                CondItem.LogicOp = LogicOp.And
                 Conds.Add(CondItem)
             End If
 
@@ -136,20 +136,20 @@ Public Class BProcess
 
 
             CondItem.FldName = "BPROCESS_FLAG"
-            CondItem.FldDataType = FieldDataType.Number
+            CondItem.FldDataType = FieldDataType.FldNumber
             CondItem.FldValue = "1"
             CondItem.CompareOp = CompareOp.Equal
-            CondItem.LogicOp = LogicOp.AndOp
+            CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
 
             CondItem = New ConditionItem
             CondItem.FldName = "BPROCESS_FORM_TYPE"
-            CondItem.FldDataType = FieldDataType.Char
+            CondItem.FldDataType = FieldDataType.FldString
             CondItem.FldValue = BPROCESS_FORM_TYPE
             ' NotLike, so rows are kept when their form type does not match BPROCESS_FORM_TYPE. No
             ' empty-string guard exists here, so the condition is always added.
             CondItem.CompareOp = CompareOp.NotLike
-            CondItem.LogicOp = LogicOp.AndOp
+            CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
 
             Return MyBase.Search(sysParams, Conds, "BPROCESS_ID,BPROCESS_NAME,BPROCESS_CONTENT,BPROCESS_TYPE", "", "")
@@ -172,7 +172,7 @@ Public Class BProcess
             Dim Fld As Field
             Fld = New Field
             Fld.FldName = "BPROCESS_ID"
-            Fld.FldDataType = FieldDataType.Char
+            Fld.FldDataType = FieldDataType.FldString
             Fld.FldValue = PROCESS_ID
             flds.Add(Fld)
             ds = MyBase.GetItemByKey(sysParams, flds)
@@ -206,7 +206,7 @@ Public Class BProcess
             Dim Fld As Field
             Fld = New Field
             Fld.FldName = "BPROCESS_ID"
-            Fld.FldDataType = FieldDataType.Char
+            Fld.FldDataType = FieldDataType.FldString
             Fld.FldValue = PROCESS_ID
             flds.Add(Fld)
             ds = MyBase.GetItemByKey(sysParams, flds)
@@ -238,7 +238,7 @@ Public Class BProcess
             Dim Fld As Field
             Fld = New Field
             Fld.FldName = "BPROCESS_ID"
-            Fld.FldDataType = FieldDataType.Char
+            Fld.FldDataType = FieldDataType.FldString
             Fld.FldValue = PROCESS_ID
             flds.Add(Fld)
             ds = MyBase.GetItemByKey(sysParams, flds)
@@ -315,17 +315,17 @@ Public Class BProcess
 
             CondItem = New ConditionItem
             CondItem.FldName = "BPROCESS_NAME"
-            CondItem.FldDataType = FieldDataType.Char
+            CondItem.FldDataType = FieldDataType.FldString
             CondItem.FldValue = PROCESS_NAME
             CondItem.CompareOp = CompareOp.Equal
-            CondItem.LogicOp = LogicOp.AndOp
+            CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
             CondItem = New ConditionItem
             CondItem.FldName = "BPROCESS_FLAG"
-            CondItem.FldDataType = FieldDataType.Number
+            CondItem.FldDataType = FieldDataType.FldNumber
             CondItem.FldValue = "0"
             CondItem.CompareOp = CompareOp.NotEqual
-            CondItem.LogicOp = LogicOp.AndOp
+            CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
             Dim ds As DataSet
             ds = MyBase.Search(sysParams, Conds)
@@ -351,17 +351,17 @@ Public Class BProcess
             Dim CondItem As New ConditionItem
             CondItem = New ConditionItem
             CondItem.FldName = "BPROCESS_FORM_TYPE"
-            CondItem.FldDataType = FieldDataType.Char
+            CondItem.FldDataType = FieldDataType.FldString
             CondItem.FldValue = BPROCESS_FORM_TYPE
             CondItem.CompareOp = CompareOp.Equal
-            CondItem.LogicOp = LogicOp.AndOp
+            CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
             CondItem = New ConditionItem
             CondItem.FldName = "BPROCESS_FLAG"
-            CondItem.FldDataType = FieldDataType.Number
+            CondItem.FldDataType = FieldDataType.FldNumber
             CondItem.FldValue = "0"
             CondItem.CompareOp = CompareOp.NotEqual
-            CondItem.LogicOp = LogicOp.AndOp
+            CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
             Dim ds As DataSet
             ds = MyBase.Search(sysParams, Conds)
@@ -390,17 +390,17 @@ Public Class BProcess
             Dim CondItem As New ConditionItem
             CondItem = New ConditionItem
             CondItem.FldName = "BPROCESS_FORM_TYPE"
-            CondItem.FldDataType = FieldDataType.Char
+            CondItem.FldDataType = FieldDataType.FldString
             CondItem.FldValue = BPROCESS_FORM_TYPE
             CondItem.CompareOp = CompareOp.Equal
-            CondItem.LogicOp = LogicOp.AndOp
+            CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
             CondItem = New ConditionItem
             CondItem.FldName = "BPROCESS_FLAG"
-            CondItem.FldDataType = FieldDataType.Number
+            CondItem.FldDataType = FieldDataType.FldNumber
             CondItem.FldValue = "0"
             CondItem.CompareOp = CompareOp.NotEqual
-            CondItem.LogicOp = LogicOp.AndOp
+            CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
             Dim ds As DataSet
             ds = MyBase.Search(sysParams, Conds)
@@ -427,17 +427,17 @@ Public Class BProcess
             Dim CondItem As New ConditionItem
             CondItem = New ConditionItem
             CondItem.FldName = "BPROCESS_FORM_ID"
-            CondItem.FldDataType = FieldDataType.Char
+            CondItem.FldDataType = FieldDataType.FldString
             CondItem.FldValue = PROCESS_FORM_ID
             CondItem.CompareOp = CompareOp.Equal
-            CondItem.LogicOp = LogicOp.AndOp
+            CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
             CondItem = New ConditionItem
             CondItem.FldName = "BPROCESS_FLAG"
-            CondItem.FldDataType = FieldDataType.Number
+            CondItem.FldDataType = FieldDataType.FldNumber
             CondItem.FldValue = "0"
             CondItem.CompareOp = CompareOp.NotEqual
-            CondItem.LogicOp = LogicOp.AndOp
+            CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
             Dim ds As DataSet
             ds = MyBase.Search(sysParams, Conds)
@@ -464,17 +464,17 @@ Public Class BProcess
             Dim CondItem As New ConditionItem
             CondItem = New ConditionItem
             CondItem.FldName = "BPROCESS_ID"
-            CondItem.FldDataType = FieldDataType.Char
+            CondItem.FldDataType = FieldDataType.FldString
             CondItem.FldValue = BPROCESS_ID
             CondItem.CompareOp = CompareOp.Equal
-            CondItem.LogicOp = LogicOp.AndOp
+            CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
             CondItem = New ConditionItem
             CondItem.FldName = "BPROCESS_FLAG"
-            CondItem.FldDataType = FieldDataType.Number
+            CondItem.FldDataType = FieldDataType.FldNumber
             CondItem.FldValue = "0"
             CondItem.CompareOp = CompareOp.NotEqual
-            CondItem.LogicOp = LogicOp.AndOp
+            CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
             Return MyBase.Search(sysParams, Conds)
         Catch ex As System.Exception
@@ -497,17 +497,17 @@ Public Class BProcess
             Dim CondItem As New ConditionItem
             CondItem = New ConditionItem
             CondItem.FldName = "BPROCESS_TYPE"
-            CondItem.FldDataType = FieldDataType.Char
+            CondItem.FldDataType = FieldDataType.FldString
             CondItem.FldValue = BPROCESS_TYPE
             CondItem.CompareOp = CompareOp.Equal
-            CondItem.LogicOp = LogicOp.AndOp
+            CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
             CondItem = New ConditionItem
             CondItem.FldName = "BPROCESS_FLAG"
-            CondItem.FldDataType = FieldDataType.Number
+            CondItem.FldDataType = FieldDataType.FldNumber
             CondItem.FldValue = "0"
             CondItem.CompareOp = CompareOp.NotEqual
-            CondItem.LogicOp = LogicOp.AndOp
+            CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
             Dim ds As DataSet
             ds = MyBase.Search(sysParams, Conds)
@@ -533,7 +533,7 @@ Public Class BProcess
             Dim Fld As Field
             Fld = New Field
             Fld.FldName = "BPROCESS_ID"
-            Fld.FldDataType = FieldDataType.Char
+            Fld.FldDataType = FieldDataType.FldString
             Fld.FldValue = BPROCESS_ID
             flds.Add(Fld)
             ds = MyBase.GetItemByKey(sysParams, flds)
@@ -565,7 +565,7 @@ Public Class BProcess
             Dim Fld As Field
             Fld = New Field
             Fld.FldName = "BPROCESS_ID"
-            Fld.FldDataType = FieldDataType.Char
+            Fld.FldDataType = FieldDataType.FldString
             Fld.FldValue = BPROCESS_ID
             flds.Add(Fld)
             ds = MyBase.GetItemByKey(sysParams, flds)

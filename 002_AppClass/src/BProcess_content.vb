@@ -29,19 +29,19 @@ Public Class BProcess_Content
 
             opt = New ConditionItem
             opt.FldName = "BPRECESS_C_PRECESS_ID"
-            opt.FldDataType = FieldDataType.CT_String
+            opt.FldDataType = FieldDataType.FldString
             opt.FldValue = strProcessID
-            opt.CompareOp = CompareOp.CO_EQUAL
-            opt.LogicOp = LogicOp.LO_AND
+            opt.CompareOp = CompareOp.Equal
+            opt.LogicOp = LogicOp.And
             conds.Add(opt)
             opt = New ConditionItem
             opt.FldName = "BPROCESS_C_FLAG"
-            opt.FldDataType = FieldDataType.CT_String
+            opt.FldDataType = FieldDataType.FldString
             ' Flag "0" is what these lookups treat as an active step. Get_CG_INDEX,
             ' Get_PC_MaxINDEX, Get_PRECESS_C_ID and Get_KEYDATA_VALUE do not apply this filter.
             opt.FldValue = "0"
-            opt.CompareOp = CompareOp.CO_EQUAL
-            opt.LogicOp = LogicOp.LO_AND
+            opt.CompareOp = CompareOp.Equal
+            opt.LogicOp = LogicOp.And
             conds.Add(opt)
             ' Active rows come back in position order. Rows with the same index fall back to
             ' last-change time, oldest first.
@@ -66,24 +66,24 @@ Public Class BProcess_Content
 
             opt = New ConditionItem
             opt.FldName = "BPRECESS_C_PRECESS_ID"
-            opt.FldDataType = FieldDataType.CT_String
+            opt.FldDataType = FieldDataType.FldString
             opt.FldValue = strProcessID
-            opt.CompareOp = CompareOp.CO_EQUAL
-            opt.LogicOp = LogicOp.LO_AND
+            opt.CompareOp = CompareOp.Equal
+            opt.LogicOp = LogicOp.And
             conds.Add(opt)
             opt = New ConditionItem
             opt.FldName = "BPROCESS_C_KIND"
-            opt.FldDataType = FieldDataType.CT_String
+            opt.FldDataType = FieldDataType.FldString
             opt.FldValue = strCType
-            opt.CompareOp = CompareOp.CO_EQUAL
-            opt.LogicOp = LogicOp.LO_AND
+            opt.CompareOp = CompareOp.Equal
+            opt.LogicOp = LogicOp.And
             conds.Add(opt)
             opt = New ConditionItem
             opt.FldName = "BPROCESS_C_FLAG"
-            opt.FldDataType = FieldDataType.CT_String
+            opt.FldDataType = FieldDataType.FldString
             opt.FldValue = "0"
-            opt.CompareOp = CompareOp.CO_EQUAL
-            opt.LogicOp = LogicOp.LO_AND
+            opt.CompareOp = CompareOp.Equal
+            opt.LogicOp = LogicOp.And
             conds.Add(opt)
             ds = MyBase.Search(sysParams, conds, "*", "", "order by BPROCESS_C_INDEX,BPROCESS_C_LAST_DATETIME")
             Return ds
@@ -111,10 +111,10 @@ Public Class BProcess_Content
 
             opt = New ConditionItem
             opt.FldName = "KEYDATA_ID"
-            opt.FldDataType = FieldDataType.CT_String
+            opt.FldDataType = FieldDataType.FldString
             opt.FldValue = strID
-            opt.CompareOp = CompareOp.CO_EQUAL
-            opt.LogicOp = LogicOp.LO_AND
+            opt.CompareOp = CompareOp.Equal
+            opt.LogicOp = LogicOp.And
             conds.Add(opt)
 
             ' Only the first matching row is read. An empty string is returned when nothing
@@ -192,10 +192,10 @@ Public Class BProcess_Content
 
             opt = New ConditionItem
             opt.FldName = "BPRECESS_C_PRECESS_ID"
-            opt.FldDataType = FieldDataType.CT_String
+            opt.FldDataType = FieldDataType.FldString
             opt.FldValue = PRECESS_C_PRECESS_ID
-            opt.CompareOp = CompareOp.CO_EQUAL
-            opt.LogicOp = LogicOp.LO_AND
+            opt.CompareOp = CompareOp.Equal
+            opt.LogicOp = LogicOp.And
             conds.Add(opt)
 
             ' The maximum covers every row of the process whatever its flag, so an index held by a
@@ -231,10 +231,10 @@ Public Class BProcess_Content
 
             opt = New ConditionItem
             opt.FldName = "BPRECESS_C_ID"
-            opt.FldDataType = FieldDataType.CT_String
+            opt.FldDataType = FieldDataType.FldString
             opt.FldValue = PRECESS_C_ID
-            opt.CompareOp = CompareOp.CO_EQUAL
-            opt.LogicOp = LogicOp.LO_AND
+            opt.CompareOp = CompareOp.Equal
+            opt.LogicOp = LogicOp.And
             conds.Add(opt)
 
             DS = MyBase.Search(sysParams, conds)
@@ -267,7 +267,7 @@ Public Class BProcess_Content
 
             fd = New Field
             fd.FldName = "BPRECESS_C_ID"
-            fd.FldDataType = FieldDataType.CT_String
+            fd.FldDataType = FieldDataType.FldString
             fd.FldValue = PRECESS_C_ID
             fdc.Add(fd)
             ' The row is looked up by primary key, and flag and index are written together in one
@@ -307,7 +307,7 @@ Public Class BProcess_Content
 
             fd = New Field
             fd.FldName = "BPRECESS_C_CODE"
-            fd.FldDataType = FieldDataType.CT_String
+            fd.FldDataType = FieldDataType.FldString
             fd.FldValue = BPRECESS_C_CODE
             fdc.Add(fd)
             ' The row is found by its business key, the code, not by BPRECESS_C_ID as in the other
@@ -352,17 +352,17 @@ Public Class BProcess_Content
 
             opt = New ConditionItem
             opt.FldName = "BPRECESS_C_PRECESS_ID"
-            opt.FldDataType = FieldDataType.CT_String
+            opt.FldDataType = FieldDataType.FldString
             opt.FldValue = PRECESS_C_PRECESS_ID
-            opt.CompareOp = CompareOp.CO_EQUAL
-            opt.LogicOp = LogicOp.LO_AND
+            opt.CompareOp = CompareOp.Equal
+            opt.LogicOp = LogicOp.And
             conds.Add(opt)
             opt = New ConditionItem
             opt.FldName = "BPROCESS_C_FLAG"
-            opt.FldDataType = FieldDataType.CT_String
+            opt.FldDataType = FieldDataType.FldString
             opt.FldValue = "0"
-            opt.CompareOp = CompareOp.CO_EQUAL
-            opt.LogicOp = LogicOp.LO_AND
+            opt.CompareOp = CompareOp.Equal
+            opt.LogicOp = LogicOp.And
             conds.Add(opt)
             If Not booDesc Then
                 ds = MyBase.Search(sysParams, conds, "*", "", "order by BPROCESS_C_INDEX,BPROCESS_C_LAST_DATETIME")
@@ -412,24 +412,24 @@ Public Class BProcess_Content
 
             opt = New ConditionItem
             opt.FldName = "BPRECESS_C_PRECESS_ID"
-            opt.FldDataType = FieldDataType.CT_String
+            opt.FldDataType = FieldDataType.FldString
             opt.FldValue = PRECESS_C_PRECESS_ID
-            opt.CompareOp = CompareOp.CO_EQUAL
-            opt.LogicOp = LogicOp.LO_AND
+            opt.CompareOp = CompareOp.Equal
+            opt.LogicOp = LogicOp.And
             conds.Add(opt)
             opt = New ConditionItem
             opt.FldName = "BPROCESS_C_NAME"
-            opt.FldDataType = FieldDataType.CT_String
+            opt.FldDataType = FieldDataType.FldString
             opt.FldValue = PROCESS_C_NAME
-            opt.CompareOp = CompareOp.CO_EQUAL
-            opt.LogicOp = LogicOp.LO_AND
+            opt.CompareOp = CompareOp.Equal
+            opt.LogicOp = LogicOp.And
             conds.Add(opt)
             opt = New ConditionItem
             opt.FldName = "BPROCESS_C_FLAG"
-            opt.FldDataType = FieldDataType.CT_String
+            opt.FldDataType = FieldDataType.FldString
             opt.FldValue = "0"
-            opt.CompareOp = CompareOp.CO_EQUAL
-            opt.LogicOp = LogicOp.LO_AND
+            opt.CompareOp = CompareOp.Equal
+            opt.LogicOp = LogicOp.And
             conds.Add(opt)
 
             ' No sort order is passed, so if two active rows of the process share a name, which ID
@@ -463,7 +463,7 @@ Public Class BProcess_Content
 
             fd = New Field
             fd.FldName = "BPRECESS_C_ID"
-            fd.FldDataType = FieldDataType.CT_String
+            fd.FldDataType = FieldDataType.FldString
             fd.FldValue = PRECESS_C_ID
             fdc.Add(fd)
             ' All five fields are overwritten. There is no "-" pass-through as in
@@ -503,7 +503,7 @@ Public Class BProcess_Content
 
             fd = New Field
             fd.FldName = "BPRECESS_C_ID"
-            fd.FldDataType = FieldDataType.CT_String
+            fd.FldDataType = FieldDataType.FldString
             fd.FldValue = PRECESS_C_ID
             fdc.Add(fd)
             DS = MyBase.GetItemByKey(sysParams, fdc)
@@ -538,17 +538,17 @@ Public Class BProcess_Content
             Dim opt As ConditionItem
             opt = New ConditionItem
             opt.FldName = "BPROCESS_C_FLAG"
-            opt.FldDataType = FieldDataType.CT_String
+            opt.FldDataType = FieldDataType.FldString
             opt.FldValue = "0"
-            opt.CompareOp = CompareOp.CO_EQUAL
-            opt.LogicOp = LogicOp.LO_AND
+            opt.CompareOp = CompareOp.Equal
+            opt.LogicOp = LogicOp.And
             conds.Add(opt)
             opt = New ConditionItem
             opt.FldName = "BPRECESS_C_ID"
-            opt.FldDataType = FieldDataType.CT_String
+            opt.FldDataType = FieldDataType.FldString
             opt.FldValue = PRECESS_C_ID
-            opt.CompareOp = CompareOp.CO_EQUAL
-            opt.LogicOp = LogicOp.LO_AND
+            opt.CompareOp = CompareOp.Equal
+            opt.LogicOp = LogicOp.And
             conds.Add(opt)
             ' A row whose flag is not "0" gives an empty table rather than an error.
             ds = MyBase.Search(sysParams, conds)
@@ -576,10 +576,10 @@ Public Class BProcess_Content
             Dim opt As ConditionItem
             opt = New ConditionItem
             opt.FldName = "BPRECESS_C_CODE"
-            opt.FldDataType = FieldDataType.CT_String
+            opt.FldDataType = FieldDataType.FldString
             opt.FldValue = BPRECESS_C_CODE
-            opt.CompareOp = CompareOp.CO_EQUAL
-            opt.LogicOp = LogicOp.LO_AND
+            opt.CompareOp = CompareOp.Equal
+            opt.LogicOp = LogicOp.And
             conds.Add(opt)
             ' There is no flag condition, so a flagged row is found by its code as well. The first
             ' row is used when there are duplicates, and an empty string is returned when none

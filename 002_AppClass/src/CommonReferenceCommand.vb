@@ -95,7 +95,7 @@ Public Class GetCommonData
     Public Sub Get_SYS_DATA(ByVal sysParams As String(), Optional ByVal booModufy As Boolean = False, Optional ByVal booUnion As Boolean = True)
         Dim dsComm As DataSet
         Dim dr As DataRow
-        dsComm = GetDataSet(sysParams, strSql, strTable, strQuery, mStrNameField, mStrValueField)
+        dsComm = Common.GetDataSet(sysParams, strSql, strTable, strQuery, mStrNameField, mStrValueField)
 
         Dim MaxRows, index As Integer
         MaxRows = 0
@@ -259,7 +259,7 @@ Public Class GetListData
     Public Sub Get_SYS_DATA(ByVal sysParams As String(), Optional ByVal booUnion As Boolean = True)
         Dim dsComm As DataSet
         Dim dr As DataRow
-        dsComm = GetDataSet(sysParams, strSql, strTable, strQuery, "", "")
+        dsComm = Common.GetDataSet(sysParams, strSql, strTable, strQuery, "", "")
 
         Dim MaxRows, index As Integer
         MaxRows = 0

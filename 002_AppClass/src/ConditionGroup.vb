@@ -23,17 +23,17 @@ Public Class ConditionGroup
             Dim objCondition As New ConditionItem
 
             objCondition.FldName = "TCONDITION_G_PC_ID"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = strPROCESS_C_ID
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
             objCondition = New ConditionItem
             objCondition.FldName = "TCONDITION_G_FLAG"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = "0"
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
@@ -64,23 +64,23 @@ Public Class ConditionGroup
 
             objCondition = New ConditionItem
             objCondition.FldName = "TCONDITION_G_PC_ID"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = strPROCESS_C_ID
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
             objCondition = New ConditionItem
             objCondition.FldName = "TCONDITION_G_FLAG"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = "0"
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
             objCondition = New ConditionItem
             objCondition.FldName = "TCONDITION_G_STATUS"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = strStatus
             ' Status is matched with IN rather than EQ, so strStatus is passed as the value set of
             ' an IN test, in whatever form the base search takes.
@@ -111,9 +111,9 @@ Public Class ConditionGroup
             Dim objCondition As New ConditionItem
 
             objCondition.FldName = "KEYDATA_ID"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = strID
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
@@ -187,9 +187,9 @@ Public Class ConditionGroup
             Dim dsReturn As DataSet
 
             objCondition.FldName = "TCONDITION_G_PC_ID"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = strPC_ID
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
@@ -228,9 +228,9 @@ Public Class ConditionGroup
             Dim dsReturn As DataSet
 
             objCondition.FldName = "TCONDITION_G_ID"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = TCONDITION_G_ID
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
@@ -266,7 +266,7 @@ Public Class ConditionGroup
             Dim objField As Field
             objField = New Field
             objField.FldName = "TCONDITION_G_ID"
-            objField.FldDataType = FieldDataType.STRING_TYPE
+            objField.FldDataType = FieldDataType.FldString
             objField.FldValue = TCONDITION_G_ID
             objFieldColl.Add(objField)
 
@@ -302,7 +302,7 @@ Public Class ConditionGroup
             Dim objField As Field
             objField = New Field
             objField.FldName = "TCONDITION_G_ID"
-            objField.FldDataType = FieldDataType.STRING_TYPE
+            objField.FldDataType = FieldDataType.FldString
             objField.FldValue = TCONDITION_G_ID
             objFieldColl.Add(objField)
 
@@ -336,17 +336,17 @@ Public Class ConditionGroup
             Dim objCondition As New ConditionItem
 
             objCondition.FldName = "TCONDITION_G_PC_ID"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = strPC_ID
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
             objCondition = New ConditionItem
             objCondition.FldName = "TCONDITION_G_FLAG"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = "0"
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
@@ -397,17 +397,17 @@ Public Class ConditionGroup
             Dim objCondition As New ConditionItem
 
             objCondition.FldName = "TCONDITION_G_PC_ID"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = TCONDITION_G_PC_ID
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
             objCondition = New ConditionItem
             objCondition.FldName = "TCONDITION_G_NAME"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = TCONDITION_G_NAME
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
@@ -444,7 +444,7 @@ Public Class ConditionGroup
             Dim objField As Field
             objField = New Field
             objField.FldName = "TCONDITION_G_ID"
-            objField.FldDataType = FieldDataType.STRING_TYPE
+            objField.FldDataType = FieldDataType.FldString
             objField.FldValue = TCONDITION_G_ID
             objFieldColl.Add(objField)
 
@@ -483,17 +483,17 @@ Public Class ConditionGroup
 
             objCondition = New ConditionItem
             objCondition.FldName = "TCONDITION_G_PC_ID"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = TCONDITION_G_PC_ID
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
             objCondition = New ConditionItem
             objCondition.FldName = "TCONDITION_G_STATUS"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = ""
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 

@@ -23,17 +23,17 @@ Public Class ConditionList
             Dim objCondition As New ConditionItem
 
             objCondition.FldName = "CONDITION_L_CG_ID"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = strCG_ID
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
             objCondition = New ConditionItem
             objCondition.FldName = "CONDITION_L_FLAG"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = "0"
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
@@ -57,17 +57,17 @@ Public Class ConditionList
             Dim objCondition As New ConditionItem
 
             objCondition.FldName = "CONDITION_L_CG_ID"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = strCG_ID
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
             objCondition = New ConditionItem
             objCondition.FldName = "CONDITION_L_FLAG"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = "0"
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
@@ -77,9 +77,9 @@ Public Class ConditionList
 
                 objCondition = New ConditionItem
                 objCondition.FldName = "CONDITION_L_STATUS"
-                objCondition.FldDataType = FieldDataType.STRING_TYPE
+                objCondition.FldDataType = FieldDataType.FldString
                 objCondition.FldValue = strStatus
-                objCondition.CompareOp = CompareOp.EQ
+                objCondition.CompareOp = CompareOp.Equal
                 objCondition.LogicOp = LogicOp.None
                 objConditionColl.Add(objCondition)
             End If
@@ -110,9 +110,9 @@ Public Class ConditionList
             Dim dsReturn As DataSet
 
             objCondition.FldName = "CONDITION_L_CG_ID"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = strCG_ID
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
@@ -149,9 +149,9 @@ Public Class ConditionList
             Dim dsReturn As DataSet
 
             objCondition.FldName = "CONDITION_L_ID"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = CONDITION_L_ID
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
@@ -241,7 +241,7 @@ Public Class ConditionList
             Dim objField As Field
             objField = New Field
             objField.FldName = "CONDITION_L_ID"
-            objField.FldDataType = FieldDataType.STRING_TYPE
+            objField.FldDataType = FieldDataType.FldString
             objField.FldValue = CONDITION_L_ID
             objFieldColl.Add(objField)
 
@@ -277,17 +277,17 @@ Public Class ConditionList
             Dim objCondition As New ConditionItem
 
             objCondition.FldName = "CONDITION_L_CG_ID"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = strCG_ID
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 
             objCondition = New ConditionItem
             objCondition.FldName = "CONDITION_L_FLAG"
-            objCondition.FldDataType = FieldDataType.STRING_TYPE
+            objCondition.FldDataType = FieldDataType.FldString
             objCondition.FldValue = "0"
-            objCondition.CompareOp = CompareOp.EQ
+            objCondition.CompareOp = CompareOp.Equal
             objCondition.LogicOp = LogicOp.None
             objConditionColl.Add(objCondition)
 

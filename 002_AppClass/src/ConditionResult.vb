@@ -22,19 +22,19 @@ Public Class ConditionResult
             Dim objConds As New ConditionItem
 
             objConds.FldName = "CONDITION_R_CG_ID"
-            objConds.FldDataType = FieldDataType.String
+            objConds.FldDataType = FieldDataType.FldString
             objConds.FldValue = strCG_ID
             objConds.CompareOp = CompareOp.Equal
-            objConds.LogicOp = LogicOp.AND_
+            objConds.LogicOp = LogicOp.And
             Conds.Add(objConds)
             objConds = New ConditionItem
             objConds.FldName = "CONDITION_R_FLAG"
-            objConds.FldDataType = FieldDataType.String
+            objConds.FldDataType = FieldDataType.FldString
             ' The flag is matched as the string "0", so it must be stored as exactly that text
             ' to be found.
             objConds.FldValue = "0"
             objConds.CompareOp = CompareOp.Equal
-            objConds.LogicOp = LogicOp.AND_
+            objConds.LogicOp = LogicOp.And
             Conds.Add(objConds)
             Return Search(sysParams, Conds)
         Catch ex As Exception
@@ -99,7 +99,7 @@ Public Class ConditionResult
             Dim objFlds As FieldCollection = New FieldCollection '定义字段对象集合
             Dim objFld As Field = New Field              '定义字段对象
             objFld.FldName = "CONDITION_R_ID"              '设置键值字段名
-            objFld.FldDataType = FieldDataType.String
+            objFld.FldDataType = FieldDataType.FldString
             objFld.FldValue = CONDITION_R_ID               '设置键值
             objFlds.Add(objFld)
             '取得数据结构 
@@ -135,7 +135,7 @@ Public Class ConditionResult
             Dim objFlds As FieldCollection = New FieldCollection '定义字段对象集合
             Dim objFld As Field = New Field              '定义字段对象
             objFld.FldName = "CONDITION_R_ID"              '设置键值字段名
-            objFld.FldDataType = FieldDataType.String
+            objFld.FldDataType = FieldDataType.FldString
             objFld.FldValue = CONDITION_R_ID               '设置键值
             objFlds.Add(objFld)
             '取得数据结构 
@@ -170,24 +170,24 @@ Public Class ConditionResult
             Dim objConds As New ConditionItem
 
             objConds.FldName = "CONDITION_R_CG_ID"
-            objConds.FldDataType = FieldDataType.String
+            objConds.FldDataType = FieldDataType.FldString
             objConds.FldValue = CONDITION_R_CG_ID
             objConds.CompareOp = CompareOp.Equal
-            objConds.LogicOp = LogicOp.AND_
+            objConds.LogicOp = LogicOp.And
             Conds.Add(objConds)
             objConds = New ConditionItem
             objConds.FldName = "CONDITION_R_VALUE"
-            objConds.FldDataType = FieldDataType.String
+            objConds.FldDataType = FieldDataType.FldString
             objConds.FldValue = CONDITION_R_VALUE
             objConds.CompareOp = CompareOp.Equal
-            objConds.LogicOp = LogicOp.AND_
+            objConds.LogicOp = LogicOp.And
             Conds.Add(objConds)
             objConds = New ConditionItem
             objConds.FldName = "CONDITION_R_FLAG"
-            objConds.FldDataType = FieldDataType.String
+            objConds.FldDataType = FieldDataType.FldString
             objConds.FldValue = "0"
             objConds.CompareOp = CompareOp.Equal
-            objConds.LogicOp = LogicOp.AND_
+            objConds.LogicOp = LogicOp.And
 
             Conds.Add(objConds)
             Conds2 = Search(sysParams, Conds)
@@ -214,7 +214,7 @@ Public Class ConditionResult
             Dim objFlds As FieldCollection = New FieldCollection '定义字段对象集合
             Dim objFld As Field = New Field              '定义字段对象
             objFld.FldName = "CONDITION_R_ID"              '设置键值字段名
-            objFld.FldDataType = FieldDataType.String
+            objFld.FldDataType = FieldDataType.FldString
             objFld.FldValue = CONDITION_R_ID               '设置键值
             objFlds.Add(objFld)
             '取得数据结构 

@@ -19,10 +19,10 @@ Public Class THS_SYSTEM
             If HSS_SITE <> "" Then
                 ci = New ConditionItem
                 ci.FldName = "HSS_SITE"
-                ci.FldDataType = FieldDataType.String
+                ci.FldDataType = FieldDataType.FldString
                 ci.FldValue = HSS_SITE
                 ci.CompareOp = CompareOp.Equal
-                ci.LogicOp = LogicOp.And_
+                ci.LogicOp = LogicOp.And
                 cc.Add(ci)
             End If
 
@@ -112,54 +112,54 @@ Public Class AppBase
 
             '生成查询条件
             '( UI_MID like '1.2.4' or UI_SID = '1.2.4')
-            ci.LeftBracket = LeftBracketOp.Bracket0
+            ci.LeftBracket = LeftBracketOp.Zero
             ci.FldName = "UI_MID"
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ci.FldValue = id.Trim + "%"
-            ci.CompareOp = CompareOp.Like_
+            ci.CompareOp = CompareOp.Like
             ' Read together, the first two items form (UI_MID LIKE id% OR UI_SID = id). The Or_
             ' joins the first item to the second, and the second item's And_ joins the bracketed
             ' group to the site condition.
-            ci.LogicOp = LogicOp.Or_
+            ci.LogicOp = LogicOp.Or
             cc.Add(ci)
 
             ci = New ConditionItem
             ci.FldName = "UI_SID"
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ci.FldValue = id.Trim
             ci.CompareOp = CompareOp.Equal
-            ci.RightBracket = RightBracketOp.Bracket0
-            ci.LogicOp = LogicOp.And_
+            ci.RightBracket = RightBracketOp.Zero
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             '和Site相等：UI_SITE = "" 
             ci = New ConditionItem
             ci.FldName = "UI_SITE"
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ' sysParams(0) is compared with UI_SITE here and in the other queries, so every result
             ' is limited to the caller's site.
             ci.FldValue = sysParams(0)
             ci.CompareOp = CompareOp.Equal
-            ci.LogicOp = LogicOp.And_
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             ci = New ConditionItem
             ci.FldName = "UI_TYPE"
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ' The list is passed as ready-made SQL list text, and NotInList drops F and L rows
             ' from the result.
             ci.FldValue = "('F','L')"
-            ci.CompareOp = CompareOp.NotInList
-            ci.LogicOp = LogicOp.And_
+            ci.CompareOp = CompareOp.NotIn
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             '和Active相等：UI_ACTIVE = "" 
             ci = New ConditionItem
             ci.FldName = "UI_ACTIVE"
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ci.FldValue = "Y"
             ci.CompareOp = CompareOp.Equal
-            ci.LogicOp = LogicOp.And_
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             '执行查询操作
@@ -182,24 +182,24 @@ Public Class AppBase
 
             '和Site相等：UI_SITE = "" 
             ci.FldName = "UI_SITE"
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ci.FldValue = sysParams(0)
             ci.CompareOp = CompareOp.Equal
-            ci.LogicOp = LogicOp.And_
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             ci = New ConditionItem
             ci.FldName = "UI_ACTIVE"
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ci.FldValue = "Y"
             ci.CompareOp = CompareOp.Equal
-            ci.LogicOp = LogicOp.And_
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             '和Type相等：UI_TYPE = "" 
             ci = New ConditionItem
             ci.FldName = "UI_TYPE"
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ' type is matched case-insensitively. Y lists M rows, M lists M and P rows, and P or S
             ' list F, B, S and L rows. Any other value throws ACException naming the allowed
             ' codes, and a null type fails at ToUpper.
@@ -213,12 +213,12 @@ Public Class AppBase
                 Case Else
                     Throw New ACException(sysParams, "01.002.00003", "type", "Y、M、P、S")
             End Select
-            ci.CompareOp = CompareOp.inList
-            ci.LogicOp = LogicOp.And_
+            ci.CompareOp = CompareOp.In
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             ci = New ConditionItem
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ' For M, children are found by dotted prefix on UI_SID: id "1.2" gives "1.2.%", which
             ' matches "1.2.4" but neither "1.2" itself nor "1.20". For Y, P and S, the parent is
             ' matched exactly on UI_MID.
@@ -226,7 +226,7 @@ Public Class AppBase
                 Case "M"
                     ci.FldName = "UI_SID"
                     ci.FldValue = id.Trim + ".%"
-                    ci.CompareOp = CompareOp.Like_
+                    ci.CompareOp = CompareOp.Like
                 Case "Y", "P", "S"
                     ci.FldName = "UI_MID"
                     ci.FldValue = id
@@ -234,7 +234,7 @@ Public Class AppBase
                 Case Else
                     Throw New ACException(sysParams, "01.002.00003", "type", "Y、M、P、S")
             End Select
-            ci.LogicOp = LogicOp.And_
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             ' The role filter goes last, after the site, active, type and parent conditions.
@@ -260,7 +260,7 @@ Public Class AppBase
             ' roles are looked up for that user.
             If sysParams(1).Trim().ToUpper() = "ADMIN" Then
                 Dim ci As New ConditionItem
-                ci.FldDataType = FieldDataType.String
+                ci.FldDataType = FieldDataType.FldString
                 ci.FldName = "1"
                 ' The added item compares "1" with "1" or with "2". An administrator therefore
                 ' keeps every row when hasPrivilege is set and gets no rows otherwise, matching
@@ -271,7 +271,7 @@ Public Class AppBase
                     ci.FldValue = "2"
                 End If
                 ci.CompareOp = CompareOp.Equal
-                ci.LogicOp = LogicOp.And_
+                ci.LogicOp = LogicOp.And
                 cc.Add(ci)
                 Return cc
             End If
@@ -280,7 +280,7 @@ Public Class AppBase
             '构造查询有权限的页面的内嵌查询条件
             For i As Integer = 0 To dsRoleUser.Tables(0).Rows.Count - 1
                 Dim ci As New ConditionItem
-                ci.FldDataType = FieldDataType.String
+                ci.FldDataType = FieldDataType.FldString
                 ci.FldName = "UI_RIGHT"
                 ' UI_RIGHT stores role codes, each wrapped in U+2593 marks. Wrapping the code in
                 ' the same marks makes the match cover whole codes: role "AB" gives "%▓AB▓%",
@@ -290,21 +290,21 @@ Public Class AppBase
                 ' joined by OR). Without it, a row passes only if it lists none of them (NOT LIKE
                 ' items joined by AND).
                 If hasPrivilege Then
-                    ci.CompareOp = CompareOp.Like_
-                    ci.LogicOp = LogicOp.Or_
+                    ci.CompareOp = CompareOp.Like
+                    ci.LogicOp = LogicOp.Or
                 Else
-                    ci.CompareOp = CompareOp.Unlike_
-                    ci.LogicOp = LogicOp.And_
+                    ci.CompareOp = CompareOp.NotLike
+                    ci.LogicOp = LogicOp.And
                 End If
 
                 ' The bracket opens on the first role and closes on the last, so the role chain
                 ' stays grouped apart from the site, active and type conditions. With a single
                 ' role, both brackets land on the same item.
                 If i = 0 Then
-                    ci.LeftBracket = LeftBracketOp.Bracket0
+                    ci.LeftBracket = LeftBracketOp.Zero
                 End If
                 If i = dsRoleUser.Tables(0).Rows.Count - 1 Then
-                    ci.RightBracket = RightBracketOp.Bracket0
+                    ci.RightBracket = RightBracketOp.Zero
                 End If
                 cc.Add(ci)
             Next
@@ -324,36 +324,36 @@ Public Class AppBase
                 Dim cc As ConditionCollection = New ConditionCollection
                 Dim ci As New ConditionItem
                 ci.FldName = "UI_SID"
-                ci.FldDataType = FieldDataType.String
+                ci.FldDataType = FieldDataType.FldString
                 ci.FldValue = PageID.Trim
                 ci.CompareOp = CompareOp.Equal
-                ci.LogicOp = LogicOp.And_
+                ci.LogicOp = LogicOp.And
                 cc.Add(ci)
 
                 '和Site相等：UI_SITE = "" 
                 ci = New ConditionItem
                 ci.FldName = "UI_SITE"
-                ci.FldDataType = FieldDataType.String
+                ci.FldDataType = FieldDataType.FldString
                 ci.FldValue = sysParams(0)
                 ci.CompareOp = CompareOp.Equal
-                ci.LogicOp = LogicOp.And_
+                ci.LogicOp = LogicOp.And
                 cc.Add(ci)
 
                 '和Active相等：UI_ACTIVE = "" 
                 ci = New ConditionItem
                 ci.FldName = "UI_ACTIVE"
-                ci.FldDataType = FieldDataType.String
+                ci.FldDataType = FieldDataType.FldString
                 ci.FldValue = "Y"
                 ci.CompareOp = CompareOp.Equal
-                ci.LogicOp = LogicOp.And_
+                ci.LogicOp = LogicOp.And
                 cc.Add(ci)
 
                 ci = New ConditionItem
                 ci.FldName = "UI_TYPE"
-                ci.FldDataType = FieldDataType.String
+                ci.FldDataType = FieldDataType.FldString
                 ci.FldValue = "('P','S')"
-                ci.CompareOp = CompareOp.inList
-                ci.LogicOp = LogicOp.And_
+                ci.CompareOp = CompareOp.In
+                ci.LogicOp = LogicOp.And
                 cc.Add(ci)
 
                 '权限控制
@@ -385,44 +385,44 @@ Public Class AppBase
             Dim cc As ConditionCollection = New ConditionCollection
             Dim ci As New ConditionItem
             ci.FldName = "UI_MID"
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ci.FldValue = modleID.Trim + "%"
-            ci.CompareOp = CompareOp.Like_
-            ci.LogicOp = LogicOp.And_
+            ci.CompareOp = CompareOp.Like
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             ci = New ConditionItem
             ci.FldName = "UI_SITE"
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ci.FldValue = sysParams(0)
             ci.CompareOp = CompareOp.Equal
-            ci.LogicOp = LogicOp.And_
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             ci = New ConditionItem
             ci.FldName = "UI_ACTIVE"
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ci.FldValue = "Y"
             ci.CompareOp = CompareOp.Equal
-            ci.LogicOp = LogicOp.And_
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             ci = New ConditionItem
             ci.FldName = "UI_TYPE"
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ci.FldValue = "('M','P','S','B')"
-            ci.CompareOp = CompareOp.inList
-            ci.LogicOp = LogicOp.And_
+            ci.CompareOp = CompareOp.In
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             ci = New ConditionItem
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ci.FldName = "UI_RIGHT"
             ' Uses the same marked pattern as AddPrivilege, here for one given role: the trimmed
             ' RoleID must equal a whole code stored in UI_RIGHT.
             ci.FldValue = "%" + ChrW(&H2593) + RoleID.Trim + ChrW(&H2593) + "%"
-            ci.CompareOp = CompareOp.Like_
-            ci.LogicOp = LogicOp.And_
+            ci.CompareOp = CompareOp.Like
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             Return MyBase.Search(sysParams, cc)
@@ -445,34 +445,34 @@ Public Class AppBase
             Dim cc As ConditionCollection = New ConditionCollection
             Dim ci As New ConditionItem
             ci.FldName = "UI_MID"
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ci.FldValue = modleID.Trim + "%"
-            ci.CompareOp = CompareOp.Like_
-            ci.LogicOp = LogicOp.And_
+            ci.CompareOp = CompareOp.Like
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             ci = New ConditionItem
             ci.FldName = "UI_SITE"
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ci.FldValue = sysParams(0)
             ci.CompareOp = CompareOp.Equal
-            ci.LogicOp = LogicOp.And_
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             ci = New ConditionItem
             ci.FldName = "UI_ACTIVE"
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ci.FldValue = "Y"
             ci.CompareOp = CompareOp.Equal
-            ci.LogicOp = LogicOp.And_
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             ci = New ConditionItem
             ci.FldName = "UI_TYPE"
-            ci.FldDataType = FieldDataType.String
+            ci.FldDataType = FieldDataType.FldString
             ci.FldValue = "('M','P','S','B')"
-            ci.CompareOp = CompareOp.inList
-            ci.LogicOp = LogicOp.And_
+            ci.CompareOp = CompareOp.In
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             Return MyBase.Search(sysParams, cc)

@@ -21,10 +21,10 @@ Public Class Department
             ' The search is always limited to DEPARTMENT_ACTIVE = "Y". No argument lets this class
             ' list inactive departments.
             Con.FldName = "DEPARTMENT_ACTIVE"
-            Con.FldDataType = DBCommon.FieldDataType.DatString
+            Con.FldDataType = DBCommon.FieldDataType.FldString
             Con.FldValue = "Y"
             Con.CompareOp = DBCommon.CompareOp.Equal
-            Con.LogicOp = DBCommon.LogicOp.LogicAnd
+            Con.LogicOp = DBCommon.LogicOp.And
             Cons.Add(Con)
             Return Me.Search(sysParams, Cons)
 

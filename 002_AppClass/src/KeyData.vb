@@ -22,29 +22,29 @@ Public Class KeyData
             Dim objConds As New ConditionItem
             If KEYDATA_ID <> "" Then
                 objConds.FldName = "KEYDATA_ID"
-                objConds.FldDataType = FieldDataType.String
+                objConds.FldDataType = FieldDataType.FldString
                 objConds.FldValue = KEYDATA_ID
                 objConds.CompareOp = CompareOp.Equal
-                objConds.LogicOp = LogicOp.AND_
+                objConds.LogicOp = LogicOp.And
                 Conds.Add(objConds)
             End If
             If strType <> "" Then
                 objConds = New ConditionItem
                 objConds.FldName = "KEYDATA_TYPE"
-                objConds.FldDataType = FieldDataType.String
+                objConds.FldDataType = FieldDataType.FldString
                 objConds.FldValue = strType
                 objConds.CompareOp = CompareOp.Equal
-                objConds.LogicOp = LogicOp.AND_
+                objConds.LogicOp = LogicOp.And
                 Conds.Add(objConds)
             End If
             If strName <> "" Then
                 objConds = New ConditionItem
                 objConds.FldName = "KEYDATA_NAME"
-                objConds.FldDataType = FieldDataType.String
+                objConds.FldDataType = FieldDataType.FldString
                 objConds.FldValue = strName
                 ' The name uses a Like_ comparison, while ID and type are matched exactly.
-                objConds.CompareOp = CompareOp.Like_
-                objConds.LogicOp = LogicOp.AND_
+                objConds.CompareOp = CompareOp.Like
+                objConds.LogicOp = LogicOp.And
                 Conds.Add(objConds)
             End If
 
@@ -87,10 +87,10 @@ Public Class KeyData
             Dim Conds As ConditionCollection = New ConditionCollection
             Dim objConds As New ConditionItem
             objConds.FldName = "KEYDATA_ID"
-            objConds.FldDataType = FieldDataType.String
+            objConds.FldDataType = FieldDataType.FldString
             objConds.FldValue = strID
             objConds.CompareOp = CompareOp.Equal
-            objConds.LogicOp = LogicOp.AND_
+            objConds.LogicOp = LogicOp.And
             Conds.Add(objConds)
             objDs = Search(sysParams, Conds)
             If objDs.Tables(0).Rows.Count > 0 Then
@@ -140,7 +140,7 @@ Public Class KeyData
             Dim objFlds As FieldCollection = New FieldCollection '定义字段对象集合
             Dim objFld As Field = New Field              '定义字段对象
             objFld.FldName = "KEYDATA_ID"              '设置键值字段名
-            objFld.FldDataType = FieldDataType.String
+            objFld.FldDataType = FieldDataType.FldString
             objFld.FldValue = KEYDATA_ID               '设置键值
             objFlds.Add(objFld)
             '取得数据结构 
@@ -185,18 +185,18 @@ Public Class KeyData
             Dim objConds As New ConditionItem
             '根据名字搜索
             objConds.FldName = "KEYDATA_NAME"
-            objConds.FldDataType = FieldDataType.String
+            objConds.FldDataType = FieldDataType.FldString
             objConds.FldValue = KEYDATA_NAME
             objConds.CompareOp = CompareOp.Equal
-            objConds.LogicOp = LogicOp.AND_
+            objConds.LogicOp = LogicOp.And
             Conds.Add(objConds)
             If KEYDATA_ID <> "" Then
                 objConds = New ConditionItem
                 objConds.FldName = "KEYDATA_ID"
-                objConds.FldDataType = FieldDataType.String
+                objConds.FldDataType = FieldDataType.FldString
                 objConds.FldValue = KEYDATA_ID
-                objConds.CompareOp = CompareOp.Like_
-                objConds.LogicOp = LogicOp.AND_
+                objConds.CompareOp = CompareOp.Like
+                objConds.LogicOp = LogicOp.And
                 Conds.Add(objConds)
             End If
             Conds2 = Search(sysParams, Conds)

@@ -20,10 +20,10 @@ Public Class MailReceiveLsit
                 Dim item As New DBCommon.ConditionItem
                 With item
                     .FldName = "MAIL_RL_STATUS"
-                    .FldDataType = DBCommon.FieldDataType.String
+                    .FldDataType = DBCommon.FieldDataType.FldString
                     .FldValue = MAIL_RL_STATUS
                     .CompareOp = DBCommon.CompareOp.Equal
-                    .LogicOp = DBCommon.LogicOp.And_
+                    .LogicOp = DBCommon.LogicOp.And
                 End With
                 acs.Add(item)
 
@@ -33,10 +33,10 @@ Public Class MailReceiveLsit
                 Dim item As New DBCommon.ConditionItem
                 With item
                     .FldName = "MAIL_RL_ID"
-                    .FldDataType = DBCommon.FieldDataType.String
+                    .FldDataType = DBCommon.FieldDataType.FldString
                     .FldValue = MAIL_RL_ID
                     .CompareOp = DBCommon.CompareOp.Equal
-                    .LogicOp = DBCommon.LogicOp.And_
+                    .LogicOp = DBCommon.LogicOp.And
                 End With
                 acs.Add(item)
 
@@ -45,10 +45,10 @@ Public Class MailReceiveLsit
             Dim item1 As New DBCommon.ConditionItem
             With item1
                 .FldName = "MAIL_RL_FLAG"
-                .FldDataType = DBCommon.FieldDataType.String
+                .FldDataType = DBCommon.FieldDataType.FldString
                 .FldValue = "0"
                 .CompareOp = DBCommon.CompareOp.Equal
-                .LogicOp = DBCommon.LogicOp.And_
+                .LogicOp = DBCommon.LogicOp.And
             End With
             acs.Add(item1)
 

@@ -20,10 +20,10 @@ Public Class Mail_Sendlist
                 Dim item As New DBCommon.ConditionItem
                 With item
                     .FldName = "MAIL_SL_STATUS"
-                    .FldDataType = DBCommon.FieldDataType.String
+                    .FldDataType = DBCommon.FieldDataType.FldString
                     .FldValue = MAIL_SL_STATUS
                     .CompareOp = DBCommon.CompareOp.Equal
-                    .LogicOp = DBCommon.LogicOp.And_
+                    .LogicOp = DBCommon.LogicOp.And
                 End With
                 acs.Add(item)
 
@@ -33,10 +33,10 @@ Public Class Mail_Sendlist
                 Dim item As New DBCommon.ConditionItem
                 With item
                     .FldName = "MAIL_SL_ID"
-                    .FldDataType = DBCommon.FieldDataType.String
+                    .FldDataType = DBCommon.FieldDataType.FldString
                     .FldValue = MAIL_SL_ID
                     .CompareOp = DBCommon.CompareOp.Equal
-                    .LogicOp = DBCommon.LogicOp.And_
+                    .LogicOp = DBCommon.LogicOp.And
                 End With
                 acs.Add(item)
 
@@ -44,10 +44,10 @@ Public Class Mail_Sendlist
             Dim item1 As New DBCommon.ConditionItem
             With item1
                 .FldName = "MAIL_SL_FLAG"
-                .FldDataType = DBCommon.FieldDataType.String
+                .FldDataType = DBCommon.FieldDataType.FldString
                 .FldValue = "0"
                 .CompareOp = DBCommon.CompareOp.Equal
-                .LogicOp = DBCommon.LogicOp.And_
+                .LogicOp = DBCommon.LogicOp.And
             End With
             acs.Add(item1)
 
@@ -74,33 +74,33 @@ Public Class Mail_Sendlist
             Dim item As New DBCommon.ConditionItem
             With item
                 .FldName = "MAIL_SL_STATUS"
-                .FldDataType = DBCommon.FieldDataType.String
+                .FldDataType = DBCommon.FieldDataType.FldString
                 ' With the In operator the value is the list text itself, parentheses and quotes
                 ' included.
                 .FldValue = "('N','F')"
                 .CompareOp = DBCommon.CompareOp.In
-                .LogicOp = DBCommon.LogicOp.And_
+                .LogicOp = DBCommon.LogicOp.And
             End With
             acs.Add(item)
 
             Dim iteml As New DBCommon.ConditionItem
             With iteml
                 .FldName = "MAIL_SL_SEND_COUNT"
-                .FldDataType = DBCommon.FieldDataType.Number
+                .FldDataType = DBCommon.FieldDataType.FldNumber
                 ' Less than 3 means send counts 0, 1 and 2 qualify.
                 .FldValue = "3"
-                .CompareOp = DBCommon.CompareOp.Less
-                .LogicOp = DBCommon.LogicOp.And_
+                .CompareOp = DBCommon.CompareOp.LessThan
+                .LogicOp = DBCommon.LogicOp.And
             End With
             acs.Add(iteml)
 
             Dim item1 As New DBCommon.ConditionItem
             With item1
                 .FldName = "MAIL_SL_FLAG"
-                .FldDataType = DBCommon.FieldDataType.String
+                .FldDataType = DBCommon.FieldDataType.FldString
                 .FldValue = "0"
                 .CompareOp = DBCommon.CompareOp.Equal
-                .LogicOp = DBCommon.LogicOp.And_
+                .LogicOp = DBCommon.LogicOp.And
             End With
             acs.Add(item1)
 
@@ -159,7 +159,7 @@ Public Class Mail_Sendlist
             Dim f As New DBCommon.Field
 
             f.FldName = "MAIL_SL_ID"
-            f.FldDataType = DBCommon.FieldDataType.String
+            f.FldDataType = DBCommon.FieldDataType.FldString
             f.FldValue = MAIL_SL_ID
             fc.Add(f)
 

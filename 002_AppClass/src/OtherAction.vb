@@ -24,10 +24,10 @@ Public Class OtherAction
             Dim conCollection As New ConditionCollection
             Dim conItem As New ConditionItem
             conItem.FldName = "TASK_ID"
-            conItem.FldDataType = FieldDataType.FdString
+            conItem.FldDataType = FieldDataType.FldString
             conItem.FldValue = TASK_ID
             conItem.CompareOp = CompareOp.Equal
-            conItem.LogicOp = LogicOp.LogicAnd
+            conItem.LogicOp = LogicOp.And
             conCollection.Add(conItem)
 
             Dim d As DataSet = Search(sysParams, conCollection)
@@ -71,19 +71,19 @@ Public Class OtherAction
             If TASK_ID <> "" Then
                 conItem = New ConditionItem
                 conItem.FldName = "TASK_ID"
-                conItem.FldDataType = FieldDataType.FdDate
+                conItem.FldDataType = FieldDataType.FldDateTime
                 conItem.FldValue = TASK_ID
                 conItem.CompareOp = CompareOp.Equal
-                conItem.LogicOp = LogicOp.LogicAnd
+                conItem.LogicOp = LogicOp.And
                 conCollection.Add(conItem)
             End If
             If TASK_STATUS <> "" Then
                 conItem = New ConditionItem
                 conItem.FldName = "TASK_STATUS"
-                conItem.FldDataType = FieldDataType.FdString
+                conItem.FldDataType = FieldDataType.FldString
                 conItem.FldValue = TASK_STATUS
                 conItem.CompareOp = CompareOp.Like
-                conItem.LogicOp = LogicOp.LogicAnd
+                conItem.LogicOp = LogicOp.And
                 conCollection.Add(conItem)
             End If
             

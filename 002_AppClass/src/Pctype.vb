@@ -21,10 +21,10 @@ Public Class Pctype
             Dim objConds As New ConditionItem
 
             objConds.FldName = "PCTYPE_FLAG"
-            objConds.FldDataType = FieldDataType.Int
+            objConds.FldDataType = FieldDataType.FldNumber
             objConds.FldValue = "0"
             objConds.CompareOp = CompareOp.Equal
-            objConds.LogicOp = LogicOp.AND_
+            objConds.LogicOp = LogicOp.And
             Conds.Add(objConds)
 
             Return Search(sysParams, Conds)

@@ -86,19 +86,19 @@ Public Class Privilege
         Dim fld As Field
         fld = New Field
         fld.FldName = "UI_MID"
-        fld.FldDataType = FieldDataType.FldTypeString
+        fld.FldDataType = FieldDataType.FldString
         fld.FldValue = moduleID
         ff.Add(fld)
 
         fld = New Field
         fld.FldName = "UI_SID"
-        fld.FldDataType = FieldDataType.FldTypeString
+        fld.FldDataType = FieldDataType.FldString
         fld.FldValue = subModuleID
         ff.Add(fld)
 
         fld = New Field
         fld.FldName = "UI_SITE"
-        fld.FldDataType = FieldDataType.FldTypeString
+        fld.FldDataType = FieldDataType.FldString
         ' sysParams(0) limits the key lookup to the current UI_SITE.
         fld.FldValue = sysParams(0)
         ff.Add(fld)
@@ -127,27 +127,27 @@ Public Class Privilege
         Dim i As Integer
         condItem = New ConditionItem
         condItem.FldName = "UI_MID"
-        condItem.FldDataType = FieldDataType.FldTypeString
+        condItem.FldDataType = FieldDataType.FldString
         condItem.FldValue = pageID
-        condItem.CompareOp = CompareOp.Eql
-        condItem.LogicOp = LogicOp.logicAND
+        condItem.CompareOp = CompareOp.Equal
+        condItem.LogicOp = LogicOp.And
         cond.Add(condItem)
 
         condItem = New ConditionItem
         condItem.FldName = "UI_SITE"
-        condItem.FldDataType = FieldDataType.FldTypeString
+        condItem.FldDataType = FieldDataType.FldString
         condItem.FldValue = sysParams(0)
-        condItem.CompareOp = CompareOp.Eql
-        condItem.LogicOp = LogicOp.logicAND
+        condItem.CompareOp = CompareOp.Equal
+        condItem.LogicOp = LogicOp.And
         cond.Add(condItem)
 
         condItem = New ConditionItem
         condItem.FldName = "UI_TYPE"
-        condItem.FldDataType = FieldDataType.FldTypeString
-        ' With the Ins operator the value is an IN list, selecting child rows of type F or L.
+        condItem.FldDataType = FieldDataType.FldString
+        ' With the In operator the value is an IN list, selecting child rows of type F or L.
         condItem.FldValue = "('F','L')"
-        condItem.CompareOp = CompareOp.Ins
-        condItem.LogicOp = LogicOp.logicAND
+        condItem.CompareOp = CompareOp.In
+        condItem.LogicOp = LogicOp.And
         cond.Add(condItem)
 
         ds = Search(sysParams, cond)

@@ -25,10 +25,10 @@ Public Class Process : Inherits DBase
             Dim conItm As ConditionItem
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_FLAG"
-            conItm.FldDataType = FieldDataType.String
+            conItm.FldDataType = FieldDataType.FldString
             conItm.FldValue = "0"
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
 
             ' VB compares Nothing as equal to "", so a Nothing or empty PROCESS_ID lists every
@@ -36,10 +36,10 @@ Public Class Process : Inherits DBase
             If PROCESS_ID <> "" Then
                 conItm = New ConditionItem
                 conItm.FldName = "PROCESS_ID"
-                conItm.FldDataType = FieldDataType.Numeric
+                conItm.FldDataType = FieldDataType.FldNumber
                 conItm.FldValue = PROCESS_ID
                 conItm.CompareOp = CompareOp.NotEqual
-                conItm.LogicOp = LogicOp.and_op
+                conItm.LogicOp = LogicOp.And
                 colCon.Add(conItm)
             End If
 
@@ -64,51 +64,51 @@ Public Class Process : Inherits DBase
             Dim conItm As ConditionItem
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_FLAG"
-            conItm.FldDataType = FieldDataType.String
+            conItm.FldDataType = FieldDataType.FldString
             conItm.FldValue = "0"
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
 
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_SITE_ID"
-            conItm.FldDataType = FieldDataType.Numeric
+            conItm.FldDataType = FieldDataType.FldNumber
             ' sysParams(0) holds the site and sysParams(5) the system. sysParams must therefore
             ' have at least six elements; otherwise this throws before any query runs.
             conItm.FldValue = sysParams(0)
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
 
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_HSSYSTEM_ID" '系统公共属性
-            conItm.FldDataType = FieldDataType.Numeric
+            conItm.FldDataType = FieldDataType.FldNumber
             conItm.FldValue = sysParams(5)
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
 
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_FORM_ID"
-            conItm.FldDataType = FieldDataType.String
+            conItm.FldDataType = FieldDataType.FldString
             ' An empty strQuery gives "%%" on both text conditions, so they do not narrow the
             ' result.
             conItm.FldValue = "%" + strQuery + "%"
-            conItm.CompareOp = CompareOp.Contains
-            conItm.LogicOp = LogicOp.and_op
+            conItm.CompareOp = CompareOp.Like
+            conItm.LogicOp = LogicOp.And
             ' The left and right brackets group the two text conditions, so the filter reads flag
             ' AND site AND system AND (form ID OR name). Without them, AND binds tighter than OR,
             ' and a name match alone would bypass the flag, site and system filters.
-            conItm.LeftBracket = LeftBracketOp.Left
+            conItm.LeftBracket = LeftBracketOp.One
             colCon.Add(conItm)
 
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_NAME"
-            conItm.FldDataType = FieldDataType.String
+            conItm.FldDataType = FieldDataType.FldString
             conItm.FldValue = "%" + strQuery + "%"
-            conItm.CompareOp = CompareOp.Contains
-            conItm.LogicOp = LogicOp.or_op
-            conItm.RightBracket = RightBracketOp.Right
+            conItm.CompareOp = CompareOp.Like
+            conItm.LogicOp = LogicOp.Or
+            conItm.RightBracket = RightBracketOp.One
             colCon.Add(conItm)
 
 
@@ -136,17 +136,17 @@ Public Class Process : Inherits DBase
             conItm = New ConditionItem
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_ID"
-            conItm.FldDataType = FieldDataType.Numeric
+            conItm.FldDataType = FieldDataType.FldNumber
             conItm.FldValue = PROCESS_ID
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_FLAG"
-            conItm.FldDataType = FieldDataType.String
+            conItm.FldDataType = FieldDataType.FldString
             conItm.FldValue = "0"
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
 
             Return Search(sysParams, colCon)
@@ -171,19 +171,19 @@ Public Class Process : Inherits DBase
             Dim conItm As ConditionItem
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_FLAG"
-            conItm.FldDataType = FieldDataType.String
+            conItm.FldDataType = FieldDataType.FldString
             conItm.FldValue = "0"
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_STATUS"
-            conItm.FldDataType = FieldDataType.String
+            conItm.FldDataType = FieldDataType.FldString
             conItm.FldValue = PROCESS_STATUS
             ' PROCESS_STATUS goes to an In comparison as one string, so it must carry the whole
             ' set of statuses to match.
             conItm.CompareOp = CompareOp.In
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             Return Search(sysParams, colCon)
         Catch ex As Exception
@@ -204,7 +204,7 @@ Public Class Process : Inherits DBase
             Dim fldCol As New FieldCollection
             fld = New Field
             fld.FldName = "PROCESS_ID"
-            fld.FldDataType = DBCommon.FieldDataType.Numeric
+            fld.FldDataType = DBCommon.FieldDataType.FldNumber
             fld.FldValue = PROCESS_ID
             fldCol.Add(fld)
 
@@ -245,17 +245,17 @@ Public Class Process : Inherits DBase
             conItm = New ConditionItem
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_NAME"
-            conItm.FldDataType = FieldDataType.Numeric
+            conItm.FldDataType = FieldDataType.FldNumber
             conItm.FldValue = PROCESS_NAME
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_FLAG"
-            conItm.FldDataType = FieldDataType.String
+            conItm.FldDataType = FieldDataType.FldString
             conItm.FldValue = "0"
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             Dim ds As DataSet = Search(sysParams, colCon)
             If ds.Tables(0).Rows.Count > 0 Then
@@ -291,19 +291,19 @@ Public Class Process : Inherits DBase
             conItm = New ConditionItem
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_DOWITH_RE"
-            conItm.FldDataType = FieldDataType.Numeric
+            conItm.FldDataType = FieldDataType.FldNumber
             ' This is a substring match on the accumulated handling record, so a value that is
             ' only part of a longer entry also counts as found.
             conItm.FldValue = "%" + PROCESS_DOWITH_RE + "%"
-            conItm.CompareOp = CompareOp.Contains
-            conItm.LogicOp = LogicOp.and_op
+            conItm.CompareOp = CompareOp.Like
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_ID"
-            conItm.FldDataType = FieldDataType.Numeric
+            conItm.FldDataType = FieldDataType.FldNumber
             conItm.FldValue = PROCESS_ID
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             _ds = Search(sysParams, colCon)
             If _ds.Tables(0).Rows.Count > 0 Then
@@ -374,17 +374,17 @@ Public Class Process : Inherits DBase
             conItm = New ConditionItem
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_FORM_ID"
-            conItm.FldDataType = FieldDataType.Numeric
+            conItm.FldDataType = FieldDataType.FldNumber
             conItm.FldValue = PROCESS_FORM_ID
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_FLAG"
-            conItm.FldDataType = FieldDataType.String
+            conItm.FldDataType = FieldDataType.FldString
             conItm.FldValue = "0"
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             ' Sorting by PROCESS_ID descending makes the first row the active process with the
             ' highest ID for this form.
@@ -415,17 +415,17 @@ Public Class Process : Inherits DBase
             conItm = New ConditionItem
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_FORM_ID"
-            conItm.FldDataType = FieldDataType.Numeric
+            conItm.FldDataType = FieldDataType.FldNumber
             conItm.FldValue = FIRM_ID
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_FLAG"
-            conItm.FldDataType = FieldDataType.String
+            conItm.FldDataType = FieldDataType.FldString
             conItm.FldValue = "0"
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             ' No order is given, so when a form has several active processes, which row comes
             ' first is up to the database.
@@ -454,17 +454,17 @@ Public Class Process : Inherits DBase
             Dim conItm As ConditionItem
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_FORM_ID"
-            conItm.FldDataType = FieldDataType.Numeric
+            conItm.FldDataType = FieldDataType.FldNumber
             conItm.FldValue = PROCESS_FORM_ID
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_FLAG"
-            conItm.FldDataType = FieldDataType.String
+            conItm.FldDataType = FieldDataType.FldString
             conItm.FldValue = "0"
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             ' As in Get_PROCESS_Class, with several active processes on one form, the status comes
             ' from whichever row the database returns first.
@@ -493,7 +493,7 @@ Public Class Process : Inherits DBase
             Dim fldCol As New FieldCollection
             fld = New Field
             fld.FldName = "PROCESS_ID"
-            fld.FldDataType = DBCommon.FieldDataType.Numeric
+            fld.FldDataType = DBCommon.FieldDataType.FldNumber
             fld.FldValue = PROCESS_ID
             fldCol.Add(fld)
             ds = GetItemByKey(sysParams, fldCol)
@@ -531,17 +531,17 @@ Public Class Process : Inherits DBase
             Dim conItm As ConditionItem
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_ID"
-            conItm.FldDataType = FieldDataType.Numeric
+            conItm.FldDataType = FieldDataType.FldNumber
             conItm.FldValue = PROCESS_ID
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_FLAG"
-            conItm.FldDataType = FieldDataType.String
+            conItm.FldDataType = FieldDataType.FldString
             conItm.FldValue = "0"
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             Dim ds As DataSet = Search(sysParams, colCon)
             If ds.Tables(0).Rows.Count > 0 Then
@@ -574,17 +574,17 @@ Public Class Process : Inherits DBase
 
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_ID"
-            conItm.FldDataType = FieldDataType.Numeric
+            conItm.FldDataType = FieldDataType.FldNumber
             conItm.FldValue = PROCESS_ID
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             conItm = New ConditionItem
             conItm.FldName = "PROCESS_FLAG"
-            conItm.FldDataType = FieldDataType.String
+            conItm.FldDataType = FieldDataType.FldString
             conItm.FldValue = "0"
             conItm.CompareOp = CompareOp.Equal
-            conItm.LogicOp = LogicOp.and_op
+            conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             Dim ds As DataSet = Search(sysParams, colCon)
             If ds.Tables(0).Rows.Count > 0 Then
@@ -611,7 +611,7 @@ Public Class Process : Inherits DBase
             Dim fldCol As New FieldCollection
             fld = New Field
             fld.FldName = "PROCESS_ID"
-            fld.FldDataType = DBCommon.FieldDataType.Numeric
+            fld.FldDataType = DBCommon.FieldDataType.FldNumber
             fld.FldValue = PROCESS_ID
             fldCol.Add(fld)
             ds = GetItemByKey(sysParams, fldCol)
@@ -641,12 +641,12 @@ Public Class Process : Inherits DBase
             Dim fldCol As New FieldCollection
             fld = New Field
             fld.FldName = "PROCESS_ID"
-            fld.FldDataType = DBCommon.FieldDataType.Numeric
+            fld.FldDataType = DBCommon.FieldDataType.FldNumber
             fld.FldValue = PROCESS_ID
             fldCol.Add(fld)
             fld = New Field
             fld.FldName = "PROCESS_FORM_ID"
-            fld.FldDataType = DBCommon.FieldDataType.Numeric
+            fld.FldDataType = DBCommon.FieldDataType.FldNumber
             fld.FldValue = PROCESS_FORM_ID
             fldCol.Add(fld)
             ds = GetItemByKey(sysParams, fldCol)

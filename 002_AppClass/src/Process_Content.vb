@@ -23,7 +23,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "PRECESS_C_PRECESS_ID"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             aCondition.FldValue = strProcessID
             aCondition.CompareOp = CompareOp.Equal
             aCondition.LogicOp = LogicOp.And
@@ -31,7 +31,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "PROCESS_C_FLAG"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             ' Only rows with flag "0" are treated as active steps. Other flag values are excluded
             ' from every listing that uses this condition.
             aCondition.FldValue = "0"
@@ -62,7 +62,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "PRECESS_C_PRECESS_ID"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             aCondition.FldValue = strProcessID
             aCondition.CompareOp = CompareOp.Equal
             aCondition.LogicOp = LogicOp.And
@@ -70,7 +70,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "PROCESS_C_KIND"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             aCondition.FldValue = strCType
             aCondition.CompareOp = CompareOp.Equal
             aCondition.LogicOp = LogicOp.And
@@ -78,7 +78,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "PROCESS_C_FLAG"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             aCondition.FldValue = "0"
             aCondition.CompareOp = CompareOp.Equal
             aCondition.LogicOp = LogicOp.And
@@ -105,7 +105,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "KEYDATA_ID"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             aCondition.FldValue = strID
             aCondition.CompareOp = CompareOp.Equal
             aCondition.LogicOp = LogicOp.And
@@ -169,7 +169,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "PRECESS_C_PRECESS_ID"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             aCondition.FldValue = PRECESS_C_PRECESS_ID
             aCondition.CompareOp = CompareOp.Equal
             aCondition.LogicOp = LogicOp.And
@@ -204,7 +204,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "PRECESS_C_ID"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             aCondition.FldValue = PRECESS_C_ID
             aCondition.CompareOp = CompareOp.Equal
             aCondition.LogicOp = LogicOp.And
@@ -235,7 +235,7 @@ Public Class Process_Content
             Dim aKeys As New DBCommon.FieldCollection
             aFieldKey = New Field
             aFieldKey.FldName = "PRECESS_C_ID"
-            aFieldKey.FldDataType = FieldDataType.Character
+            aFieldKey.FldDataType = FieldDataType.FldString
             aFieldKey.FldValue = PRECESS_C_ID
             aKeys.Add(aFieldKey)
 
@@ -269,7 +269,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "PRECESS_C_PRECESS_ID"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             aCondition.FldValue = PRECESS_C_PRECESS_ID
             aCondition.CompareOp = CompareOp.Equal
             aCondition.LogicOp = LogicOp.And
@@ -277,7 +277,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "PROCESS_C_FLAG"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             aCondition.FldValue = "0"
             aCondition.CompareOp = CompareOp.Equal
             aCondition.LogicOp = LogicOp.And
@@ -325,7 +325,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "PRECESS_C_PRECESS_ID"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             aCondition.FldValue = PRECESS_C_PRECESS_ID
             aCondition.CompareOp = CompareOp.Equal
             aCondition.LogicOp = LogicOp.And
@@ -333,7 +333,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "PROCESS_C_NAME"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             aCondition.FldValue = PROCESS_C_NAME
             aCondition.CompareOp = CompareOp.Equal
             aCondition.LogicOp = LogicOp.And
@@ -341,7 +341,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "PROCESS_C_FLAG"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             aCondition.FldValue = "0"
             aCondition.CompareOp = CompareOp.Equal
             aCondition.LogicOp = LogicOp.And
@@ -372,7 +372,7 @@ Public Class Process_Content
             Dim aKeys As New DBCommon.FieldCollection
             aFieldKey = New Field
             aFieldKey.FldName = "PRECESS_C_ID"
-            aFieldKey.FldDataType = FieldDataType.Character
+            aFieldKey.FldDataType = FieldDataType.FldString
             aFieldKey.FldValue = PRECESS_C_ID
             aKeys.Add(aFieldKey)
 
@@ -403,7 +403,7 @@ Public Class Process_Content
             Dim aKeys As New DBCommon.FieldCollection
             aFieldKey = New Field
             aFieldKey.FldName = "PRECESS_C_ID"
-            aFieldKey.FldDataType = FieldDataType.Character
+            aFieldKey.FldDataType = FieldDataType.FldString
             aFieldKey.FldValue = PRECESS_C_ID
             aKeys.Add(aFieldKey)
 
@@ -434,7 +434,7 @@ Public Class Process_Content
             Dim aKeys As New DBCommon.FieldCollection
             aFieldKey = New Field
             aFieldKey.FldName = "PRECESS_C_ID"
-            aFieldKey.FldDataType = FieldDataType.Character
+            aFieldKey.FldDataType = FieldDataType.FldString
             aFieldKey.FldValue = PRECESS_C_ID
             aKeys.Add(aFieldKey)
 
@@ -466,7 +466,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "PROCESS_C_FLAG"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             aCondition.FldValue = "0"
             aCondition.CompareOp = CompareOp.Equal
             aCondition.LogicOp = LogicOp.And
@@ -474,7 +474,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "PRECESS_C_ID"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             aCondition.FldValue = PRECESS_C_ID
             aCondition.CompareOp = CompareOp.Equal
             aCondition.LogicOp = LogicOp.And
@@ -501,7 +501,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "PRECESS_C_ID"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             aCondition.FldValue = PRECESS_C_ID
             aCondition.CompareOp = CompareOp.Equal
             aCondition.LogicOp = LogicOp.And
@@ -535,7 +535,7 @@ Public Class Process_Content
 
             aCondition = New DBCommon.ConditionItem
             aCondition.FldName = "PROCESS_C_E_UP"
-            aCondition.FldDataType = FieldDataType.Character
+            aCondition.FldDataType = FieldDataType.FldString
             ' The step's own code is looked up first, then steps whose PROCESS_C_E_UP equals that
             ' code are searched. If the step is missing, Get_PC_Code returns "" and that becomes
             ' the search value.

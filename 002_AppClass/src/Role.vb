@@ -20,10 +20,10 @@ Public Class Role
             ' The search is always limited to ROLE_ACTIVE = "Y". No argument lets inactive roles
             ' through.
             Con.FldName = "ROLE_ACTIVE"
-            Con.FldDataType = DBCommon.FieldDataType.DatString
+            Con.FldDataType = DBCommon.FieldDataType.FldString
             Con.FldValue = "Y"
             Con.CompareOp = DBCommon.CompareOp.Equal
-            Con.LogicOp = DBCommon.LogicOp.LogicAnd
+            Con.LogicOp = DBCommon.LogicOp.And
             Cons.Add(Con)
             Return Me.Search(sysParams, Cons)
 

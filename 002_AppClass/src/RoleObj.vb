@@ -23,10 +23,10 @@ Public Class RoleOBJ
             ' The search filters by role only, not by ROLEO_SITE, so rows for every site come
             ' back.
             Con.FldName = "ROLEO_ROLE"
-            Con.FldDataType = DBCommon.FieldDataType.DatString
+            Con.FldDataType = DBCommon.FieldDataType.FldString
             Con.FldValue = ROLEO_ROLE
             Con.CompareOp = DBCommon.CompareOp.Equal
-            Con.LogicOp = DBCommon.LogicOp.LogicAnd
+            Con.LogicOp = DBCommon.LogicOp.And
             Cons.Add(Con)
             Return Me.Search(sysParams, Cons)
 

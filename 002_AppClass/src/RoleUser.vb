@@ -22,10 +22,10 @@ Public Class RoleUser
 
             ' The userID condition is added even when userID is empty.
             Con.FldName = "ROLEU_USER"
-            Con.FldDataType = DBCommon.FieldDataType.DatString
+            Con.FldDataType = DBCommon.FieldDataType.FldString
             Con.FldValue = userID
             Con.CompareOp = DBCommon.CompareOp.Equal
-            Con.LogicOp = DBCommon.LogicOp.LogicAnd
+            Con.LogicOp = DBCommon.LogicOp.And
             Cons.Add(Con)
 
             Con = New DBCommon.ConditionItem
@@ -33,10 +33,10 @@ Public Class RoleUser
             ' The site comes from sysParams(0), so callers must put the site id first. An empty
             ' sysParams array fails here.
             Con.FldName = "ROLEU_SITE"
-            Con.FldDataType = DBCommon.FieldDataType.DatString
+            Con.FldDataType = DBCommon.FieldDataType.FldString
             Con.FldValue = sysParams(0)
             Con.CompareOp = DBCommon.CompareOp.Equal
-            Con.LogicOp = DBCommon.LogicOp.LogicAnd
+            Con.LogicOp = DBCommon.LogicOp.And
             Cons.Add(Con)
             Return Me.Search(sysParams, Cons)
 
@@ -61,19 +61,19 @@ Public Class RoleUser
             ' Only members of the role at the caller's site, sysParams(0), are matched. Users
             ' holding the same role at other sites are left out.
             Con.FldName = "ROLEU_ROLE"
-            Con.FldDataType = DBCommon.FieldDataType.DatString
+            Con.FldDataType = DBCommon.FieldDataType.FldString
             Con.FldValue = roleID
             Con.CompareOp = DBCommon.CompareOp.Equal
-            Con.LogicOp = DBCommon.LogicOp.LogicAnd
+            Con.LogicOp = DBCommon.LogicOp.And
             Cons.Add(Con)
 
             Con = New DBCommon.ConditionItem
 
             Con.FldName = "ROLEU_SITE"
-            Con.FldDataType = DBCommon.FieldDataType.DatString
+            Con.FldDataType = DBCommon.FieldDataType.FldString
             Con.FldValue = sysParams(0)
             Con.CompareOp = DBCommon.CompareOp.Equal
-            Con.LogicOp = DBCommon.LogicOp.LogicAnd
+            Con.LogicOp = DBCommon.LogicOp.And
             Cons.Add(Con)
 
             Return Me.Search(sysParams, Cons)

@@ -20,10 +20,10 @@ Public Class TAUDIT_TYPE
             Dim item1 As New DBCommon.ConditionItem
             With item1
                 .FldName = "AUDIT_TYPE_ACTIVE"
-                .FldDataType = DBCommon.FieldDataType.String
+                .FldDataType = DBCommon.FieldDataType.FldString
                 .FldValue = "Y"
                 .CompareOp = DBCommon.CompareOp.Equal
-                .LogicOp = DBCommon.LogicOp.And_
+                .LogicOp = DBCommon.LogicOp.And
             End With
             acs.Add(item1)
 

@@ -21,10 +21,10 @@ Public Class TBILL
             If BILL_ID <> "" Then
                 Con = New DBCommon.ConditionItem
                 Con.FldName = "BILL_ID"
-                Con.FldDataType = DBCommon.FieldDataType.DatString
+                Con.FldDataType = DBCommon.FieldDataType.FldString
                 Con.FldValue = BILL_ID
                 Con.CompareOp = DBCommon.CompareOp.Equal
-                Con.LogicOp = DBCommon.LogicOp.LogicAnd
+                Con.LogicOp = DBCommon.LogicOp.And
                 Cons.Add(Con)
             End If
             Return Me.Search(sysParams, Cons)
@@ -48,10 +48,10 @@ Public Class TBILL
             Dim Cons As New DBCommon.ConditionCollection
             Dim Con As New DBCommon.ConditionItem
             Con.FldName = "BILL_ID"
-            Con.FldDataType = DBCommon.FieldDataType.DatString
+            Con.FldDataType = DBCommon.FieldDataType.FldString
             Con.FldValue = BILL_ID
             Con.CompareOp = DBCommon.CompareOp.Equal
-            Con.LogicOp = DBCommon.LogicOp.LogicAnd
+            Con.LogicOp = DBCommon.LogicOp.And
             Cons.Add(Con)
 
             Dim ds As DataSet = Me.Search(sysParams, Cons)
@@ -83,7 +83,7 @@ Public Class TBILL
             Dim FieldCol As New DBCommon.FieldCollection
             Field = New DBCommon.Field
             Field.FldName = "BILL_ID"
-            Field.FldDataType = DBCommon.FieldDataType.DatString
+            Field.FldDataType = DBCommon.FieldDataType.FldString
             Field.FldValue = BILL_ID
             FieldCol.Add(Field)
             Dim ds As DataSet = Me.GetItemByKey(sysParams, FieldCol)
@@ -129,7 +129,7 @@ Public Class TBILL
             Dim FieldCol As New DBCommon.FieldCollection
             Field = New DBCommon.Field
             Field.FldName = "BILL_ID"
-            Field.FldDataType = DBCommon.FieldDataType.DatString
+            Field.FldDataType = DBCommon.FieldDataType.FldString
             Field.FldValue = BILL_ID
             FieldCol.Add(Field)
             Dim ds As DataSet = Me.GetItemByKey(sysParams, FieldCol)

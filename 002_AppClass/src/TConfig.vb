@@ -37,9 +37,9 @@ Public Class TConfig
             If TWFE_CONFIG_ID <> "" Then
                 CI = New ConditionItem
                 CI.FldName = "TWFE_CONFIG_ID"
-                CI.FldDataType = DBCommon.FieldDataType.StringType
+                CI.FldDataType = DBCommon.FieldDataType.FldString
                 CI.FldValue = TWFE_CONFIG_ID
-                CI.CompareOp = DBCommon.CompareOp.Eq
+                CI.CompareOp = DBCommon.CompareOp.Equal
                 CI.LogicOp = DBCommon.LogicOp.And
                 CD.Add(CI)
             End If
@@ -65,7 +65,7 @@ Public Class TConfig
             FldItem = New Field
             '#Primary Key field adding here
             FldItem.FldName = "TWFE_CONFIG_ID"
-            FldItem.FldDataType = FieldDataType.StringType
+            FldItem.FldDataType = FieldDataType.FldString
             FldItem.FldValue = TWFE_CONFIG_ID
             fldcol.Add(FldItem)
             DS = MyBase.GetItemByKey(sysParams, fldcol)

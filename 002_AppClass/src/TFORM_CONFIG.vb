@@ -25,18 +25,18 @@ Public Class TFORM_CONFIG
             If Not (FC_CODE = "") Then
                 CondItem = New ConditionItem
                 CondItem.FldName = "FC_CODE"
-                CondItem.FldDataType = DBCommon.FieldDataType.StringType
+                CondItem.FldDataType = DBCommon.FieldDataType.FldString
                 CondItem.FldValue = FC_CODE
-                CondItem.CompareOp = DBCommon.CompareOp.Eq
+                CondItem.CompareOp = DBCommon.CompareOp.Equal
                 CondItem.LogicOp = DBCommon.LogicOp.And
                 conds.Add(CondItem)
             End If
             If Not (FC_TYPE = "") Then
                 CondItem = New ConditionItem
                 CondItem.FldName = "FC_TYPE"
-                CondItem.FldDataType = DBCommon.FieldDataType.StringType
+                CondItem.FldDataType = DBCommon.FieldDataType.FldString
                 CondItem.FldValue = FC_TYPE
-                CondItem.CompareOp = DBCommon.CompareOp.Eq
+                CondItem.CompareOp = DBCommon.CompareOp.Equal
                 CondItem.LogicOp = DBCommon.LogicOp.And
                 conds.Add(CondItem)
             End If
@@ -107,7 +107,7 @@ Public Class TFORM_CONFIG
             Dim FldItem As Field
             FldItem = New Field
             FldItem.FldName = "FC_ID"
-            FldItem.FldDataType = FieldDataType.StringType
+            FldItem.FldDataType = FieldDataType.FldString
             FldItem.FldValue = FC_ID
             fldcol.Add(FldItem)
             Retval = MyBase.Delete(sysParams, fldcol)

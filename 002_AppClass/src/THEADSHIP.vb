@@ -19,20 +19,20 @@ Public Class THEADSHIP
             ' All three methods here always require HEADSHIP_ACTIVE = "Y", so an inactive position
             ' is never found.
             Con.FldName = "HEADSHIP_ACTIVE"
-            Con.FldDataType = DBCommon.FieldDataType.DatString
+            Con.FldDataType = DBCommon.FieldDataType.FldString
             Con.FldValue = "Y"
             Con.CompareOp = DBCommon.CompareOp.Equal
-            Con.LogicOp = DBCommon.LogicOp.LogicAnd
+            Con.LogicOp = DBCommon.LogicOp.And
             Cons.Add(Con)
             ' An empty parent id adds no parent condition. The search then covers all active
             ' positions rather than the children of one parent.
             If HEADSHIP_PARENT_HEADSHIP <> "" Then
                 Con = New DBCommon.ConditionItem
                 Con.FldName = "HEADSHIP_PARENT_HEADSHIP"
-                Con.FldDataType = DBCommon.FieldDataType.DatString
+                Con.FldDataType = DBCommon.FieldDataType.FldString
                 Con.FldValue = HEADSHIP_PARENT_HEADSHIP
                 Con.CompareOp = DBCommon.CompareOp.Equal
-                Con.LogicOp = DBCommon.LogicOp.LogicAnd
+                Con.LogicOp = DBCommon.LogicOp.And
                 Cons.Add(Con)
             End If
             Return Me.Search(sysParams, Cons)
@@ -52,18 +52,18 @@ Public Class THEADSHIP
             Dim Cons As New DBCommon.ConditionCollection
             Dim Con As New DBCommon.ConditionItem
             Con.FldName = "HEADSHIP_ACTIVE"
-            Con.FldDataType = DBCommon.FieldDataType.DatString
+            Con.FldDataType = DBCommon.FieldDataType.FldString
             Con.FldValue = "Y"
             Con.CompareOp = DBCommon.CompareOp.Equal
-            Con.LogicOp = DBCommon.LogicOp.LogicAnd
+            Con.LogicOp = DBCommon.LogicOp.And
             Cons.Add(Con)
             If HEADSHIP_ID <> "" Then
                 Con = New DBCommon.ConditionItem
                 Con.FldName = "HEADSHIP_ID"
-                Con.FldDataType = DBCommon.FieldDataType.DatString
+                Con.FldDataType = DBCommon.FieldDataType.FldString
                 Con.FldValue = HEADSHIP_ID
                 Con.CompareOp = DBCommon.CompareOp.Equal
-                Con.LogicOp = DBCommon.LogicOp.LogicAnd
+                Con.LogicOp = DBCommon.LogicOp.And
                 Cons.Add(Con)
             End If
             Return Me.Search(sysParams, Cons)
@@ -84,18 +84,18 @@ Public Class THEADSHIP
             Dim Cons As New DBCommon.ConditionCollection
             Dim Con As New DBCommon.ConditionItem
             Con.FldName = "HEADSHIP_ACTIVE"
-            Con.FldDataType = DBCommon.FieldDataType.DatString
+            Con.FldDataType = DBCommon.FieldDataType.FldString
             Con.FldValue = "Y"
             Con.CompareOp = DBCommon.CompareOp.Equal
-            Con.LogicOp = DBCommon.LogicOp.LogicAnd
+            Con.LogicOp = DBCommon.LogicOp.And
             Cons.Add(Con)
             If HEADSHIP_ID <> "" Then
                 Con = New DBCommon.ConditionItem
                 Con.FldName = "HEADSHIP_ID"
-                Con.FldDataType = DBCommon.FieldDataType.DatString
+                Con.FldDataType = DBCommon.FieldDataType.FldString
                 Con.FldValue = HEADSHIP_ID
                 Con.CompareOp = DBCommon.CompareOp.Equal
-                Con.LogicOp = DBCommon.LogicOp.LogicAnd
+                Con.LogicOp = DBCommon.LogicOp.And
                 Cons.Add(Con)
             End If
             Dim ds As DataSet = Me.Search(sysParams, Cons)

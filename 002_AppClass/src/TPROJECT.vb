@@ -19,10 +19,10 @@ Public Class TPROJECT
 
             ' The search is always limited to PROJECT_ACTIVE = "Y". No argument can widen it.
             Con.FldName = "PROJECT_ACTIVE"
-            Con.FldDataType = DBCommon.FieldDataType.DatString
+            Con.FldDataType = DBCommon.FieldDataType.FldString
             Con.FldValue = "Y"
             Con.CompareOp = DBCommon.CompareOp.Equal
-            Con.LogicOp = DBCommon.LogicOp.LogicAnd
+            Con.LogicOp = DBCommon.LogicOp.And
             Cons.Add(Con)
             Return Me.Search(sysParams, Cons)
         Catch ex As Exception

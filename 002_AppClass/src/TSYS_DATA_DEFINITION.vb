@@ -22,9 +22,9 @@ Public Class TSYS_DATA_DEFINITION
             If SDD_COL <> "" Then
                 CondItem = New ConditionItem
                 CondItem.FldName = "SDD_COL"
-                CondItem.FldDataType = DBCommon.FieldDataType.StringType
+                CondItem.FldDataType = DBCommon.FieldDataType.FldString
                 CondItem.FldValue = SDD_COL
-                CondItem.CompareOp = DBCommon.CompareOp.Eq
+                CondItem.CompareOp = DBCommon.CompareOp.Equal
                 CondItem.LogicOp = DBCommon.LogicOp.And
                 conds.Add(CondItem)
             End If

@@ -21,10 +21,10 @@ Public Class TUSER_HEADSHIP
             If USERH_HEADSHIP <> "" Then
                 Con = New DBCommon.ConditionItem
                 Con.FldName = "USERH_HEADSHIP"
-                Con.FldDataType = DBCommon.FieldDataType.DatString
+                Con.FldDataType = DBCommon.FieldDataType.FldString
                 Con.FldValue = USERH_HEADSHIP
                 Con.CompareOp = DBCommon.CompareOp.Equal
-                Con.LogicOp = DBCommon.LogicOp.LogicAnd
+                Con.LogicOp = DBCommon.LogicOp.And
                 Cons.Add(Con)
             End If
             Dim ds As DataSet = Me.Search(sysParams, Cons)

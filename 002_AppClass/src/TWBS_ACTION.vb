@@ -20,9 +20,9 @@ Public Class TWBS_ACTION
             Dim CondItem As New ConditionItem()
             '关卡
             CondItem.FldName = "BACTION_CODE"
-            CondItem.FldDataType = DBCommon.FieldDataType.StringType
+            CondItem.FldDataType = DBCommon.FieldDataType.FldString
             CondItem.FldValue = BACTION_CODE
-            CondItem.CompareOp = DBCommon.CompareOp.Eq
+            CondItem.CompareOp = DBCommon.CompareOp.Equal
             CondItem.LogicOp = DBCommon.LogicOp.And
             conds.Add(CondItem)
             Retval = MyBase.Search(sysParams, conds)
@@ -47,9 +47,9 @@ Public Class TWBS_ACTION
             Dim CondItem As New ConditionItem()
             '关卡
             CondItem.FldName = "BACTION_PC_ID"
-            CondItem.FldDataType = DBCommon.FieldDataType.StringType
+            CondItem.FldDataType = DBCommon.FieldDataType.FldString
             CondItem.FldValue = BACTION_PC_ID
-            CondItem.CompareOp = DBCommon.CompareOp.Eq
+            CondItem.CompareOp = DBCommon.CompareOp.Equal
             CondItem.LogicOp = DBCommon.LogicOp.And
             conds.Add(CondItem)
             Retval = MyBase.Search(sysParams, conds)

@@ -45,25 +45,25 @@ Public Class TWBS_PUNION : Inherits DBase
 			Dim CondiItem As New ConditionItem '查询条件
 			CondiItem = New ConditionItem
 			CondiItem.FldName = "PUNION_SITE_ID" '字段名   
-			CondiItem.FldDataType = FieldDataType.String '字段类型   
+			CondiItem.FldDataType = FieldDataType.FldString '字段类型   
 			CondiItem.FldValue = sysParams(0) '用户名  
-			CondiItem.CompareOp = CompareOp.Eq '比较关系   
+			CondiItem.CompareOp = CompareOp.Equal '比较关系   
 			CondiItem.LogicOp = LogicOp.And '与前面的条件关系  
 			CondiColle.Add(CondiItem)
 			CondiItem = New ConditionItem
 			CondiItem.FldName = "PUNION_SYSTEM_ID" '字段名   
-			CondiItem.FldDataType = FieldDataType.String '字段类型   
+			CondiItem.FldDataType = FieldDataType.FldString '字段类型   
 			' sysParams(0) is matched as the site id and sysParams(5) as the system id, so
 			' sysParams must hold at least six entries.
 			CondiItem.FldValue = sysParams(5) '用户名  
-			CondiItem.CompareOp = CompareOp.Eq '比较关系   
+			CondiItem.CompareOp = CompareOp.Equal '比较关系   
 			CondiItem.LogicOp = LogicOp.And '与前面的条件关系  
 			CondiColle.Add(CondiItem)
 			CondiItem = New ConditionItem
 			CondiItem.FldName = "PUNION_TYPE" '字段名   
-			CondiItem.FldDataType = FieldDataType.String '字段类型   
+			CondiItem.FldDataType = FieldDataType.FldString '字段类型   
 			CondiItem.FldValue = PUNION_TYPE '用户名  
-			CondiItem.CompareOp = CompareOp.Eq '比较关系   
+			CondiItem.CompareOp = CompareOp.Equal '比较关系   
 			CondiItem.LogicOp = LogicOp.And '与前面的条件关系  
 			CondiColle.Add(CondiItem)
 			Dim datatb As DataSet = MyBase.Search(sysParams, CondiColle)

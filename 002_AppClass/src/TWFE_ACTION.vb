@@ -23,9 +23,9 @@ Public Class TWFE_ACTION : Inherits DBase
                Dim CondiColle As New ConditionCollection '查询条件
                Dim CondiItem As New ConditionItem '查询条件
                CondiItem.FldName = "ACTION_CODE" '字段名   
-               CondiItem.FldDataType = FieldDataType.String '字段类型   
+               CondiItem.FldDataType = FieldDataType.FldString '字段类型   
                CondiItem.FldValue = BACTION_CODE '用户名  
-               CondiItem.CompareOp = CompareOp.Eq '比较关系   
+               CondiItem.CompareOp = CompareOp.Equal '比较关系   
                CondiItem.LogicOp = LogicOp.And '与前面的条件关系  
                CondiColle.Add(CondiItem)
                Get_TWFE_ACTION = MyBase.Search(sysParams, CondiColle)
@@ -82,18 +82,18 @@ Public Class TWFE_ACTION : Inherits DBase
                Dim CondiColle As New ConditionCollection  '查询条件  
                Dim CondiItem As New ConditionItem  '查询条件   
                CondiItem.FldName = "ACTION_PC_ID"  '字段名  
-               CondiItem.FldDataType = FieldDataType.String '字段类型  
+               CondiItem.FldDataType = FieldDataType.FldString '字段类型  
                CondiItem.FldValue = ACTION_PC_ID  '例外编号   
                ' This is a partial match rather than equality, so several rows may qualify, and
                ' only the first is read.
-               CondiItem.CompareOp = CompareOp.LikeEnd  '比较关系      
+               CondiItem.CompareOp = CompareOp.Like  '比较关系      
                CondiItem.LogicOp = LogicOp.And '与前面的条件关系  
                CondiColle.Add(CondiItem)
                CondiItem = New ConditionItem
                CondiItem.FldName = "ACTION_NAME" '字段名   
-               CondiItem.FldDataType = FieldDataType.String '字段类型   
+               CondiItem.FldDataType = FieldDataType.FldString '字段类型   
                CondiItem.FldValue = booResult
-               CondiItem.CompareOp = CompareOp.Eq '比较关系   
+               CondiItem.CompareOp = CompareOp.Equal '比较关系   
                CondiItem.LogicOp = LogicOp.And '与前面的条件关系  
                CondiColle.Add(CondiItem)
                Dim dt As DataSet = MyBase.Search(sysParams, CondiColle)

@@ -15,10 +15,10 @@ Public Class TWFE_PC_HEADSHIP
             If PC_HEADSHIP_PC_ID <> "" Then
                 item = New ConditionItem
                 item.FldName = "PC_HEADSHIP_PC_ID"
-                item.FldDataType = FieldDataType.String
+                item.FldDataType = FieldDataType.FldString
                 item.FldValue = PC_HEADSHIP_PC_ID
                 item.CompareOp = CompareOp.Equal
-                item.LogicOp = LogicOp.Add
+                item.LogicOp = LogicOp.And
                 collect.Add(item)
             End If
             Return search(sysParams, collect)
@@ -37,10 +37,10 @@ Public Class TWFE_PC_HEADSHIP
             If PC_HEADSHIP_PC_ID <> "" Then
                 item = New ConditionItem
                 item.FldName = "PC_HEADSHIP_PC_ID"
-                item.FldDataType = FieldDataType.String
+                item.FldDataType = FieldDataType.FldString
                 item.FldValue = PC_HEADSHIP_PC_ID
                 item.CompareOp = CompareOp.Equal
-                item.LogicOp = LogicOp.Add
+                item.LogicOp = LogicOp.And
                 collect.Add(item)
             End If
             Dim ds As DataSet = search(sysParams, collect)
@@ -79,18 +79,18 @@ Public Class TWFE_PC_HEADSHIP
             Dim item As New ConditionItem
             item = New ConditionItem
             item.FldName = "PC_HEADSHIP_PC_ID"
-            item.FldDataType = FieldDataType.String
+            item.FldDataType = FieldDataType.FldString
             item.FldValue = PC_HEADSHIP_PC_ID
             item.CompareOp = CompareOp.Equal
-            item.LogicOp = LogicOp.Add
+            item.LogicOp = LogicOp.And
             collect.Add(item)
 
             item = New ConditionItem
             item.FldName = "PC_HEADSHIP_HS_ID"
-            item.FldDataType = FieldDataType.String
+            item.FldDataType = FieldDataType.FldString
             item.FldValue = PC_HEADSHIP_HS_ID
             item.CompareOp = CompareOp.Equal
-            item.LogicOp = LogicOp.Add
+            item.LogicOp = LogicOp.And
             collect.Add(item)
 
             Return search(sysParams, collect)
@@ -105,7 +105,7 @@ Public Class TWFE_PC_HEADSHIP
             Dim field As Field
             field = New Field
             field.FldName = "PC_HEADSHIP_ID"
-            field.FldDataType = FieldDataType.String
+            field.FldDataType = FieldDataType.FldString
             field.FldValue = PC_HEADSHIP_ID
             fieldcoll.Add(field)
             Return MyBase.Delete(sysParams, fieldcoll)
@@ -122,10 +122,10 @@ Public Class TWFE_PC_HEADSHIP
             Dim item As New ConditionItem
             item = New ConditionItem
             item.FldName = "PC_HEADSHIP_PC_ID"
-            item.FldDataType = FieldDataType.String
+            item.FldDataType = FieldDataType.FldString
             item.FldValue = PC_HEADSHIP_PC_ID
             item.CompareOp = CompareOp.Equal
-            item.LogicOp = LogicOp.Add
+            item.LogicOp = LogicOp.And
             collect.Add(item)
             Dim ds As DataSet = Search(sysParams, collect)
             If ds.Tables(0).Rows.Count > 0 Then

@@ -78,9 +78,9 @@ Public Class Task
             Dim CondItem As New ConditionItem()
             '有效	
             CondItem.FldName = "TASK_FLAG"
-            CondItem.FldDataType = DBCommon.FieldDataType.NumberType
+            CondItem.FldDataType = DBCommon.FieldDataType.FldNumber
             CondItem.FldValue = "0"
-            CondItem.CompareOp = DBCommon.CompareOp.Eq
+            CondItem.CompareOp = DBCommon.CompareOp.Equal
             CondItem.LogicOp = DBCommon.LogicOp.And
             conds.Add(CondItem)
             Retval = MyBase.Search(sysParams, conds)
@@ -104,16 +104,16 @@ Public Class Task
             Dim CondItem As New ConditionItem()
             '有效	
             CondItem.FldName = "TASK_FLAG"
-            CondItem.FldDataType = DBCommon.FieldDataType.NumberType
+            CondItem.FldDataType = DBCommon.FieldDataType.FldNumber
             CondItem.FldValue = "0"
-            CondItem.CompareOp = DBCommon.CompareOp.Eq
+            CondItem.CompareOp = DBCommon.CompareOp.Equal
             CondItem.LogicOp = DBCommon.LogicOp.And
             conds.Add(CondItem)
             CondItem = New ConditionItem
             CondItem.FldName = "TASK_FORM_ID"
-            CondItem.FldDataType = DBCommon.FieldDataType.NumberType
+            CondItem.FldDataType = DBCommon.FieldDataType.FldNumber
             CondItem.FldValue = strFormID
-            CondItem.CompareOp = DBCommon.CompareOp.Eq
+            CondItem.CompareOp = DBCommon.CompareOp.Equal
             CondItem.LogicOp = DBCommon.LogicOp.And
             conds.Add(CondItem)
             Retval = MyBase.Search(sysParams, conds)
@@ -141,14 +141,14 @@ Public Class Task
             Dim CD As ConditionItem = New ConditionItem
             Dim DS As DataSet
             CD.FldName = "TASK_CONDTION_R_ID"
-            CD.FldDataType = DBCommon.FieldDataType.StringType
+            CD.FldDataType = DBCommon.FieldDataType.FldString
             CD.FldValue = TASK_CONDTION_R_ID
-            CD.CompareOp = DBCommon.CompareOp.Eq
+            CD.CompareOp = DBCommon.CompareOp.Equal
             CD.LogicOp = DBCommon.LogicOp.And
             CDs.Add(CD)
             CD = New ConditionItem
             CD.FldName = "TASK_TYPE"
-            CD.FldDataType = DBCommon.FieldDataType.StringType
+            CD.FldDataType = DBCommon.FieldDataType.FldString
             ' For the In operator the value is a complete list, parentheses and quotes included.
             CD.FldValue = "('','S')"
             CD.CompareOp = DBCommon.CompareOp.In
@@ -197,17 +197,17 @@ Public Class Task
             Dim CD As ConditionItem = New ConditionItem
             Dim DS As DataSet
             CD.FldName = "TASK_FORM_ID"
-            CD.FldDataType = DBCommon.FieldDataType.StringType
+            CD.FldDataType = DBCommon.FieldDataType.FldString
             CD.FldValue = TASK_FORM_ID
-            CD.CompareOp = DBCommon.CompareOp.Eq
+            CD.CompareOp = DBCommon.CompareOp.Equal
             CD.LogicOp = DBCommon.LogicOp.And
             CDs.Add(CD)
 
             CD = New ConditionItem
             CD.FldName = "TASK_FLAG"
-            CD.FldDataType = DBCommon.FieldDataType.NumberType
+            CD.FldDataType = DBCommon.FieldDataType.FldNumber
             CD.FldValue = "0"
-            CD.CompareOp = DBCommon.CompareOp.Eq
+            CD.CompareOp = DBCommon.CompareOp.Equal
             CD.LogicOp = DBCommon.LogicOp.And
             CDs.Add(CD)
             DS = MyBase.Search(sysParams, CDs)
@@ -262,16 +262,16 @@ Public Class Task
             Dim CD As ConditionItem = New ConditionItem
             CD = New ConditionItem
             CD.FldName = "TASK_FORM_ID"
-            CD.FldDataType = DBCommon.FieldDataType.StringType
+            CD.FldDataType = DBCommon.FieldDataType.FldString
             CD.FldValue = TASK_FORM_ID
-            CD.CompareOp = DBCommon.CompareOp.Eq
+            CD.CompareOp = DBCommon.CompareOp.Equal
             CD.LogicOp = DBCommon.LogicOp.And
             CDs.Add(CD)
             CD = New ConditionItem
             CD.FldName = "TASK_FLAG"
-            CD.FldDataType = DBCommon.FieldDataType.NumberType
+            CD.FldDataType = DBCommon.FieldDataType.FldNumber
             CD.FldValue = "0"
-            CD.CompareOp = DBCommon.CompareOp.Eq
+            CD.CompareOp = DBCommon.CompareOp.Equal
             CD.LogicOp = DBCommon.LogicOp.And
             CDs.Add(CD)
             ' The order clause makes row 0 the earliest task. Without it, which row comes first is
@@ -303,23 +303,23 @@ Public Class Task
             Dim CD As ConditionItem = New ConditionItem
             CD = New ConditionItem
             CD.FldName = "TASK_FORM_ID"
-            CD.FldDataType = DBCommon.FieldDataType.StringType
+            CD.FldDataType = DBCommon.FieldDataType.FldString
             CD.FldValue = TASK_FORM_ID
-            CD.CompareOp = DBCommon.CompareOp.Eq
+            CD.CompareOp = DBCommon.CompareOp.Equal
             CD.LogicOp = DBCommon.LogicOp.And
             CDs.Add(CD)
             CD = New ConditionItem
             CD.FldName = "TASK_FLAG"
-            CD.FldDataType = DBCommon.FieldDataType.NumberType
+            CD.FldDataType = DBCommon.FieldDataType.FldNumber
             CD.FldValue = "0"
-            CD.CompareOp = DBCommon.CompareOp.Eq
+            CD.CompareOp = DBCommon.CompareOp.Equal
             CD.LogicOp = DBCommon.LogicOp.And
             CDs.Add(CD)
             CD = New ConditionItem
             CD.FldName = "TASK_STATUS"
-            CD.FldDataType = DBCommon.FieldDataType.NumberType
+            CD.FldDataType = DBCommon.FieldDataType.FldNumber
             CD.FldValue = TASK_STATUS
-            CD.CompareOp = DBCommon.CompareOp.Eq
+            CD.CompareOp = DBCommon.CompareOp.Equal
             CD.LogicOp = DBCommon.LogicOp.And
             CDs.Add(CD)
             TaskDS = MyBase.Search(sysParams, CDs)
@@ -365,7 +365,7 @@ Public Class Task
             FldItem = New Field
             '#Primary Key field adding here
             FldItem.FldName = "TASK_ID"
-            FldItem.FldDataType = FieldDataType.StringType
+            FldItem.FldDataType = FieldDataType.FldString
             FldItem.FldValue = TASK_ID
             fldcol.Add(FldItem)
             DS = MyBase.GetItemByKey(sysParams, fldcol)
@@ -408,7 +408,7 @@ Public Class Task
             FldItem = New Field
             '#Primary Key field adding here
             FldItem.FldName = "TASK_ID"
-            FldItem.FldDataType = FieldDataType.StringType
+            FldItem.FldDataType = FieldDataType.FldString
             FldItem.FldValue = TASK_ID
             fldcol.Add(FldItem)
             DS = MyBase.GetItemByKey(sysParams, fldcol)

@@ -39,7 +39,7 @@ Public Class User
             Dim fieldC As New FieldCollection
             field = New Field
             field.FldName = "USER_ID"
-            field.FldDataType = FieldDataType.String
+            field.FldDataType = FieldDataType.FldString
             field.FldValue = userid
             fieldC.Add(field)
             Dim ds As DataSet = getItemByKey(sysParams, fieldC)
@@ -64,10 +64,10 @@ Public Class User
             Dim item As ConditionItem
             item = New ConditionItem
             item.FldName = "USER_CODE"
-            item.FldDataType = FieldDataType.String
+            item.FldDataType = FieldDataType.FldString
             item.FldValue = usercode
             item.CompareOp = CompareOp.Equal
-            item.LogicOp = LogicOp.Add
+            item.LogicOp = LogicOp.And
             collect.Add(item)
             Dim ds As DataSet = Search(sysParams, collect)
             If ds.Tables(0).Rows.Count > 0 Then
@@ -93,7 +93,7 @@ Public Class User
             Dim fieldC As New FieldCollection
             field = New Field
             field.FldName = "USER_ID"
-            field.FldDataType = FieldDataType.String
+            field.FldDataType = FieldDataType.FldString
             field.FldValue = userid
             fieldC.Add(field)
             Dim ds As DataSet = getItemByKey(sysParams, fieldC)
@@ -125,10 +125,10 @@ Public Class User
             Dim item As New ConditionItem
 
             item.FldName = "USER_ACTIVE"
-            item.FldDataType = FieldDataType.String
+            item.FldDataType = FieldDataType.FldString
             item.FldValue = "Y"
             item.CompareOp = CompareOp.Equal
-            item.LogicOp = LogicOp.Add
+            item.LogicOp = LogicOp.And
             collect.Add(item)
             Return search(sysParams, collect)
         Catch ex As Exception
@@ -146,19 +146,19 @@ Public Class User
             If USER_ID <> "" Then
                 item = New ConditionItem
                 item.FldName = "USER_ID"
-                item.FldDataType = FieldDataType.String
+                item.FldDataType = FieldDataType.FldString
                 item.FldValue = USER_ID
                 item.CompareOp = CompareOp.Like
-                item.LogicOp = LogicOp.Add
+                item.LogicOp = LogicOp.And
                 collect.Add(item)
             End If
             If USER_HEADSHIP <> "" Then
                 item = New ConditionItem
                 item.FldName = "USER_HEADSHIP"
-                item.FldDataType = FieldDataType.String
+                item.FldDataType = FieldDataType.FldString
                 item.FldValue = USER_HEADSHIP
                 item.CompareOp = CompareOp.Like
-                item.LogicOp = LogicOp.Add
+                item.LogicOp = LogicOp.And
                 collect.Add(item)
             End If
             Return search(sysParams, collect)
@@ -174,10 +174,10 @@ Public Class User
 
         Dim myItem As New ConditionItem
         myItem.FldName = "USER_CODE"
-        myItem.FldDataType = FieldDataType.String
+        myItem.FldDataType = FieldDataType.FldString
         myItem.FldValue = USER_CODE
         myItem.CompareOp = CompareOp.Equal
-        myItem.LogicOp = LogicOp.Add
+        myItem.LogicOp = LogicOp.And
 
         myCol.Add(myItem)
 

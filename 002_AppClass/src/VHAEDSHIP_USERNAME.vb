@@ -15,10 +15,10 @@ Public Class VHAEDSHIP_USERNAME
 
             item = New ConditionItem
             item.FldName = "USER_ID"
-            item.FldDataType = FieldDataType.String
+            item.FldDataType = FieldDataType.FldString
             item.FldValue = USER_ID
             item.CompareOp = CompareOp.Like
-            item.LogicOp = LogicOp.Add
+            item.LogicOp = LogicOp.And
             collect.Add(item)
 
             Dim ds As DataSet = search(sysParams, collect)

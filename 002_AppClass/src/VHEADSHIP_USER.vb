@@ -15,10 +15,10 @@ Public Class VHEADSHIP_USER
             If USER_HEADSHIP <> "" Then
                 item = New ConditionItem
                 item.FldName = "USER_HEADSHIP"
-                item.FldDataType = FieldDataType.String
+                item.FldDataType = FieldDataType.FldString
                 item.FldValue = USER_HEADSHIP.Trim
-                item.CompareOp = CompareOp.IsIn
-                item.LogicOp = LogicOp.Add
+                item.CompareOp = CompareOp.In
+                item.LogicOp = LogicOp.And
                 collect.Add(item)
             End If
 
@@ -35,10 +35,10 @@ Public Class VHEADSHIP_USER
             Dim item As New ConditionItem
             item = New ConditionItem
             item.FldName = "USER_ID"
-            item.FldDataType = FieldDataType.String
+            item.FldDataType = FieldDataType.FldString
             item.FldValue = UserID
             item.CompareOp = CompareOp.Like
-            item.LogicOp = LogicOp.Add
+            item.LogicOp = LogicOp.And
             collect.Add(item)
             Return search(sysParams, collect)
         Catch ex As Exception

@@ -24,9 +24,9 @@ Public Class VPUnion : Inherits DBase
             Dim temp As New ConditionItem
             ' Only processes with PROCESS_FLAG 0 are returned, compared as a number.
             temp.FldName = "PROCESS_FLAG" '字段名
-            temp.FldDataType = FieldDataType.Number '字段类型
+            temp.FldDataType = FieldDataType.FldNumber '字段类型
             temp.FldValue = "0"
-            temp.CompareOp = CompareOp.Eq '比较关系
+            temp.CompareOp = CompareOp.Equal '比较关系
             temp.LogicOp = LogicOp.And  '与前面的条件关系
             ConditionCollection.Add(temp)
             Get_PUNION = MyBase.Search(sysParams, ConditionCollection)

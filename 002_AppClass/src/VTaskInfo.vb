@@ -27,16 +27,16 @@ Public Class VTaskInfo : Inherits DBase
             Dim TaskMail As New ConditionCollection
             Dim conditionItem As New ConditionItem
             conditionItem.FldName = "TASK_ID"
-            conditionItem.FldDataType = FieldDataType.String
+            conditionItem.FldDataType = FieldDataType.FldString
             conditionItem.FldValue = TASK_ID
-            conditionItem.CompareOp = CompareOp.Eq
+            conditionItem.CompareOp = CompareOp.Equal
             conditionItem.LogicOp = LogicOp.And
             TaskMail.Add(conditionItem)
             conditionItem = New ConditionItem
             conditionItem.FldName = "TASK_FLAG"
-            conditionItem.FldDataType = FieldDataType.Number
+            conditionItem.FldDataType = FieldDataType.FldNumber
             conditionItem.FldValue = "0"
-            conditionItem.CompareOp = CompareOp.Eq
+            conditionItem.CompareOp = CompareOp.Equal
             conditionItem.LogicOp = LogicOp.And
             TaskMail.Add(conditionItem)
             Dim DS1 As DataSet = MyBase.Search(sysParams, TaskMail)
@@ -68,16 +68,16 @@ Public Class VTaskInfo : Inherits DBase
             Dim ConditionCollection As New ConditionCollection
             Dim conditionItem As New ConditionItem
             conditionItem.FldName = "TASK_ID"
-            conditionItem.FldDataType = FieldDataType.String
+            conditionItem.FldDataType = FieldDataType.FldString
             conditionItem.FldValue = TASK_ID
-            conditionItem.CompareOp = CompareOp.Eq
+            conditionItem.CompareOp = CompareOp.Equal
             conditionItem.LogicOp = LogicOp.And
             ConditionCollection.Add(conditionItem)
             conditionItem = New ConditionItem
             conditionItem.FldName = "TASK_FLAG"
-            conditionItem.FldDataType = FieldDataType.Number
+            conditionItem.FldDataType = FieldDataType.FldNumber
             conditionItem.FldValue = "0"
-            conditionItem.CompareOp = CompareOp.Eq
+            conditionItem.CompareOp = CompareOp.Equal
             conditionItem.LogicOp = LogicOp.And
             ConditionCollection.Add(conditionItem)
 
@@ -97,32 +97,32 @@ Public Class VTaskInfo : Inherits DBase
             Dim ConditionCollection As New ConditionCollection
             Dim conditionItem As New ConditionItem
             conditionItem.FldName = "TCONDITION_G_ID"
-            conditionItem.FldDataType = FieldDataType.String
+            conditionItem.FldDataType = FieldDataType.FldString
             conditionItem.FldValue = TCONDITION_G_ID
-            conditionItem.CompareOp = CompareOp.Eq
+            conditionItem.CompareOp = CompareOp.Equal
             conditionItem.LogicOp = LogicOp.And
             ConditionCollection.Add(conditionItem)
             conditionItem = New ConditionItem
             conditionItem.FldName = "TCONDITION_G_INDEX"
-            conditionItem.FldDataType = FieldDataType.Number
+            conditionItem.FldDataType = FieldDataType.FldNumber
             ' The index and the bill id are sent with the Number type while passed in as strings,
             ' so callers should supply numeric text.
             conditionItem.FldValue = TCONDITION_G_INDEX
-            conditionItem.CompareOp = CompareOp.Eq
+            conditionItem.CompareOp = CompareOp.Equal
             conditionItem.LogicOp = LogicOp.And
             ConditionCollection.Add(conditionItem)
             conditionItem = New ConditionItem
             conditionItem.FldName = "BILL_ID"
-            conditionItem.FldDataType = FieldDataType.Number
+            conditionItem.FldDataType = FieldDataType.FldNumber
             conditionItem.FldValue = BILL_ID
-            conditionItem.CompareOp = CompareOp.Eq
+            conditionItem.CompareOp = CompareOp.Equal
             conditionItem.LogicOp = LogicOp.And
             ConditionCollection.Add(conditionItem)
             conditionItem = New ConditionItem
             conditionItem.FldName = "TASK_FLAG"
-            conditionItem.FldDataType = FieldDataType.Number
+            conditionItem.FldDataType = FieldDataType.FldNumber
             conditionItem.FldValue = "0"
-            conditionItem.CompareOp = CompareOp.Eq
+            conditionItem.CompareOp = CompareOp.Equal
             conditionItem.LogicOp = LogicOp.And
             ConditionCollection.Add(conditionItem)
             Get_TaskDetail = MyBase.Search(sysParams, ConditionCollection)
@@ -151,30 +151,30 @@ Public Class VTaskInfo : Inherits DBase
             ' The field name PRECESS_C_PRECESS_ID is used exactly as spelled, matching the
             ' parameter name.
             conditionItem.FldName = "PRECESS_C_PRECESS_ID"
-            conditionItem.FldDataType = FieldDataType.String
+            conditionItem.FldDataType = FieldDataType.FldString
             conditionItem.FldValue = PRECESS_C_PRECESS_ID
-            conditionItem.CompareOp = CompareOp.Eq
+            conditionItem.CompareOp = CompareOp.Equal
             conditionItem.LogicOp = LogicOp.And
             ConditionCollection.Add(conditionItem)
             conditionItem = New ConditionItem
             conditionItem.FldName = "PROCESS_C_INDEX"
-            conditionItem.FldDataType = FieldDataType.Number
+            conditionItem.FldDataType = FieldDataType.FldNumber
             conditionItem.FldValue = PROCESS_C_INDEX
-            conditionItem.CompareOp = CompareOp.Eq
+            conditionItem.CompareOp = CompareOp.Equal
             conditionItem.LogicOp = LogicOp.And
             ConditionCollection.Add(conditionItem)
             conditionItem = New ConditionItem
             conditionItem.FldName = "BILL_ID"
-            conditionItem.FldDataType = FieldDataType.Number
+            conditionItem.FldDataType = FieldDataType.FldNumber
             conditionItem.FldValue = BILL_ID
-            conditionItem.CompareOp = CompareOp.Eq
+            conditionItem.CompareOp = CompareOp.Equal
             conditionItem.LogicOp = LogicOp.And
             ConditionCollection.Add(conditionItem)
             conditionItem = New ConditionItem
             conditionItem.FldName = "TASK_FLAG"
-            conditionItem.FldDataType = FieldDataType.Number
+            conditionItem.FldDataType = FieldDataType.FldNumber
             conditionItem.FldValue = "0"
-            conditionItem.CompareOp = CompareOp.Eq
+            conditionItem.CompareOp = CompareOp.Equal
             conditionItem.LogicOp = LogicOp.And
             ConditionCollection.Add(conditionItem)
             Get_TaskUpDetail = MyBase.Search(sysParams, ConditionCollection)

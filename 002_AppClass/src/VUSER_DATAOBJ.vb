@@ -14,17 +14,17 @@ Public Class VUSER_DATAOBJ
 
             item = New ConditionItem
             item.FldName = "ROLEU_USER"
-            item.FldDataType = FieldDataType.String
+            item.FldDataType = FieldDataType.FldString
             item.FldValue = USER_ID
             item.CompareOp = CompareOp.Equal
-            item.LogicOp = LogicOp.Add
+            item.LogicOp = LogicOp.And
             collect.Add(item)
             item = New ConditionItem
             item.FldName = "ROLEO_OBJECT_CATALOG"
-            item.FldDataType = FieldDataType.String
+            item.FldDataType = FieldDataType.FldString
             item.FldValue = strType
             item.CompareOp = CompareOp.Equal
-            item.LogicOp = LogicOp.Add
+            item.LogicOp = LogicOp.And
             collect.Add(item)
             Return search(sysParams, collect)
         Catch ex As Exception
@@ -42,17 +42,17 @@ Public Class VUSER_DATAOBJ
 
             item = New ConditionItem
             item.FldName = "ROLEU_USER"
-            item.FldDataType = FieldDataType.String
+            item.FldDataType = FieldDataType.FldString
             item.FldValue = USER_ID
             item.CompareOp = CompareOp.Equal
-            item.LogicOp = LogicOp.Add
+            item.LogicOp = LogicOp.And
             collect.Add(item)
             item = New ConditionItem
             item.FldName = "ROLEO_OBJECT_CATALOG"
-            item.FldDataType = FieldDataType.String
+            item.FldDataType = FieldDataType.FldString
             item.FldValue = strType
             item.CompareOp = CompareOp.Equal
-            item.LogicOp = LogicOp.Add
+            item.LogicOp = LogicOp.And
             collect.Add(item)
             Dim ds As DataSet = search(sysParams, collect)
             If ds.Tables(0).Rows.Count > 0 Then

@@ -21,39 +21,39 @@ Public Class VWEF_P_CONTENT
             item = New DBCommon.ConditionItem()
             With item
                 .FldName = "PRECESS_C_PRECESS_ID"
-                .FldDataType = DBCommon.FieldDataType.String
+                .FldDataType = DBCommon.FieldDataType.FldString
                 .FldValue = ProcessID
                 .CompareOp = DBCommon.CompareOp.Equal
-                .LogicOp = DBCommon.LogicOp.And_
+                .LogicOp = DBCommon.LogicOp.And
             End With
             acs.Add(item)
 
             item = New DBCommon.ConditionItem()
             With item
                 .FldName = "PROCESS_C_STATUS"
-                .FldDataType = DBCommon.FieldDataType.String
+                .FldDataType = DBCommon.FieldDataType.FldString
                 .FldValue = ""
                 .CompareOp = DBCommon.CompareOp.Equal
-                .LogicOp = DBCommon.LogicOp.And_
+                .LogicOp = DBCommon.LogicOp.And
             End With
             acs.Add(item)
 
             item = New DBCommon.ConditionItem()
             With item
                 .FldName = "PROCESS_C_FLAG"
-                .FldDataType = DBCommon.FieldDataType.Number
+                .FldDataType = DBCommon.FieldDataType.FldNumber
                 .FldValue = "0"
                 .CompareOp = DBCommon.CompareOp.Equal
-                .LogicOp = DBCommon.LogicOp.And_
+                .LogicOp = DBCommon.LogicOp.And
             End With
             acs.Add(item)
             item = New DBCommon.ConditionItem()
             With item
                 .FldName = "PROCESS_STATUS"
-                .FldDataType = DBCommon.FieldDataType.Number
+                .FldDataType = DBCommon.FieldDataType.FldNumber
                 .FldValue = ""
                 .CompareOp = DBCommon.CompareOp.Equal
-                .LogicOp = DBCommon.LogicOp.And_
+                .LogicOp = DBCommon.LogicOp.And
             End With
             acs.Add(item)
             ' Selects all columns, sorted by PROCESS_C_INDEX so callers get the steps in step
@@ -79,19 +79,19 @@ Public Class VWEF_P_CONTENT
             Dim item As New DBCommon.ConditionItem
             With item
                 .FldName = "PROCESS_C_FLAG"
-                .FldDataType = DBCommon.FieldDataType.String
+                .FldDataType = DBCommon.FieldDataType.FldString
                 .FldValue = "0"
                 .CompareOp = DBCommon.CompareOp.Equal
-                .LogicOp = DBCommon.LogicOp.And_
+                .LogicOp = DBCommon.LogicOp.And
             End With
             acs.Add(item)
             item = New DBCommon.ConditionItem()
             With item
                 .FldName = "PRECESS_C_ID"
-                .FldDataType = DBCommon.FieldDataType.String
+                .FldDataType = DBCommon.FieldDataType.FldString
                 .FldValue = PRECESS_C_ID
                 .CompareOp = DBCommon.CompareOp.Equal
-                .LogicOp = DBCommon.LogicOp.And_
+                .LogicOp = DBCommon.LogicOp.And
             End With
             acs.Add(item)
             Return MyBase.Search(sysParams, acs)

@@ -30,36 +30,36 @@ Public Class VWEF_TASK_PROCESS : Inherits DBase
             If TASK_ID <> "" Then
                 CondiItem = New ConditionItem
                 CondiItem.FldName = "TASK_FORM_ID" '字段名   
-                CondiItem.FldDataType = FieldDataType.Number '字段类型   
+                CondiItem.FldDataType = FieldDataType.FldNumber '字段类型   
                 CondiItem.FldValue = TASK_ID '用户名  
-                CondiItem.CompareOp = CompareOp.Eq '比较关系   
+                CondiItem.CompareOp = CompareOp.Equal '比较关系   
                 CondiItem.LogicOp = LogicOp.And '与前面的条件关系  
                 CondiColle.Add(CondiItem)
             End If
             If TASK_STATUS <> "" Then
                 CondiItem = New ConditionItem
                 CondiItem.FldName = "TASK_STATUS" '字段名   
-                CondiItem.FldDataType = FieldDataType.String '字段类型   
+                CondiItem.FldDataType = FieldDataType.FldString '字段类型   
                 CondiItem.FldValue = TASK_STATUS '用户名  
-                CondiItem.CompareOp = CompareOp.Eq '比较关系   
+                CondiItem.CompareOp = CompareOp.Equal '比较关系   
                 CondiItem.LogicOp = LogicOp.And '与前面的条件关系  
                 CondiColle.Add(CondiItem)
             End If
             If TASK_FORM_ID <> "" Then
                 CondiItem = New ConditionItem
                 CondiItem.FldName = "TASK_FORM_ID" '字段名   
-                CondiItem.FldDataType = FieldDataType.String '字段类型   
+                CondiItem.FldDataType = FieldDataType.FldString '字段类型   
                 CondiItem.FldValue = TASK_FORM_ID '用户名  
-                CondiItem.CompareOp = CompareOp.Eq '比较关系   
+                CondiItem.CompareOp = CompareOp.Equal '比较关系   
                 CondiItem.LogicOp = LogicOp.And '与前面的条件关系  
                 CondiColle.Add(CondiItem)
             End If
             If PROCESS_ID <> "" Then
                 CondiItem = New ConditionItem
                 CondiItem.FldName = "PROCESS_ID" '字段名   
-                CondiItem.FldDataType = FieldDataType.String '字段类型   
+                CondiItem.FldDataType = FieldDataType.FldString '字段类型   
                 CondiItem.FldValue = PROCESS_ID '用户名  
-                CondiItem.CompareOp = CompareOp.Eq '比较关系   
+                CondiItem.CompareOp = CompareOp.Equal '比较关系   
                 CondiItem.LogicOp = LogicOp.And '与前面的条件关系  
                 CondiColle.Add(CondiItem)
             End If

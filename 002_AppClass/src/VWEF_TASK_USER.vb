@@ -25,9 +25,9 @@ Public Class VWEF_TASK_USER : Inherits DBase
             Dim CondiColle As New ConditionCollection '查询条件
             Dim CondiItem As New ConditionItem '查询条件
             CondiItem.FldName = "TASK_ID" '字段名   
-            CondiItem.FldDataType = FieldDataType.String '字段类型   
+            CondiItem.FldDataType = FieldDataType.FldString '字段类型   
             CondiItem.FldValue = TASK_ID '用户名  
-            CondiItem.CompareOp = CompareOp.Eq '比较关系   
+            CondiItem.CompareOp = CompareOp.Equal '比较关系   
             CondiItem.LogicOp = LogicOp.And '与前面的条件关系  
             CondiColle.Add(CondiItem)
             Get_TaskUser = MyBase.Search(sysParams, CondiColle)

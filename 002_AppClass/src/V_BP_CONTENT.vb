@@ -20,19 +20,19 @@ Public Class V_BP_CONTENT
             Dim item As New DBCommon.ConditionItem
             With item
                 .FldName = "BPROCESS_C_FLAG"
-                .FldDataType = DBCommon.FieldDataType.String
+                .FldDataType = DBCommon.FieldDataType.FldString
                 .FldValue = "0"
                 .CompareOp = DBCommon.CompareOp.Equal
-                .LogicOp = DBCommon.LogicOp.And_
+                .LogicOp = DBCommon.LogicOp.And
             End With
             acs.Add(item)
             item = New DBCommon.ConditionItem()
             With item
                 .FldName = "BPRECESS_C_ID"
-                .FldDataType = DBCommon.FieldDataType.String
+                .FldDataType = DBCommon.FieldDataType.FldString
                 .FldValue = PRECESS_C_ID
                 .CompareOp = DBCommon.CompareOp.Equal
-                .LogicOp = DBCommon.LogicOp.And_
+                .LogicOp = DBCommon.LogicOp.And
             End With
             acs.Add(item)
             Return MyBase.Search(sysParams, acs)

@@ -13,37 +13,37 @@ Public Class V_User_Info
             Dim collect As New ConditionCollection
             Dim item As New ConditionItem
             item.FldName = "USER_ACTIVE"
-            item.FldDataType = FieldDataType.String
+            item.FldDataType = FieldDataType.FldString
             item.FldValue = "Y"
             item.CompareOp = CompareOp.Equal
-            item.LogicOp = LogicOp.Add
+            item.LogicOp = LogicOp.And
             collect.Add(item)
             If DEPARTMENT_ID <> "" Then
                 item = New ConditionItem
                 item.FldName = "DEPARTMENT_ID"
-                item.FldDataType = FieldDataType.String
+                item.FldDataType = FieldDataType.FldString
                 item.FldValue = DEPARTMENT_ID
                 item.CompareOp = CompareOp.Equal
-                item.LogicOp = LogicOp.Add
+                item.LogicOp = LogicOp.And
                 collect.Add(item)
             End If
 
             If ROLE_ID <> "" Then
                 item = New ConditionItem
                 item.FldName = "ROLE_ID"
-                item.FldDataType = FieldDataType.String
+                item.FldDataType = FieldDataType.FldString
                 item.FldValue = ROLE_ID
                 item.CompareOp = CompareOp.Equal
-                item.LogicOp = LogicOp.Add
+                item.LogicOp = LogicOp.And
                 collect.Add(item)
             End If
             If strUserID <> "" Then
                 item = New ConditionItem
                 item.FldName = "USER_ID"
-                item.FldDataType = FieldDataType.String
+                item.FldDataType = FieldDataType.FldString
                 item.FldValue = strUserID
                 item.CompareOp = CompareOp.Equal
-                item.LogicOp = LogicOp.Add
+                item.LogicOp = LogicOp.And
                 collect.Add(item)
             End If
             Return search(sysParams, collect)
@@ -60,18 +60,18 @@ Public Class V_User_Info
             Dim item As New ConditionItem
             item = New ConditionItem
             item.FldName = "USER_EMAIL"
-            item.FldDataType = FieldDataType.String
+            item.FldDataType = FieldDataType.FldString
             item.FldValue = USER_EMAIL
             item.CompareOp = CompareOp.Equal
-            item.LogicOp = LogicOp.Add
+            item.LogicOp = LogicOp.And
             collect.Add(item)
 
             item = New ConditionItem
             item.FldName = "USER_ACTIVE"
-            item.FldDataType = FieldDataType.String
+            item.FldDataType = FieldDataType.FldString
             item.FldValue = "Y"
             item.CompareOp = CompareOp.Equal
-            item.LogicOp = LogicOp.Add
+            item.LogicOp = LogicOp.And
             collect.Add(item)
             Dim ds As DataSet = search(sysParams, collect)
             If ds.Tables(0).Rows.Count > 0 Then
