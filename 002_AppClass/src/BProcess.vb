@@ -125,7 +125,7 @@ Public Class BProcess
 
     ''' <summary>
     ''' This overload differs from the others. It keeps only rows whose flag is exactly 1, not every
-    ''' flag other than 0. It also excludes form types that match the argument. Only four columns
+    ''' flag other than 0. It also keeps only form types that match the argument. Only four columns
     ''' come back.
     ''' </summary>
     Public Function Get_PROCESS(ByVal sysParams() As String, ByVal BPROCESS_FORM_TYPE As String) As DataSet
@@ -146,9 +146,9 @@ Public Class BProcess
             CondItem.FldName = "BPROCESS_FORM_TYPE"
             CondItem.FldDataType = FieldDataType.FldString
             CondItem.FldValue = BPROCESS_FORM_TYPE
-            ' NotLike, so rows are kept when their form type does not match BPROCESS_FORM_TYPE. No
+            ' Like, so rows are kept when their form type matches BPROCESS_FORM_TYPE. No
             ' empty-string guard exists here, so the condition is always added.
-            CondItem.CompareOp = CompareOp.NotLike
+            CondItem.CompareOp = CompareOp.Like
             CondItem.LogicOp = LogicOp.And
             Conds.Add(CondItem)
 

@@ -57,7 +57,7 @@ Public Class Common
                     '流程内容信息
                     For Each dr In ds.Tables(0).Rows
                         '增加新流程内容信息
-                        Dim strNew As String = objProcess_Content.Add_PROCESS_CONTENT(sysParams, strPIDNew, dr("BPROCESS_C_NAME").ToString(), dr("BPROCESS_C_TYPE").ToString(), dr("BPROCESS_C_KIND").ToString(), dr("BPROCESS_C_STATUS").ToString(), dr("BPROCESS_C_REMARK").ToString(), dr("BPROCESS_C_E_TYPE").ToString(), dr("BPROCESS_C_E_UP").ToString(), dr("BPROCESS_C_E_DOWN").ToString(), dr("BPROCESS_C_REMARK").ToString())
+                        Dim strNew As String = objProcess_Content.Add_PROCESS_CONTENT(sysParams, strPIDNew, dr("BPRECESS_C_CODE").ToString(), dr("BPROCESS_C_NAME").ToString(), dr("BPROCESS_C_TYPE").ToString(), dr("BPROCESS_C_KIND").ToString(), dr("BPROCESS_C_STATUS").ToString(), dr("BPROCESS_C_E_TYPE").ToString(), dr("BPROCESS_C_E_UP").ToString(), dr("BPROCESS_C_E_DOWN").ToString(), dr("BPROCESS_C_REMARK").ToString())
                         '正向条件组信息
                         Dim strPCID As String
                         strPCID = objProcess_Content.Get_P_ContentID(sysParams, dr("BPROCESS_C_NAME").ToString(), strProcessID)

@@ -112,14 +112,14 @@ Public Class AppBase
 
             '生成查询条件
             '( UI_MID like '1.2.4' or UI_SID = '1.2.4')
-            ci.LeftBracket = LeftBracketOp.Zero
+            ci.LeftBracket = LeftBracketOp.One
             ci.FldName = "UI_MID"
             ci.FldDataType = FieldDataType.FldString
             ci.FldValue = id.Trim + "%"
             ci.CompareOp = CompareOp.Like
-            ' Read together, the first two items form (UI_MID LIKE id% OR UI_SID = id). The Or_
-            ' joins the first item to the second, and the second item's And_ joins the bracketed
-            ' group to the site condition.
+            ' Read together, the first two items form (UI_MID LIKE id% OR UI_SID = id): each item's
+            ' LogicOp joins it to the item before, so the second's Or joins the pair, and the site
+            ' condition's And joins the bracketed group to the rest.
             ci.LogicOp = LogicOp.Or
             cc.Add(ci)
 
@@ -128,8 +128,8 @@ Public Class AppBase
             ci.FldDataType = FieldDataType.FldString
             ci.FldValue = id.Trim
             ci.CompareOp = CompareOp.Equal
-            ci.RightBracket = RightBracketOp.Zero
-            ci.LogicOp = LogicOp.And
+            ci.RightBracket = RightBracketOp.One
+            ci.LogicOp = LogicOp.Or
             cc.Add(ci)
 
             '和Site相等：UI_SITE = "" 
@@ -301,10 +301,10 @@ Public Class AppBase
                 ' stays grouped apart from the site, active and type conditions. With a single
                 ' role, both brackets land on the same item.
                 If i = 0 Then
-                    ci.LeftBracket = LeftBracketOp.Zero
+                    ci.LeftBracket = LeftBracketOp.One
                 End If
                 If i = dsRoleUser.Tables(0).Rows.Count - 1 Then
-                    ci.RightBracket = RightBracketOp.Zero
+                    ci.RightBracket = RightBracketOp.One
                 End If
                 cc.Add(ci)
             Next

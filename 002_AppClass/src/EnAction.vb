@@ -355,7 +355,7 @@ Public Class EnAction
             strCon = strHS.Split("▓")
             strHS = ""
             For Each s As String In strCon
-                strHS = strHS & s & ","
+                strHS = strHS & "'" & Replace(s, "'", "''") & "',"
             Next
             If strHS <> "" Then
                 strHS = Left(strHS, strHS.Length - 1)
@@ -377,7 +377,7 @@ Public Class EnAction
             strCon = strUser.Split("▓")
             strUser = ""
             For Each s As String In strCon
-                strUser = strUser & s & ","
+                strUser = strUser & "'" & Replace(s, "'", "''") & "',"
             Next
             If strUser <> "" Then
                 strUser = Left(strUser, strUser.Length - 1)

@@ -160,7 +160,7 @@ Public Class Process : Inherits DBase
     End Function
 
     ''' <summary>
-    ''' Lists active processes whose status is in the given set, across all sites and systems.
+    ''' Lists active processes whose status is not the given one, across all sites and systems.
     ''' </summary>
     Public Function Query_PROCESS(ByVal sysParams() As String, ByVal PROCESS_STATUS As String) As DataSet
         Try
@@ -180,9 +180,8 @@ Public Class Process : Inherits DBase
             conItm.FldName = "PROCESS_STATUS"
             conItm.FldDataType = FieldDataType.FldString
             conItm.FldValue = PROCESS_STATUS
-            ' PROCESS_STATUS goes to an In comparison as one string, so it must carry the whole
-            ' set of statuses to match.
-            conItm.CompareOp = CompareOp.In
+            ' A missing status counts as empty, so processes not yet given one are listed too.
+            conItm.CompareOp = CompareOp.NotEquNull
             conItm.LogicOp = LogicOp.And
             colCon.Add(conItm)
             Return Search(sysParams, colCon)

@@ -148,7 +148,7 @@ Public Class User
                 item.FldName = "USER_ID"
                 item.FldDataType = FieldDataType.FldString
                 item.FldValue = USER_ID
-                item.CompareOp = CompareOp.Like
+                item.CompareOp = CompareOp.In
                 item.LogicOp = LogicOp.And
                 collect.Add(item)
             End If
@@ -157,7 +157,7 @@ Public Class User
                 item.FldName = "USER_HEADSHIP"
                 item.FldDataType = FieldDataType.FldString
                 item.FldValue = USER_HEADSHIP
-                item.CompareOp = CompareOp.Like
+                item.CompareOp = CompareOp.In
                 item.LogicOp = LogicOp.And
                 collect.Add(item)
             End If
