@@ -127,14 +127,6 @@ CREATE TABLE TUI (
     PRIMARY KEY (UI_SITE, UI_MID, UI_SID)
 );
 
--- Captions of fields and pages per language (DalBase.getUIFieldTable).
-CREATE TABLE TUI_LANG (
-    UIL_SID NVARCHAR(100) NOT NULL,
-    UIL_LANG NVARCHAR(10) NOT NULL,
-    UIL_DESC NVARCHAR(100) NULL,
-    PRIMARY KEY (UIL_SID, UIL_LANG)
-);
-
 -- Settings, key data, code lists and maintenance-screen metadata.
 CREATE TABLE TWFE_CONFIG (
     TWFE_CONFIG_ID NVARCHAR(20) NOT NULL PRIMARY KEY,
@@ -744,69 +736,83 @@ UNION ALL SELECT 'KEYDATA_ID', 'TWFE_KEYDATA', 'KD'
 UNION ALL SELECT 'FC_ID', 'TFORM_CONFIG', 'FM'
 UNION ALL SELECT 'USER_ID', 'TUSER', 'U'
 ) K WHERE NOT EXISTS (SELECT 1 FROM TIDF WHERE TIDF.IDF_SITE = 'S0001' AND TIDF.IDF_COL = K.C);
+-- Numbers up to 100 are left to the reference rows below.
 UPDATE TIDF SET IDF_LENGTH = 4, IDF_VALUE = 100 WHERE IDF_SITE = 'S0001' AND IDF_COL = 'USER_ID';
+UPDATE TIDF SET IDF_VALUE = 100 WHERE IDF_SITE = 'S0001' AND IDF_COL IN ('TWFE_CONFIG_ID', 'KEYDATA_ID', 'FC_ID');
 
 -- Reference rows: one site and system, a three-level headship chain (H3 reports to H2, H2 to H1),
 -- three users (password 123456), two roles and a small menu.
 INSERT INTO TSITE (SITE_ID, SITE_CODE, SITE_NAME, SITE_ADDRESS, SITE_TEL, SITE_REMARK) VALUES
-('S0001', 'SH', '上海总部', '上海市浦东新区', '021-5000000', ''),
-('S0002', 'BJ', '北京分部', '北京市朝阳区', '010-6000000', '');
+('S0001', 'SH', N'上海总部', N'上海市浦东新区', '021-5000000', ''),
+('S0002', 'BJ', N'北京分部', N'北京市朝阳区', '010-6000000', '');
 INSERT INTO THS_SYSTEM (HSS_ID, HSS_CODE, HSS_NAME, HSS_SITE, HSS_HEADSHIP, HSS_VOUCHER, HSS_REMARK) VALUES
-('HSS01', 'FIN', '财务体系', 'S0001', 'H1', 'V1', '');
+('HSS01', 'FIN', N'财务体系', 'S0001', 'H1', 'V1', '');
 INSERT INTO THEADSHIP (HEADSHIP_ID, HEADSHIP_CODE, HEADSHIP_NAME, HEADSHIP_PARENT_HEADSHIP, HEADSHIP_SITE, HEADSHIP_ACTIVE) VALUES
-('H1', 'GM', '总经理', '', 'S0001', 'Y'),
-('H2', 'DM', '部门经理', 'H1', 'S0001', 'Y'),
-('H3', 'AC', '会计', 'H2', 'S0001', 'Y');
+('H1', 'GM', N'总经理', '', 'S0001', 'Y'),
+('H2', 'DM', N'部门经理', 'H1', 'S0001', 'Y'),
+('H3', 'AC', N'会计', 'H2', 'S0001', 'Y');
 INSERT INTO TDEPARTMENT (DEPARTMENT_ID, DEPARTMENT_CODE, DEPARTMENT_NAME, DEPARTMENT_SITE, DEPARTMENT_HS_SYSTEM, DEPARTMENT_ACTIVE) VALUES
-('D01', 'FIN', '财务部', 'S0001', 'HSS01', 'Y'),
-('D02', 'OPS', '运营部', 'S0001', 'HSS01', 'N');
+('D01', 'FIN', N'财务部', 'S0001', 'HSS01', 'Y'),
+('D02', 'OPS', N'运营部', 'S0001', 'HSS01', 'N');
 INSERT INTO TPROJECT (PROJECT_ID, PROJECT_CODE, PROJECT_NAME, PROJECT_ACTIVE) VALUES
-('PJ01', 'P1', '浦东项目', 'Y'), ('PJ02', 'P2', '已结项目', 'N');
+('PJ01', 'P1', N'浦东项目', 'Y'), ('PJ02', 'P2', N'已结项目', 'N');
 INSERT INTO TAUDIT_TYPE (AUDIT_TYPE_CODE, AUDIT_TYPE_NAME, AUDIT_TYPE_SITE, AUDIT_TYPE_HS_SYSTEM, AUDIT_TYPE_ACTIVE) VALUES
-('X1', '费用报销', 'S0001', 'HSS01', 'Y'), ('X2', '借款', 'S0001', 'HSS01', 'Y');
+('X1', N'费用报销', 'S0001', 'HSS01', 'Y'), ('X2', N'借款', 'S0001', 'HSS01', 'Y');
 INSERT INTO TUSER (USER_ID, USER_CODE, USER_NAME, USER_PWD, USER_SITE, USER_HS_SYSTEM, USER_HEADSHIP, USER_DEPARTMENT, USER_PROJECT, USER_EMAIL, USER_SEND_EMAIL, USER_ACTIVE) VALUES
-('U0001', 'zhangsan', '张三', 'E10ADC3949BA59ABBE56E057F20F883E', 'S0001', 'HSS01', 'H3', 'D01', 'PJ01', 'zhangsan@example.com', 'Y', 'Y'),
-('U0002', 'lisi', '李四', 'E10ADC3949BA59ABBE56E057F20F883E', 'S0001', 'HSS01', 'H2', 'D01', 'PJ01', 'lisi@example.com', 'Y', 'Y'),
-('U0003', 'wangwu', '王五', 'E10ADC3949BA59ABBE56E057F20F883E', 'S0001', 'HSS01', 'H1', 'D01', '', 'wangwu@example.com', 'Y', 'Y');
+('U0001', 'zhangsan', N'张三', 'E10ADC3949BA59ABBE56E057F20F883E', 'S0001', 'HSS01', 'H3', 'D01', 'PJ01', 'zhangsan@example.com', 'Y', 'Y'),
+('U0002', 'lisi', N'李四', 'E10ADC3949BA59ABBE56E057F20F883E', 'S0001', 'HSS01', 'H2', 'D01', 'PJ01', 'lisi@example.com', 'Y', 'Y'),
+('U0003', 'wangwu', N'王五', 'E10ADC3949BA59ABBE56E057F20F883E', 'S0001', 'HSS01', 'H1', 'D01', '', 'wangwu@example.com', 'Y', 'Y');
 INSERT INTO TUSER_HEADSHIP (USERH_USER, USERH_HEADSHIP, USERH_SITE) VALUES
 ('U0001', 'H3', 'S0001'), ('U0002', 'H2', 'S0001'), ('U0003', 'H1', 'S0001');
 INSERT INTO TROLE (ROLE_ID, ROLE_CODE, ROLE_NAME, ROLE_DESC, ROLE_SITE, ROLE_ACTIVE) VALUES
-('R01', 'STAFF', '员工', '填单', 'S0001', 'Y'),
-('R02', 'MANAGER', '经理', '审批', 'S0001', 'Y'),
-('R09', 'OLD', '停用角色', '', 'S0001', 'N');
+('R01', 'STAFF', N'员工', N'填单', 'S0001', 'Y'),
+('R02', 'MANAGER', N'经理', N'审批', 'S0001', 'Y'),
+('R09', 'OLD', N'停用角色', '', 'S0001', 'N');
 INSERT INTO TROLE_USER (ROLEU_ROLE, ROLEU_USER, ROLEU_SITE) VALUES
 ('R01', 'U0001', 'S0001'), ('R01', 'U0002', 'S0001'), ('R02', 'U0002', 'S0001');
 INSERT INTO TROLE_OBJ (ROLEO_ROLE, ROLEO_SITE, ROLEO_OBJECT, ROLEO_OBJECT_CATALOG) VALUES
 ('R01', 'S0001', 'X1', 'AUDIT_TYPE'), ('R02', 'S0001', 'X2', 'AUDIT_TYPE');
 INSERT INTO TUI (UI_SITE, UI_MID, UI_SID, UI_TYPE, UI_DESCRIPTION, UI_INDEX, UI_RIGHT, UI_ACTIVE) VALUES
-('S0001', '0', '1', 'M', '财务管理', 1, '▓R01▓▓R02▓', 'Y'),
-('S0001', '1', '1.1', 'P', '报销单', 1, '▓R01▓', 'Y'),
-('S0001', '1.1', '1.1.1', 'F', '报销金额', 1, '▓R01▓', 'Y'),
-('S0001', '1.1', '1.1.2', 'B', '提交按钮', 2, '▓R01▓', 'Y'),
-('S0001', '1', '1.2', 'P', '审批', 2, '▓R02▓', 'Y'),
-('S0001', '1.2', '1.2.1', 'L', '待审列表', 1, '▓R02▓', 'Y'),
-('S0001', '0', '2', 'M', '系统管理', 2, '▓R02▓', 'Y'),
-('S0001', '2', '2.1', 'P', '用户维护', 1, '', 'Y'),
-('S0001', '0', '3', 'M', '停用模块', 3, '▓R01▓', 'N');
-INSERT INTO TUI_LANG (UIL_SID, UIL_LANG, UIL_DESC) VALUES
-('SITE_CODE', 'GB', '场所编号'), ('SITE_NAME', 'GB', '场所名称'), ('SITE_ADDRESS', 'GB', '地址'),
-('SITE_TEL', 'GB', '电话'), ('SITE_REMARK', 'GB', '备注'),
-('1', 'GB', '财务管理'), ('1.1', 'GB', '报销单'), ('1.2', 'GB', '审批'), ('2', 'GB', '系统管理');
+('S0001', '0', '1', 'M', N'财务管理', 1, N'▓R01▓▓R02▓', 'Y'),
+('S0001', '1', '1.1', 'P', N'报销单', 1, N'▓R01▓', 'Y'),
+('S0001', '1.1', '1.1.1', 'F', N'报销金额', 1, N'▓R01▓', 'Y'),
+('S0001', '1.1', '1.1.2', 'B', N'提交按钮', 2, N'▓R01▓', 'Y'),
+('S0001', '1', '1.2', 'P', N'审批', 2, N'▓R02▓', 'Y'),
+('S0001', '1.2', '1.2.1', 'L', N'待审列表', 1, N'▓R02▓', 'Y'),
+('S0001', '0', '2', 'M', N'系统管理', 2, N'▓R02▓', 'Y'),
+('S0001', '2', '2.1', 'P', N'用户维护', 1, '', 'Y'),
+('S0001', '0', '3', 'M', N'停用模块', 3, N'▓R01▓', 'N');
+INSERT INTO TUI_LANG (UIL_SID, UIL_LANG, UIL_DESC)
+SELECT K.S, 'GB', K.D FROM (
+          SELECT 'SITE_CODE' AS S, N'场所编号' AS D
+UNION ALL SELECT 'SITE_NAME', N'场所名称'
+UNION ALL SELECT 'SITE_ADDRESS', N'地址'
+UNION ALL SELECT 'SITE_TEL', N'电话'
+UNION ALL SELECT 'SITE_REMARK', N'备注'
+UNION ALL SELECT 'USER_NAME', N'姓名'
+UNION ALL SELECT 'HEADSHIP_NAME', N'岗位'
+UNION ALL SELECT 'BILL_NO', N'单据号'
+UNION ALL SELECT 'BILL_AMOUNT', N'金额'
+UNION ALL SELECT '1', N'财务管理'
+UNION ALL SELECT '1.1', N'报销单'
+UNION ALL SELECT '1.2', N'审批'
+UNION ALL SELECT '2', N'系统管理'
+) K WHERE NOT EXISTS (SELECT 1 FROM TUI_LANG WHERE TUI_LANG.UIL_SID = K.S AND TUI_LANG.UIL_LANG = 'GB');
 INSERT INTO TSYS_DATA_DEFINITION (SDD_ID, SDD_COL, SDD_NAME, SDD_VALUE, SDD_REMARK) VALUES
-('SDD01', 'VOUCHER_TYPE', '记账凭证', 'V1', ''), ('SDD02', 'VOUCHER_TYPE', '收款凭证', 'V2', ''),
-('SDD03', 'PAY_TYPE', '现金', 'C', '');
+('SDD01', 'VOUCHER_TYPE', N'记账凭证', 'V1', ''), ('SDD02', 'VOUCHER_TYPE', N'收款凭证', 'V2', ''),
+('SDD03', 'PAY_TYPE', N'现金', 'C', '');
 INSERT INTO TWFE_PCTYPE (PCTYPE_ID, PCTYPE_CODE, PCTYPE_NAME, PCTYPE_FLAG) VALUES
-('PT01', 'DEPT', '部门审批', '0'), ('PT02', 'FIN', '财务审核', '0'), ('PT09', 'OLD', '停用', '1');
+('PT01', 'DEPT', N'部门审批', '0'), ('PT02', 'FIN', N'财务审核', '0'), ('PT09', 'OLD', N'停用', '1');
 INSERT INTO TWFE_CONFIG (TWFE_CONFIG_ID, TWFE_CONFIG_NAME, TWFE_CONFIG_VALUE) VALUES
 ('CF000001', 'ENGINE_INTERVAL', '60');
 INSERT INTO TWFE_KEYDATA (KEYDATA_ID, KEYDATA_CODE, KEYDATA_NAME, KEYDATA_VALUE, KEYDATA_TYPE, KEYDATA_D_TYPE, KEYDATA_D_TABLE, KEYDATA_D_NAME, KEYDATA_D_VALUE) VALUES
-('KD000001', '', '报销金额', 'BILL_AMOUNT', 'BILL', 'N', 'TBILL', 'BILL_AMOUNT', 'BILL_ID'),
-('KD000002', '', '报销单位', 'BILL_SITE', 'BILL', 'S', 'TSITE', 'SITE_NAME', 'SITE_ID'),
-('KD000003', '', '审批岗位', 'HEADSHIP_ID', 'FLOW', 'S', 'THEADSHIP', 'HEADSHIP_NAME', 'HEADSHIP_ID');
+('KD000001', '', N'报销金额', 'BILL_AMOUNT', 'BILL', 'N', 'TBILL', 'BILL_AMOUNT', 'BILL_ID'),
+('KD000002', '', N'报销单位', 'BILL_SITE', 'BILL', 'S', 'TSITE', 'SITE_NAME', 'SITE_ID'),
+('KD000003', '', N'审批岗位', 'HEADSHIP_ID', 'FLOW', 'S', 'THEADSHIP', 'HEADSHIP_NAME', 'HEADSHIP_ID');
 INSERT INTO TFORM_CONFIG (FC_ID, FC_CODE, FC_NAME, FC_TYPE, FC_TABLE, FC_DATA_TABLE, FC_FIELD_UI, FC_FIELD_SIZE, FC_TABLE_KEY,
     FC_CTL_TYPE, FC_CODE_ID, FC_CODE_VALUE, FC_CODE_NAME, FC_DATA_TYPE, FC_FIELD_TYPE, FC_COMPAREOP, FC_EMPTY_CHECK, FC_QUERY,
     FC_ROW, FC_COL, FC_TOTAL_ROW, FC_TOTAL_COL, FC_ACTIVE) VALUES
-('FM000001', 'SITE', '应用场所', 'BASE', 'TSITE', 'TSITE', 'SITE_ID,SITE_CODE,SITE_NAME', '0,5,5', 'SITE_ID',
+('FM000001', 'SITE', N'应用场所', 'BASE', 'TSITE', 'TSITE', 'SITE_ID,SITE_CODE,SITE_NAME', '0,5,5', 'SITE_ID',
     '1', '', '', '', '1', '1', '1', 'True', '', '0', '1', '1', '5', 'Y'),
-('FM000002', 'SITE', '应用场所', 'BASE', 'TSITE', 'TSITE', 'SITE_ID,SITE_CODE,SITE_NAME', '0,5,5', 'SITE_ID',
+('FM000002', 'SITE', N'应用场所', 'BASE', 'TSITE', 'TSITE', 'SITE_ID,SITE_CODE,SITE_NAME', '0,5,5', 'SITE_ID',
     '1', '', '', '', '1', '1', '6', 'False', '', '0', '3', '1', '5', 'Y');

@@ -299,9 +299,11 @@ Public Class AppBase
 
                 ' The bracket opens on the first role and closes on the last, so the role chain
                 ' stays grouped apart from the site, active and type conditions. With a single
-                ' role, both brackets land on the same item.
+                ' role, both brackets land on the same item. An item's LogicOp joins it to the one
+                ' before, so the first role joins the chain to those conditions with And.
                 If i = 0 Then
                     ci.LeftBracket = LeftBracketOp.One
+                    ci.LogicOp = LogicOp.And
                 End If
                 If i = dsRoleUser.Tables(0).Rows.Count - 1 Then
                     ci.RightBracket = RightBracketOp.One
