@@ -165,7 +165,11 @@ Module AppClassJobs
             AC.Common.getFormTask(p)
             Dim b As DataRow = New AC.TBILL().Get_TBILL(p, bill).Tables(0).Rows(0)
             Console.WriteLine("run " & run & ": process status '" & New AC.Process().Get_ProcessStatus(p, bill) & "', bill flag '" & b("BILL_FLAG").ToString() & "', current headship '" & b("BILL_CURRENT_HEADSHIP").ToString() & "', image '" & b("BILL_IMAGE").ToString() & "'")
-            Show("  nodes", New AC.Process_Content().Get_PROCESS_CONTENT(p, pid), "PRECESS_C_CODE", "PROCESS_C_STATUS")
+            Dim chart As New Xml.XmlDocument()
+            chart.LoadXml(New AC.Process().Get_SvgContent(p, pid))
+            Console.WriteLine("  nodes: " & String.Join(", ", New AC.Process_Content().Get_PROCESS_CONTENT(p, pid).Tables(0).Select("PROCESS_C_E_TYPE = 'node'").Select(
+                Function(r) r("PRECESS_C_CODE").ToString() & " " & If(r("PROCESS_C_STATUS").ToString() = "", "-", r("PROCESS_C_STATUS").ToString()) & " " &
+                    CType(chart.SelectSingleNode("//*[@id='" & r("PRECESS_C_CODE").ToString() & "']"), Xml.XmlElement).GetAttribute("fill"))))
             Show("  tasks", New AC.Task().Get_TASK(p, bill), "TASK_ID", "TASK_KIND", "TASK_HEADSHIP", "TASK_STATUS", "TASK_LAST_USER")
             If New AC.Process().Get_ProcessStatus(p, bill) = "F" Then Exit For
             Dim task As String = OpenTask(p, bill)
@@ -175,7 +179,7 @@ Module AppClassJobs
                 Console.WriteLine("  " & approvers(hs) & " agrees to " & task)
             End If
         Next
-        Show("TWFE_MAIL_SENDLIST", New AC.Mail_Sendlist().Get_MAIL_SENDLIST(p, "N"), "MAIL_SL_FORM", "MAIL_SL_TO", "MAIL_SL_SUBJECT", "MAIL_SL_CONTENT")
+        Show("TWFE_MAIL_SENDLIST", New AC.Mail_Sendlist().Get_MAIL_SENDLIST(p, "N"), "MAIL_SL_FORM", "MAIL_SL_TO", "MAIL_SL_SUBJECT", "MAIL_SL_HTMLBODY")
         Console.WriteLine("process dowith: " & New AC.Process().Get_Dowith(p, pid))
     End Sub
 
@@ -324,7 +328,7 @@ Module AppClassJobs
         Console.WriteLine("get_BaseDataNew SITE: table " & table & ", key " & filter & ", column sizes " & colSize & ", " & cols & " x " & rowsN)
         Show("  rows", ds)
         For Each c As DBCommon.ControlConditionItem In ctls
-            Console.WriteLine("  control " & c.CtlName & " '" & c.CtlLabel & "' compare " & c.CompareOp.ToString() & " required " & c.EmptyCheck.ToString())
+            Console.WriteLine("  control " & c.CtlName & " '" & c.CtlLabel & "' compare " & CType(c.CompareOp, DBCommon.CompareOp).ToString() & " required " & c.EmptyCheck.ToString())
         Next
         Show("Common.GetDataSet(TROLE, active)", AC.Common.GetDataSet(p, "", "TROLE", "ROLE_ACTIVE='Y'", "ROLE_ID", "ROLE_NAME"))
         Console.WriteLine("getFormContent(U0002 in VUSER): " & AC.Common.getFormContent(p, "U0002", "USER_ID", "USER_NAME,HEADSHIP_NAME", "VUSER"))

@@ -10,6 +10,13 @@ Imports AC = AppClass
 Module Flow
     Private m_count As Integer
 
+    ''' <summary>The sysParams of another user.</summary>
+    Function AsUser(ByVal user As String) As String()
+        Dim p() As String = Sys.Params()
+        p(1) = user
+        Return p
+    End Function
+
     Function NewKind() As String
         m_count += 1
         Return "T" & DateTime.Now.ToString("HHmmss") & m_count
@@ -154,7 +161,7 @@ Public Class WorkflowTests
         Dim mail As DataRow = New AC.Mail_Sendlist().Get_MAIL_SENDLIST(p, "N").Tables(0).Select("MAIL_SL_SUBJECT = '新审批任务 [" & task("TASK_ID").ToString() & "]'").Single()
         Assert.Equal("lisi@example.com;", mail("MAIL_SL_TO").ToString())
         Assert.Equal("workflow@example.com", mail("MAIL_SL_FORM").ToString())
-        Assert.Contains("[TaskID]" & task("TASK_ID").ToString() & "[/TaskID]", mail("MAIL_SL_CONTENT").ToString())
+        Assert.Contains("[TaskID]" & task("TASK_ID").ToString() & "[/TaskID]", mail("MAIL_SL_HTMLBODY").ToString())
     End Sub
 
     <Fact>
@@ -165,7 +172,7 @@ Public Class WorkflowTests
         AC.Common.getFormTask(p)
         Assert.Single(Flow.Tasks(p, bill))
         Dim t As New AC.Task()
-        t.modify_CG_Status(Sys.Params("U0002"), Flow.Tasks(p, bill)(0)("TASK_ID").ToString(), "A")
+        t.modify_CG_Status(Flow.AsUser("U0002"), Flow.Tasks(p, bill)(0)("TASK_ID").ToString(), "A")
         AC.Common.getFormTask(p)
         Assert.Equal("Lime", Flow.SvgAttr(p, pid, "N1", "fill"))
         Assert.Contains("李四", Flow.SvgAttr(p, pid, "N1", "labelText"))
@@ -174,7 +181,7 @@ Public Class WorkflowTests
         Dim second As DataRow = Flow.Tasks(p, bill).Single(Function(r) r("TASK_STATUS").ToString() = "N")
         Assert.Equal("▓H1▓", second("TASK_HEADSHIP").ToString())
         Assert.Equal("▓DEPT▓▓GM▓", New AC.Process().Get_Dowith(p, pid))
-        t.modify_CG_Status(Sys.Params("U0003"), second("TASK_ID").ToString(), "A")
+        t.modify_CG_Status(Flow.AsUser("U0003"), second("TASK_ID").ToString(), "A")
         AC.Common.getFormTask(p)
         AC.Common.getFormTask(p)
         Assert.Equal("F", New AC.Process().Get_ProcessStatus(p, bill))
@@ -187,7 +194,7 @@ Public Class WorkflowTests
         Dim p() As String = Sys.Params()
         Dim bill As String = ""
         Dim pid As String = Flow.Started(p, bill)
-        Call New AC.Task().modify_CG_Status(Sys.Params("U0002"), Flow.Tasks(p, bill)(0)("TASK_ID").ToString(), "NA")
+        Call New AC.Task().modify_CG_Status(Flow.AsUser("U0002"), Flow.Tasks(p, bill)(0)("TASK_ID").ToString(), "NA")
         AC.Common.getFormTask(p)
         Assert.Equal("F", New AC.Process().Get_ProcessStatus(p, bill))
         Assert.Equal("NO", Flow.BillRow(p, bill)("BILL_FLAG").ToString())
@@ -264,7 +271,7 @@ Public Class WorkflowTests
         Assert.Equal(pid, New AC.VWEF_TASK_PROCESS().Get_TaskList(p, "", "N", bill, "").Tables(0).Rows(0)("PROCESS_ID").ToString())
         Dim info As DataRow = New AC.VTaskInfo().Get_TaskDetail(p, id).Tables(0).Rows(0)
         Assert.Equal({bill, "部门审批", "Y"}, {info("BILL_ID").ToString(), info("PROCESS_C_NAME").ToString(), info("CONDITION_R_MAIL_AUDIT").ToString()})
-        Assert.True(t.modify_CG_Status(Sys.Params("U0002"), id, "A", "同意"))
+        Assert.True(t.modify_CG_Status(Flow.AsUser("U0002"), id, "A", "同意"))
         Assert.Equal("A", t.Get_TaskIDTaskStatus(p, id))
         Dim who As DataRow = New AC.VWEF_TASK_USER().Get_TaskUser(p, id).Tables(0).Rows(0)
         Assert.Equal({"李四", "部门经理"}, {who("USER_NAME").ToString(), who("HEADSHIP_NAME").ToString()})
@@ -346,7 +353,7 @@ Public Class AdministrationTests
     End Sub
 
     Private Shared Function Menu(ByVal user As String, ByVal id As String, ByVal type As String) As String
-        Return String.Join(" ", New AC.AppBase().GetSonPart(Sys.Params(user), id, type).Tables(0).Select("", "UI_SID").Select(Function(r) r("UI_SID").ToString()))
+        Return String.Join(" ", New AC.AppBase().GetSonPart(Flow.AsUser(user), id, type).Tables(0).Select("", "UI_SID").Select(Function(r) r("UI_SID").ToString()))
     End Function
 
     <Fact>
@@ -356,8 +363,8 @@ Public Class AdministrationTests
         Assert.Equal("1.1", Menu("U0001", "1", "M"))
         Assert.Equal("1.1 1.2", Menu("U0002", "1", "M"))
         Assert.Equal("1 2", Menu("admin", "0", "Y"))
-        Assert.True(New AC.AppBase().PrivilegeByPage(Sys.Params("U0002"), "1.2"))
-        Assert.False(New AC.AppBase().PrivilegeByPage(Sys.Params("U0001"), "1.2"))
+        Assert.True(New AC.AppBase().PrivilegeByPage(Flow.AsUser("U0002"), "1.2"))
+        Assert.False(New AC.AppBase().PrivilegeByPage(Flow.AsUser("U0001"), "1.2"))
         ' The module itself and every entry below it but fields and lists.
         Assert.Equal("1 1.1 1.1.2 1.2", String.Join(" ", New AC.AppBase().GetAllSonPart(Sys.Params(), "1").Tables(0).Select("", "UI_SID").Select(Function(r) r("UI_SID").ToString())))
         Assert.Throws(Of DBCommon.ACException)(Function() New AC.AppBase().GetSonPart(Sys.Params(), "0", "Q"))

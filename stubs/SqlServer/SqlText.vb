@@ -170,6 +170,10 @@ Public Module SqlText
                     End If
                 Case "+"
                     If WordAt(t, PrevWord(t, i2 - 1)).StartsWith("'") OrElse WordAt(t, NextWord(t, i2 + 1)).StartsWith("'") Then t(i2) = "||"
+                Case Else
+                    ' a number = a string of digits (1 = '1'): SQL Server compares them as numbers
+                    Dim q As Integer = PrevWord(t, i2 - 1)
+                    If Regex.IsMatch(t(i2), "^'\d+'$") AndAlso WordAt(t, q) = "=" AndAlso Regex.IsMatch(WordAt(t, PrevWord(t, q - 1)), "^\d+$") Then t(i2) = t(i2).Trim("'"c)
             End Select
             i2 += 1
         End While
