@@ -10,7 +10,9 @@ Module Program
         Dim job As String = args(0).ToUpper()
         Dim rest() As String = args.Skip(1).ToArray()
         Try
-            If ExApply.Run(job, rest) OrElse Data.Run(job, rest) Then Return 0
+            If ExApply.Run(job, rest) Then Return 0
+            If Data.Run(job, rest) Then Return 0
+            If AppClassJobs.Run(job, rest) Then Return 0
         Catch ex As Exception
             Console.WriteLine("error: " & ex.ToString())
             Return 1
