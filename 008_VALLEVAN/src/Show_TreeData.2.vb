@@ -100,7 +100,7 @@ Partial Public Class Show_TreeData
                 ' Only year-level execution rows (BDE_MONTH=0) are loaded, and CANCEL and NO
                 ' bills are dropped. The sums below split this set into CLOSE and not CLOSE.
                 sql = "SELECT SUBJECTB_ID,BDE_ID, BDE_BC_ID, BDE_BILL_ID, BDE_FEE, BDE_BUDGET, BDE_AMOUNT, BDE_USER, BDE_DEPARTMENT, BDE_PROJECT, BDE_YEAR,BDE_MONTH, BILL_NO, BILL_FLAG FROM VBUDGET_EXECUTE where bill_flag not in ('CANCEL','NO') and BDE_YEAR=" & sYear & " and BDE_MONTH=0"
-                MYds = DBBase.AppDB.getDataSet(sysParams, sql, Nothing)
+                MYds = DBBase.AppDB.getDataSet(sysParams, sql)
 
                 Dim ds1 As DataSet
                 Dim strSql As String
@@ -109,7 +109,7 @@ Partial Public Class Show_TreeData
                 ' in that year. The Cells(6) drill-down filters repeat these conditions, so
                 ' change both together.
                 strSql = "select * from vbill_content_detail where bill_flag  not in ('no','cancel') and form_code not in ('jkd','bmysbzlr','zply') and year(BILLC_FACT_DATE)=" & sYear & " and SUBJECTB_ID in (SELECT BUDGETD_SUBJECT_BUDGET FROM TBUDGET_DATA WHERE (BUDGETD_YEAR =" & sYear & ") AND (BUDGETD_MONTH = 0))"
-                ds1 = DBBase.AppDB.getDataSet(sysParams, strSql, Nothing)
+                ds1 = DBBase.AppDB.getDataSet(sysParams, strSql)
 
 
                 sl = ""

@@ -61,13 +61,13 @@ Partial Public Class Show_TreeData
             ' every level therefore count only monthly execution.
             Dim strWhereExecute As String = "SELECT SUBJECTB_ID,BDE_ID, BDE_BC_ID, BDE_BILL_ID, BDE_FEE, BDE_BUDGET, BDE_AMOUNT, BDE_USER, BDE_DEPARTMENT, BDE_PROJECT, BDE_YEAR,BDE_MONTH, BILL_NO, BILL_FLAG FROM VBUDGET_EXECUTE where bill_flag not in ('CANCEL','NO') and BDE_YEAR=" & sYear & " and BDE_MONTH>0"
 
-            dsExecute = DBBase.AppDB.getDataSet(sysParams, strWhereExecute, Nothing)
+            dsExecute = DBBase.AppDB.getDataSet(sysParams, strWhereExecute)
             Dim dsOut As System.Data.DataSet = Nothing
             ' Off-budget spending is read from bill lines dated in the year, minus the jkd,
             ' bmysbzlr and zply forms. It is limited to subjects that have a monthly budget row
             ' that year. Only the lines flagged BILLC_SUBJECT_ISBUDGET='N' are summed later.
             Dim strOutBudget As String = "select * from vbill_content_detail where bill_flag  not in ('no','cancel') and form_code not in ('jkd','bmysbzlr','zply') and year(BILLC_FACT_DATE)=" & sYear & " and SUBJECTB_ID in (SELECT BUDGETD_SUBJECT_BUDGET FROM TBUDGET_DATA WHERE (BUDGETD_YEAR =" & sYear & ") AND (BUDGETD_MONTH> 0))"
-            dsOut = DBBase.AppDB.getDataSet(sysParams, strOutBudget, Nothing)
+            dsOut = DBBase.AppDB.getDataSet(sysParams, strOutBudget)
 
             Dim strValue As String = ""
             For Each trm As System.Data.DataRow In ds.Tables(0).Rows

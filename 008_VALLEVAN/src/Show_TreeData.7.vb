@@ -164,7 +164,7 @@ Partial Public Class Show_TreeData
                 Case "Dept"
                     Dim dsDept As DataSet = Nothing
                     Dim DeptSql As String = "SELECT DEPARTMENT_ID, DEPARTMENT_CODE, DEPARTMENT_NAME, DEPARTMENT_PARENT_DEPT FROM TDEPARTMENT order by DEPARTMENT_NAME"
-                    dsDept = DBBase.AppDB.getDataSet(sysParams, DeptSql, Nothing)
+                    dsDept = DBBase.AppDB.getDataSet(sysParams, DeptSql)
                     If dsDept.Tables(0).Rows.Count > 0 Then
                         ' Starts from an empty parent ID, so root departments are rows whose
                         ' parent field equals an empty string. DataTable.Select does not match a
@@ -179,7 +179,7 @@ Partial Public Class Show_TreeData
                 Case "Fee"
                     Dim dsFee As DataSet = Nothing
                     Dim FeeSql As String = "SELECT SUBJECTB_ID, SUBJECTB_CODE, SUBJECTB_NAME, SUBJECTB_PARENT_SUBJECT FROM TSUBJECT_BUDGET order by SUBJECTB_NAME"
-                    dsFee = DBBase.AppDB.getDataSet(sysParams, FeeSql, Nothing)
+                    dsFee = DBBase.AppDB.getDataSet(sysParams, FeeSql)
                     If dsFee.Tables(0).Rows.Count > 0 Then
                         getTreeViewFee(intRow, "", Nothing, "SUBJECTB_PARENT_SUBJECT", "SUBJECTB_NAME", "SUBJECTB_ID", "SUBJECTB_CODE", dsFee, ds, newTreeDataValue, "", "", "", "")
                     End If

@@ -193,7 +193,7 @@ Partial Public Class Show_TreeData
 
             ' Expense lines are loaded once for all contracts, leaving out bills flagged no or
             ' cancel, and are filtered in memory per item afterwards.
-            tds_Content = AppDB.getDataSet(sysParams, strSQLContent, Nothing)
+            tds_Content = AppDB.getDataSet(sysParams, strSQLContent)
             Dim vSUBJECTF_001 As String
             vSUBJECTF_001 = ""
             Dim vIndex_HT As Integer = 0
@@ -262,7 +262,7 @@ Partial Public Class Show_TreeData
                     ' contract. Quotes in the contract number are doubled so it stays inside the
                     ' SQL literal.
                     Dim strSQL_HTCBCSBHZ As String = "select BILL_EX_NUM003,BILL_NO from VBILL_FORM where BILL_APPLY='" & rowHT.Item("BILL_NO").ToString.Replace("'", "''") & "' and form_code='CBCSB-HZ'"
-                    ds_HTCBCSBHZ = AppDB.getDataSet(sysParams, strSQL_HTCBCSBHZ, Nothing)
+                    ds_HTCBCSBHZ = AppDB.getDataSet(sysParams, strSQL_HTCBCSBHZ)
                     ' With no CBCSB-HZ bill the rate stays 0 and vHT_BILLID stays empty. With
                     ' several, only the first row returned is used.
                     If ds_HTCBCSBHZ.Tables(0).Rows.Count > 0 Then
