@@ -100,14 +100,16 @@ Public Class VallevanTests
                       "L2 2月|50|0|0|0|50|0", "L3 差旅|50|0|0|0|50|0"}, New Report(ds, "TreeData_YSSJTJYD", "2032", "").Lines())
     End Sub
 
-    ' Departments Q0 > Q1, Q2 > Q3 and subjects KQ0 > KQ1, KQ2; budget rows by month (0 = the year).
+    ' Departments Q0 > Q1, Q2 > Q3 and subjects KQ0 > KQ1, KQ2 (put in once); budget rows by month (0 = the year).
+    Private Shared qPut As Boolean
     Private Shared Function QBudgets() As DataSet
-        Put("TDEPARTMENT", "DEPARTMENT_ID DEPARTMENT_CODE DEPARTMENT_NAME DEPARTMENT_PARENT_DEPT",
+        If Not qPut Then Put("TDEPARTMENT", "DEPARTMENT_ID DEPARTMENT_CODE DEPARTMENT_NAME DEPARTMENT_PARENT_DEPT",
             "Q0|90|Q总部||", "Q1|91|Q一部|Q0", "Q2|92|Q二部|Q0", "Q3|93|Q二部一组|Q2")
-        Put("TSUBJECT_BUDGET", "SUBJECTB_ID SUBJECTB_CODE SUBJECTB_NAME SUBJECTB_PARENT_SUBJECT", "KQ0|80|Q费用||", "KQ1|81|Q差旅|KQ0", "KQ2|82|Q办公|KQ0")
+        If Not qPut Then Put("TSUBJECT_BUDGET", "SUBJECTB_ID SUBJECTB_CODE SUBJECTB_NAME SUBJECTB_PARENT_SUBJECT", "KQ0|80|Q费用||", "KQ1|81|QA差旅|KQ0", "KQ2|82|QB办公|KQ0")
+        qPut = True
         Return Table("BUDGETD_DEPARTMENT DEPARTMENT_NAME BUDGETD_SUBJECT_BUDGET SUBJECTB_NAME BUDGETD_MONTH:n BUDGETD_AMOUNT:n BILL_NO BILL_REMARK",
-                     "Q1|Q一部|KQ1|Q差旅|0|1000|YS1|年度", "Q1|Q一部|KQ1|Q差旅|1|100|YS1|年度", "Q1|Q一部|KQ1|Q差旅|1|50|YS2|追加",
-                     "Q3|Q二部一组|KQ2|Q办公|0|400|YS3|年度", "Q3|Q二部一组|KQ2|Q办公|12|40|YS3|年度", "Q2|Q二部|KQ1|Q差旅|0|300|YS4|年度")
+                     "Q1|Q一部|KQ1|QA差旅|0|1000|YS1|年度", "Q1|Q一部|KQ1|QA差旅|1|100|YS1|年度", "Q1|Q一部|KQ1|QA差旅|1|50|YS2|追加",
+                     "Q3|Q二部一组|KQ2|QB办公|0|400|YS3|年度", "Q3|Q二部一组|KQ2|QB办公|12|40|YS3|年度", "Q2|Q二部|KQ1|QA差旅|0|300|YS4|年度")
     End Function
 
     ' A row's level, name and its year, January and December sums.
@@ -124,20 +126,20 @@ Public Class VallevanTests
                      {"Q总部", "Q一部", "Q二部(", "Q二部一组"}.Select(Function(n) Sums(d.Row(n))).ToArray())
         Assert.Equal("Fee", d.Button.Tag)
         Dim f As New Report(ds, "TreeData_YSSJTJ", "2033", "", "Fee")
-        Assert.Equal({"L1 Q费用(80) 1700/150/40", "L2 Q差旅(81) 1300/150/0", "L2 Q办公(82) 400/0/40"},
-                     {"Q费用", "Q差旅", "Q办公"}.Select(Function(n) Sums(f.Row(n))).ToArray())
+        Assert.Equal({"L1 Q费用(80) 1700/150/40", "L2 QA差旅(81) 1300/150/0", "L2 QB办公(82) 400/0/40"},
+                     {"Q费用", "QA差旅", "QB办公"}.Select(Function(n) Sums(f.Row(n))).ToArray())
         Assert.Equal("Dept", f.Button.Tag)
     End Sub
 
     <Fact>
     Public Sub V9_DrillDownAddsDepartmentsUnderTheSubjectThenItsBills()
         Dim f As New Report(QBudgets(), "TreeData_YSSJTJ", "2033", "", "Fee")
-        Dim subject As TreeGridNode = f.Row("Q差旅")
+        Dim subject As TreeGridNode = f.Row("QA差旅")
         f.Grid.CurrentCell = subject.Cells(0)
         f.Tree.show_Detail(f.Button.Tag.ToString())
         Dim rows = f.Grid.Rows.Cast(Of TreeGridNode)().ToList()
         Dim at As Integer = rows.IndexOf(subject)
-        Assert.Equal({"L2 Q差旅(81) 1300/150/0", "L3 Q一部 1000/150/0", "L3 Q二部 300/0/0", "L2 Q办公(82) 400/0/40"},
+        Assert.Equal({"L2 QA差旅(81) 1300/150/0", "L3 Q一部 1000/150/0", "L3 Q二部 300/0/0", "L2 QB办公(82) 400/0/40"},
                      rows.Skip(at).Take(4).Select(Function(n) Sums(n)).ToArray())
         Assert.Equal("nextDept|KQ1|Q1", rows(at + 1).Tag)
         Dim count As Integer = f.Grid.RowCount
