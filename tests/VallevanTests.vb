@@ -125,10 +125,12 @@ Public Class VallevanTests
         Assert.Equal({"L1 Q总部(90) 1700/150/40", "L2 Q一部(91) 1000/150/0", "L2 Q二部(92) 700/0/40", "L3 Q二部一组(93) 400/0/40"},
                      {"Q总部", "Q一部", "Q二部(", "Q二部一组"}.Select(Function(n) Sums(d.Row(n))).ToArray())
         Assert.Equal("Fee", d.Button.Tag)
-        Dim f As New Report(ds, "TreeData_YSSJTJ", "2033", "", "Fee")
+        ' The button's tag is the other view: the host builds it in the same grid.
+        d.Tree.ShowTreeData(Sys.Params(), ds, "TreeData_YSSJTJ", "2033", "", d.Button.Tag.ToString())
         Assert.Equal({"L1 Q费用(80) 1700/150/40", "L2 QA差旅(81) 1300/150/0", "L2 QB办公(82) 400/0/40"},
-                     {"Q费用", "QA差旅", "QB办公"}.Select(Function(n) Sums(f.Row(n))).ToArray())
-        Assert.Equal("Dept", f.Button.Tag)
+                     {"Q费用", "QA差旅", "QB办公"}.Select(Function(n) Sums(d.Row(n))).ToArray())
+        Assert.DoesNotContain(d.Lines(1), Function(l) l.Contains("Q总部"))
+        Assert.Equal("Dept", d.Button.Tag)
     End Sub
 
     <Fact>
