@@ -103,8 +103,9 @@ Public Class VallevanTests
     ' Departments Q0 > Q1, Q2 > Q3 and subjects KQ0 > KQ1, KQ2 (put in once); budget rows by month (0 = the year).
     Private Shared qPut As Boolean
     Private Shared Function QBudgets() As DataSet
-        If Not qPut Then Put("TDEPARTMENT", "DEPARTMENT_ID DEPARTMENT_CODE DEPARTMENT_NAME DEPARTMENT_PARENT_DEPT",
-            "Q0|90|Q总部||", "Q1|91|Q一部|Q0", "Q2|92|Q二部|Q0", "Q3|93|Q二部一组|Q2")
+        ' Inactive, so that lists of active departments stay as other tests expect; the tree lists all.
+        If Not qPut Then Put("TDEPARTMENT", "DEPARTMENT_ID DEPARTMENT_CODE DEPARTMENT_NAME DEPARTMENT_PARENT_DEPT DEPARTMENT_ACTIVE",
+            "Q0|90|Q总部||N", "Q1|91|Q一部|Q0|N", "Q2|92|Q二部|Q0|N", "Q3|93|Q二部一组|Q2|N")
         If Not qPut Then Put("TSUBJECT_BUDGET", "SUBJECTB_ID SUBJECTB_CODE SUBJECTB_NAME SUBJECTB_PARENT_SUBJECT", "KQ0|80|Q费用||", "KQ1|81|QA差旅|KQ0", "KQ2|82|QB办公|KQ0")
         qPut = True
         Return Table("BUDGETD_DEPARTMENT DEPARTMENT_NAME BUDGETD_SUBJECT_BUDGET SUBJECTB_NAME BUDGETD_MONTH:n BUDGETD_AMOUNT:n BILL_NO BILL_REMARK",
