@@ -6,10 +6,11 @@ Imports AC = AppClass
 
 Module AppClassJobs
 
-    ''' <summary>The host's sysParams, user U0001 unless given: this machine's SQL Server stand-in.</summary>
+    ''' <summary>The host's sysParams, user U0001 unless given.</summary>
     Function Params(Optional ByVal user As String = "U0001") As String()
-        Return New String() {"S0001", user, "Data Source=127.0.0.1,1433;Initial Catalog=ERP;User ID=sa;Password=sa",
-            AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c), "GB", "HSS01", "0", "http://127.0.0.1:8080/WebService.asmx"}
+        Dim p() As String = Program.SysParams()
+        p(1) = user
+        Return p
     End Function
 
     Function Run(ByVal job As String, ByVal args() As String) As Boolean

@@ -83,7 +83,7 @@ Module Vallevan
     End Function
 
     Function Params() As String()
-        Return New String() {"S0001", "U0001", "Data Source=127.0.0.1,1433;Initial Catalog=ERP;User ID=sa;Password=sa", AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c), "GB", "HSS01", "0", "http://127.0.0.1:8080/WebService.asmx"}
+        Return Program.SysParams()
     End Function
 
     ''' <summary>Puts one row in (replacing the row of the same key): "FIELD〓value" pairs, the key first.</summary>
