@@ -12,10 +12,10 @@ Public Class TDEPARTMENT
             Dim mCondItem As New ConditionItem
 
             mCondItem.FldName = "DEPARTMENT_ACTIVE"
-            mCondItem.FldDataType = FieldDataType.Str
+            mCondItem.FldDataType = FieldDataType.FldString
             mCondItem.FldValue = "Y"
-            mCondItem.CompareOp = CompareOp.Equ
-            mCondItem.LogicOp = LogicOp.AndOp
+            mCondItem.CompareOp = CompareOp.Equal
+            mCondItem.LogicOp = LogicOp.And
             mConds.Add(mCondItem)
 
             result = AppDB.QueryData(sysParams, mConds, mTable, "*", "", "")

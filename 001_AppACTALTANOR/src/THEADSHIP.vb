@@ -12,19 +12,19 @@ Public Class THEADSHIP
             Dim mCondItem As New ConditionItem
 
             mCondItem.FldName = "HEADSHIP_ACTIVE"
-            mCondItem.FldDataType = FieldDataType.Str
+            mCondItem.FldDataType = FieldDataType.FldString
             mCondItem.FldValue = "Y"
-            mCondItem.CompareOp = CompareOp.Equ
-            mCondItem.LogicOp = LogicOp.AndOp
+            mCondItem.CompareOp = CompareOp.Equal
+            mCondItem.LogicOp = LogicOp.And
             mConds.Add(mCondItem)
 
             If HEADSHIP_PARENT_HEADSHIP <> "" Then
                 mCondItem = New ConditionItem
                 mCondItem.FldName = "HEADSHIP_PARENT_HEADSHIP"
-                mCondItem.FldDataType = FieldDataType.Str
+                mCondItem.FldDataType = FieldDataType.FldString
                 mCondItem.FldValue = HEADSHIP_PARENT_HEADSHIP
-                mCondItem.CompareOp = CompareOp.Equ
-                mCondItem.LogicOp = LogicOp.AndOp
+                mCondItem.CompareOp = CompareOp.Equal
+                mCondItem.LogicOp = LogicOp.And
                 mConds.Add(mCondItem)
             End If
 

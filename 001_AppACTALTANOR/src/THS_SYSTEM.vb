@@ -14,10 +14,10 @@ Public Class THS_SYSTEM
             If HSS_SITE <> "" Then
                 mCondItem = New ConditionItem
                 mCondItem.FldName = "HSS_SITE"
-                mCondItem.FldDataType = FieldDataType.Str
+                mCondItem.FldDataType = FieldDataType.FldString
                 mCondItem.FldValue = HSS_SITE
-                mCondItem.CompareOp = CompareOp.Equ
-                mCondItem.LogicOp = LogicOp.AndOp
+                mCondItem.CompareOp = CompareOp.Equal
+                mCondItem.LogicOp = LogicOp.And
                 mConds.Add(mCondItem)
             End If
 

@@ -11,10 +11,10 @@ Public Class TROLE_OBJ
             Dim mCondItem As New ConditionItem
 
             mCondItem.FldName = "ROLEO_ROLE"
-            mCondItem.FldDataType = FieldDataType.Str
+            mCondItem.FldDataType = FieldDataType.FldString
             mCondItem.FldValue = ROLEO_ROLE
-            mCondItem.CompareOp = CompareOp.Equ
-            mCondItem.LogicOp = LogicOp.AndOp
+            mCondItem.CompareOp = CompareOp.Equal
+            mCondItem.LogicOp = LogicOp.And
             mConds.Add(mCondItem)
 
             result = AppDB.QueryData(sysParams, mConds, mTable, "*", "", "")

@@ -12,18 +12,18 @@ Public Class TROLE_USER
             Dim mCondItem As New ConditionItem
 
             mCondItem.FldName = "ROLEU_USER"
-            mCondItem.FldDataType = FieldDataType.Str
+            mCondItem.FldDataType = FieldDataType.FldString
             mCondItem.FldValue = userID
-            mCondItem.CompareOp = CompareOp.Equ
-            mCondItem.LogicOp = LogicOp.AndOp
+            mCondItem.CompareOp = CompareOp.Equal
+            mCondItem.LogicOp = LogicOp.And
             mConds.Add(mCondItem)
 
             mCondItem = New ConditionItem
             mCondItem.FldName = "ROLEU_SITE"
-            mCondItem.FldDataType = FieldDataType.Str
+            mCondItem.FldDataType = FieldDataType.FldString
             mCondItem.FldValue = sysParams(0)
-            mCondItem.CompareOp = CompareOp.Equ
-            mCondItem.LogicOp = LogicOp.AndOp
+            mCondItem.CompareOp = CompareOp.Equal
+            mCondItem.LogicOp = LogicOp.And
             mConds.Add(mCondItem)
 
             result = AppDB.QueryData(sysParams, mConds, mTable, "*", "", "")
@@ -41,18 +41,18 @@ Public Class TROLE_USER
             Dim mCondItem As New ConditionItem
 
             mCondItem.FldName = "ROLEU_ROLE"
-            mCondItem.FldDataType = FieldDataType.Str
+            mCondItem.FldDataType = FieldDataType.FldString
             mCondItem.FldValue = roleID
-            mCondItem.CompareOp = CompareOp.Equ
-            mCondItem.LogicOp = LogicOp.AndOp
+            mCondItem.CompareOp = CompareOp.Equal
+            mCondItem.LogicOp = LogicOp.And
             mConds.Add(mCondItem)
 
             mCondItem = New ConditionItem
             mCondItem.FldName = "ROLEU_SITE"
-            mCondItem.FldDataType = FieldDataType.Str
+            mCondItem.FldDataType = FieldDataType.FldString
             mCondItem.FldValue = sysParams(0)
-            mCondItem.CompareOp = CompareOp.Equ
-            mCondItem.LogicOp = LogicOp.AndOp
+            mCondItem.CompareOp = CompareOp.Equal
+            mCondItem.LogicOp = LogicOp.And
             mConds.Add(mCondItem)
 
             result = AppDB.QueryData(sysParams, mConds, mTable, "*", "", "")

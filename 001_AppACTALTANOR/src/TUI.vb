@@ -13,27 +13,27 @@ Public Class TUI
 
             If UI_MID <> "" Then
                 mCondItem.FldName = "UI_MID"
-                mCondItem.FldDataType = FieldDataType.Str
+                mCondItem.FldDataType = FieldDataType.FldString
                 mCondItem.FldValue = UI_MID
-                mCondItem.CompareOp = CompareOp.Equ
-                mCondItem.LogicOp = LogicOp.AndOp
+                mCondItem.CompareOp = CompareOp.Equal
+                mCondItem.LogicOp = LogicOp.And
                 mConds.Add(mCondItem)
             End If
 
             mCondItem = New ConditionItem
             mCondItem.FldName = "UI_TYPE"
-            mCondItem.FldDataType = FieldDataType.Str
+            mCondItem.FldDataType = FieldDataType.FldString
             mCondItem.FldValue = "('M','P','I')"
             mCondItem.CompareOp = CompareOp.In
-            mCondItem.LogicOp = LogicOp.AndOp
+            mCondItem.LogicOp = LogicOp.And
             mConds.Add(mCondItem)
 
             mCondItem = New ConditionItem
             mCondItem.FldName = "UI_DESCRIPTION"
-            mCondItem.FldDataType = FieldDataType.Str
+            mCondItem.FldDataType = FieldDataType.FldString
             mCondItem.FldValue = ""
             mCondItem.CompareOp = CompareOp.NotEquNull
-            mCondItem.LogicOp = LogicOp.AndOp
+            mCondItem.LogicOp = LogicOp.And
             mConds.Add(mCondItem)
 
             result = AppDB.QueryData(sysParams, mConds, mTable, "*", "", "")

@@ -13,10 +13,10 @@ Public Class TUSER
             Dim mCondItem As New ConditionItem
 
             mCondItem.FldName = "USER_CODE"
-            mCondItem.FldDataType = FieldDataType.Str
+            mCondItem.FldDataType = FieldDataType.FldString
             mCondItem.FldValue = usercode
-            mCondItem.CompareOp = CompareOp.Equ
-            mCondItem.LogicOp = LogicOp.AndOp
+            mCondItem.CompareOp = CompareOp.Equal
+            mCondItem.LogicOp = LogicOp.And
             mConds.Add(mCondItem)
 
             Dim ds As DataSet = AppDB.QueryData(sysParams, mConds, mTable, "", "", "")

@@ -11,10 +11,10 @@ Public Class TWBS_ACTION
             Dim mCondItem As New ConditionItem
 
             mCondItem.FldName = "BACTION_CODE"
-            mCondItem.FldDataType = FieldDataType.Str
+            mCondItem.FldDataType = FieldDataType.FldString
             mCondItem.FldValue = BACTION_CODE
-            mCondItem.CompareOp = CompareOp.Equ
-            mCondItem.LogicOp = LogicOp.AndOp
+            mCondItem.CompareOp = CompareOp.Equal
+            mCondItem.LogicOp = LogicOp.And
             mConds.Add(mCondItem)
 
             result = AppDB.QueryData(sysParams, mConds, mTable, "*", "", "")
@@ -33,10 +33,10 @@ Public Class TWBS_ACTION
             Dim mCondItem As New ConditionItem
 
             mCondItem.FldName = "BACTION_PC_ID"
-            mCondItem.FldDataType = FieldDataType.Str
+            mCondItem.FldDataType = FieldDataType.FldString
             mCondItem.FldValue = BACTION_PC_ID
-            mCondItem.CompareOp = CompareOp.Equ
-            mCondItem.LogicOp = LogicOp.AndOp
+            mCondItem.CompareOp = CompareOp.Equal
+            mCondItem.LogicOp = LogicOp.And
             mConds.Add(mCondItem)
 
             result = AppDB.QueryData(sysParams, mConds, mTable, "*", "", "")

@@ -10,20 +10,20 @@ Public Class TWBS_CONDITION_LIST
     Public Function Get_CONDITION_LIST(ByVal sysParams As String(), ByVal strCG_ID As String) As DataSet
         Dim Ds As DataSet = Nothing
         Try
-            Dim conditions As New DBBase.ConditionCollection
-            Dim condition As New DBBase.ConditionItem
+            Dim conditions As New DBCommon.ConditionCollection
+            Dim condition As New DBCommon.ConditionItem
             condition.FldName = "BCONDITION_L_CG_ID"
-            condition.FldDataType = DBBase.FieldDataType.FT_String
+            condition.FldDataType = DBCommon.FieldDataType.FldString
             condition.FldValue = strCG_ID
-            condition.CompareOp = DBBase.CompareOp.Eq
-            condition.LogicOp = DBBase.LogicOp.And_
+            condition.CompareOp = DBCommon.CompareOp.Equal
+            condition.LogicOp = DBCommon.LogicOp.And
             conditions.Add(condition)
-            condition = New DBBase.ConditionItem
+            condition = New DBCommon.ConditionItem
             condition.FldName = "BCONDITION_L_FLAG"
-            condition.FldDataType = DBBase.FieldDataType.FT_String
+            condition.FldDataType = DBCommon.FieldDataType.FldString
             condition.FldValue = "0"
-            condition.CompareOp = DBBase.CompareOp.Eq
-            condition.LogicOp = DBBase.LogicOp.And_
+            condition.CompareOp = DBCommon.CompareOp.Equal
+            condition.LogicOp = DBCommon.LogicOp.And
             conditions.Add(condition)
 
             ' Both conditions are joined with And_, so a row must match the group and have flag
@@ -78,13 +78,13 @@ Public Class TWBS_CONDITION_LIST
         Dim Ds As DataSet
         Dim Result As Integer = 0
         Try
-            Dim conditions As New DBBase.ConditionCollection
-            Dim condition As New DBBase.ConditionItem
+            Dim conditions As New DBCommon.ConditionCollection
+            Dim condition As New DBCommon.ConditionItem
             condition.FldName = "BCONDITION_L_ID"
-            condition.FldDataType = DBBase.FieldDataType.FT_String
+            condition.FldDataType = DBCommon.FieldDataType.FldString
             condition.FldValue = CONDITION_L_ID
-            condition.CompareOp = DBBase.CompareOp.Eq
-            condition.LogicOp = DBBase.LogicOp.And_
+            condition.CompareOp = DBCommon.CompareOp.Equal
+            condition.LogicOp = DBCommon.LogicOp.And
             conditions.Add(condition)
 
 
@@ -122,18 +122,18 @@ Public Class TWBS_CONDITION_LIST
             Conds = New ConditionCollection
             Cond = New ConditionItem
             Cond.FldName = "BCONDITION_L_CG_ID"
-            Cond.FldDataType = DBBase.FieldDataType.FT_String
+            Cond.FldDataType = DBCommon.FieldDataType.FldString
             Cond.FldValue = strCG_ID
-            Cond.CompareOp = DBBase.CompareOp.Eq
-            Cond.LogicOp = DBBase.LogicOp.And_
+            Cond.CompareOp = DBCommon.CompareOp.Equal
+            Cond.LogicOp = DBCommon.LogicOp.And
             Conds.Add(Cond)
 
             Cond = New ConditionItem
             Cond.FldName = "BCONDITION_L_FLAG"
-            Cond.FldDataType = DBBase.FieldDataType.FT_String
+            Cond.FldDataType = DBCommon.FieldDataType.FldString
             Cond.FldValue = "0"
-            Cond.CompareOp = DBBase.CompareOp.Eq
-            Cond.LogicOp = DBBase.LogicOp.And_
+            Cond.CompareOp = DBCommon.CompareOp.Equal
+            Cond.LogicOp = DBCommon.LogicOp.And
             Conds.Add(Cond)
 
             If Not booDesc Then

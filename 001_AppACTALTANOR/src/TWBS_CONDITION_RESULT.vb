@@ -9,20 +9,20 @@ Public Class TWBS_CONDITION_RESULT
     Public Function Get_CONDITION_RESULT(ByVal sysParams As String(), ByVal strCG_ID As String) As DataSet
         Dim Ds As DataSet = Nothing
         Try
-            Dim conditions As New DBBase.ConditionCollection
-            Dim condition As New DBBase.ConditionItem
+            Dim conditions As New DBCommon.ConditionCollection
+            Dim condition As New DBCommon.ConditionItem
             condition.FldName = "BCONDITION_R_CG_ID"
-            condition.FldDataType = DBBase.FieldDataType.FT_String
+            condition.FldDataType = DBCommon.FieldDataType.FldString
             condition.FldValue = strCG_ID
-            condition.CompareOp = DBBase.CompareOp.Eq
-            condition.LogicOp = DBBase.LogicOp.And_
+            condition.CompareOp = DBCommon.CompareOp.Equal
+            condition.LogicOp = DBCommon.LogicOp.And
             conditions.Add(condition)
-            condition = New DBBase.ConditionItem
+            condition = New DBCommon.ConditionItem
             condition.FldName = "BCONDITION_R_FLAG"
-            condition.FldDataType = DBBase.FieldDataType.FT_String
+            condition.FldDataType = DBCommon.FieldDataType.FldString
             condition.FldValue = "0"
-            condition.CompareOp = DBBase.CompareOp.Eq
-            condition.LogicOp = DBBase.LogicOp.And_
+            condition.CompareOp = DBCommon.CompareOp.Equal
+            condition.LogicOp = DBCommon.LogicOp.And
             conditions.Add(condition)
 
             ' Both conditions use And_, so a row must match the group and the flag.

@@ -12,15 +12,15 @@ Public Class TWBS_PC_HEADSHIP
     Public Function Get_PC_THEADSHIP(ByVal sysParams As String(), ByVal PC_HEADSHIP_PC_ID As String) As DataSet
         Dim ds As DataSet = Nothing
         Try
-            Dim conditions As New DBBase.ConditionCollection
-            Dim condition As New DBBase.ConditionItem
+            Dim conditions As New DBCommon.ConditionCollection
+            Dim condition As New DBCommon.ConditionItem
             If PC_HEADSHIP_PC_ID <> "" Then
-                condition = New DBBase.ConditionItem
+                condition = New DBCommon.ConditionItem
                 condition.FldName = "BPC_HEADSHIP_PC_ID"
-                condition.FldDataType = DBBase.FieldDataType.FT_String
+                condition.FldDataType = DBCommon.FieldDataType.FldString
                 condition.FldValue = PC_HEADSHIP_PC_ID
-                condition.CompareOp = DBBase.CompareOp.Eq
-                condition.LogicOp = DBBase.LogicOp.And_
+                condition.CompareOp = DBCommon.CompareOp.Equal
+                condition.LogicOp = DBCommon.LogicOp.And
                 conditions.Add(condition)
             End If
 
@@ -52,21 +52,21 @@ Public Class TWBS_PC_HEADSHIP
     Public Function Get_PC_THEADSHIP(ByVal sysParams As String(), ByVal PC_HEADSHIP_PC_ID As String, ByVal PC_HEADSHIP_HS_ID As String) As DataSet
         Dim ds As DataSet = Nothing
         Try
-            Dim conditions As New DBBase.ConditionCollection
-            Dim condition As New DBBase.ConditionItem
-            condition = New DBBase.ConditionItem
+            Dim conditions As New DBCommon.ConditionCollection
+            Dim condition As New DBCommon.ConditionItem
+            condition = New DBCommon.ConditionItem
             condition.FldName = "BPC_HEADSHIP_PC_ID"
-            condition.FldDataType = DBBase.FieldDataType.FT_String
+            condition.FldDataType = DBCommon.FieldDataType.FldString
             condition.FldValue = PC_HEADSHIP_PC_ID
-            condition.CompareOp = DBBase.CompareOp.Eq
-            condition.LogicOp = DBBase.LogicOp.And_
+            condition.CompareOp = DBCommon.CompareOp.Equal
+            condition.LogicOp = DBCommon.LogicOp.And
             conditions.Add(condition)
-            condition = New DBBase.ConditionItem
+            condition = New DBCommon.ConditionItem
             condition.FldName = "BPC_HEADSHIP_HS_ID"
-            condition.FldDataType = DBBase.FieldDataType.FT_String
+            condition.FldDataType = DBCommon.FieldDataType.FldString
             condition.FldValue = PC_HEADSHIP_HS_ID
-            condition.CompareOp = DBBase.CompareOp.Eq
-            condition.LogicOp = DBBase.LogicOp.And_
+            condition.CompareOp = DBCommon.CompareOp.Equal
+            condition.LogicOp = DBCommon.LogicOp.And
             conditions.Add(condition)
 
             ds = AppDB.QueryData(sysParams, conditions, mTable, "*", "", "")

@@ -15,61 +15,61 @@ Public Class TWBS_PROCESS
     Public Function Get_PROCESS(ByVal sysParams As String(), ByVal strType As String, ByVal BPROCESS_ID As String, ByVal SITE_ID As String, ByVal HSSYSTEM_ID As String, Optional ByVal selfBPROCESS_ID As String = "") As DataSet
         Dim Ds As DataSet = Nothing
         Try
-            Dim conditions As New DBBase.ConditionCollection
-            Dim condition As New DBBase.ConditionItem
+            Dim conditions As New DBCommon.ConditionCollection
+            Dim condition As New DBCommon.ConditionItem
             condition.FldName = "BPROCESS_FLAG"
-            condition.FldDataType = DBBase.FieldDataType.FT_Any
+            condition.FldDataType = DBCommon.FieldDataType.FldString
             condition.FldValue = "0"
-            condition.CompareOp = DBBase.CompareOp.NotEq
-            condition.LogicOp = DBBase.LogicOp.And_
+            condition.CompareOp = DBCommon.CompareOp.NotEqual
+            condition.LogicOp = DBCommon.LogicOp.And
             conditions.Add(condition)
             If strType <> "" Then
-                condition = New DBBase.ConditionItem
+                condition = New DBCommon.ConditionItem
                 condition.FldName = "BPROCESS_TYPE"
-                condition.FldDataType = DBBase.FieldDataType.FT_String
+                condition.FldDataType = DBCommon.FieldDataType.FldString
                 condition.FldValue = strType
-                condition.CompareOp = DBBase.CompareOp.Eq
-                condition.LogicOp = DBBase.LogicOp.And_
+                condition.CompareOp = DBCommon.CompareOp.Equal
+                condition.LogicOp = DBCommon.LogicOp.And
                 conditions.Add(condition)
             End If
             If BPROCESS_ID <> "" Then
-                condition = New DBBase.ConditionItem
+                condition = New DBCommon.ConditionItem
                 condition.FldName = "BPROCESS_ID"
-                condition.FldDataType = DBBase.FieldDataType.FT_String
+                condition.FldDataType = DBCommon.FieldDataType.FldString
                 condition.FldValue = BPROCESS_ID
                 ' In_ lets BPROCESS_ID carry more than one ID. How the list is split is up to
                 ' DBBase.
-                condition.CompareOp = DBBase.CompareOp.In_
-                condition.LogicOp = DBBase.LogicOp.And_
+                condition.CompareOp = DBCommon.CompareOp.In
+                condition.LogicOp = DBCommon.LogicOp.And
                 conditions.Add(condition)
             End If
             If selfBPROCESS_ID <> "" Then
-                condition = New DBBase.ConditionItem
+                condition = New DBCommon.ConditionItem
                 condition.FldName = "BPROCESS_ID"
-                condition.FldDataType = DBBase.FieldDataType.FT_String
+                condition.FldDataType = DBCommon.FieldDataType.FldString
                 condition.FldValue = selfBPROCESS_ID
                 ' NotIn removes the given process or processes from the result, which lets the
                 ' caller leave out the process being edited.
-                condition.CompareOp = DBBase.CompareOp.NotIn
-                condition.LogicOp = DBBase.LogicOp.And_
+                condition.CompareOp = DBCommon.CompareOp.NotIn
+                condition.LogicOp = DBCommon.LogicOp.And
                 conditions.Add(condition)
             End If
             If SITE_ID <> "" Then
-                condition = New DBBase.ConditionItem
+                condition = New DBCommon.ConditionItem
                 condition.FldName = "BPROCESS_SITE_ID"
-                condition.FldDataType = DBBase.FieldDataType.FT_String
+                condition.FldDataType = DBCommon.FieldDataType.FldString
                 condition.FldValue = SITE_ID
-                condition.CompareOp = DBBase.CompareOp.Eq
-                condition.LogicOp = DBBase.LogicOp.And_
+                condition.CompareOp = DBCommon.CompareOp.Equal
+                condition.LogicOp = DBCommon.LogicOp.And
                 conditions.Add(condition)
             End If
             If HSSYSTEM_ID <> "" Then
-                condition = New DBBase.ConditionItem
+                condition = New DBCommon.ConditionItem
                 condition.FldName = "BPROCESS_HSSYSTEM_ID"
-                condition.FldDataType = DBBase.FieldDataType.FT_String
+                condition.FldDataType = DBCommon.FieldDataType.FldString
                 condition.FldValue = HSSYSTEM_ID
-                condition.CompareOp = DBBase.CompareOp.Eq
-                condition.LogicOp = DBBase.LogicOp.And_
+                condition.CompareOp = DBCommon.CompareOp.Equal
+                condition.LogicOp = DBCommon.LogicOp.And
                 conditions.Add(condition)
             End If
             Ds = AppDB.QueryData(sysParams, conditions, mTable, "*", "", "")
@@ -103,21 +103,21 @@ Public Class TWBS_PROCESS
         Dim Ds As DataSet = Nothing
         Dim Result As String = ""
         Try
-            Dim conditions As New DBBase.ConditionCollection
-            Dim condition As New DBBase.ConditionItem
-            condition = New DBBase.ConditionItem
+            Dim conditions As New DBCommon.ConditionCollection
+            Dim condition As New DBCommon.ConditionItem
+            condition = New DBCommon.ConditionItem
             condition.FldName = "BPROCESS_ID"
-            condition.FldDataType = DBBase.FieldDataType.FT_String
+            condition.FldDataType = DBCommon.FieldDataType.FldString
             condition.FldValue = BPROCESS_ID
-            condition.CompareOp = DBBase.CompareOp.Eq
-            condition.LogicOp = DBBase.LogicOp.And_
+            condition.CompareOp = DBCommon.CompareOp.Equal
+            condition.LogicOp = DBCommon.LogicOp.And
             conditions.Add(condition)
-            condition = New DBBase.ConditionItem
+            condition = New DBCommon.ConditionItem
             condition.FldName = "BPROCESS_FLAG"
-            condition.FldDataType = DBBase.FieldDataType.FT_Any
+            condition.FldDataType = DBCommon.FieldDataType.FldString
             condition.FldValue = "0"
-            condition.CompareOp = DBBase.CompareOp.NotEq
-            condition.LogicOp = DBBase.LogicOp.And_
+            condition.CompareOp = DBCommon.CompareOp.NotEqual
+            condition.LogicOp = DBCommon.LogicOp.And
             conditions.Add(condition)
             Ds = AppDB.QueryData(sysParams, conditions, mTable, "*", "", "")
 
@@ -136,21 +136,21 @@ Public Class TWBS_PROCESS
         Dim Ds As DataSet
         Dim Result As String = ""
         Try
-            Dim conditions As New DBBase.ConditionCollection
-            Dim condition As New DBBase.ConditionItem
-            condition = New DBBase.ConditionItem
+            Dim conditions As New DBCommon.ConditionCollection
+            Dim condition As New DBCommon.ConditionItem
+            condition = New DBCommon.ConditionItem
             condition.FldName = "BPROCESS_NAME"
-            condition.FldDataType = DBBase.FieldDataType.FT_String
+            condition.FldDataType = DBCommon.FieldDataType.FldString
             condition.FldValue = PROCESS_NAME
-            condition.CompareOp = DBBase.CompareOp.Eq
-            condition.LogicOp = DBBase.LogicOp.And_
+            condition.CompareOp = DBCommon.CompareOp.Equal
+            condition.LogicOp = DBCommon.LogicOp.And
             conditions.Add(condition)
-            condition = New DBBase.ConditionItem
+            condition = New DBCommon.ConditionItem
             condition.FldName = "BPROCESS_FLAG"
-            condition.FldDataType = DBBase.FieldDataType.FT_Any
+            condition.FldDataType = DBCommon.FieldDataType.FldString
             condition.FldValue = "0"
-            condition.CompareOp = DBBase.CompareOp.NotEq
-            condition.LogicOp = DBBase.LogicOp.And_
+            condition.CompareOp = DBCommon.CompareOp.NotEqual
+            condition.LogicOp = DBCommon.LogicOp.And
             conditions.Add(condition)
             Ds = AppDB.QueryData(sysParams, conditions, mTable, "*", "", "")
             If Ds.Tables(0).Rows.Count > 0 Then
@@ -221,21 +221,21 @@ Public Class TWBS_PROCESS
     Public Function Get_PROCESSValue(ByVal sysParams As String(), ByVal BPROCESS_ID As String) As DataSet
         Dim ds As DataSet = Nothing
         Try
-            Dim conditions As New DBBase.ConditionCollection
-            Dim condition As New DBBase.ConditionItem
+            Dim conditions As New DBCommon.ConditionCollection
+            Dim condition As New DBCommon.ConditionItem
             condition.FldName = "BPROCESS_FLAG"
-            condition.FldDataType = DBBase.FieldDataType.FT_Any
+            condition.FldDataType = DBCommon.FieldDataType.FldString
             condition.FldValue = "0"
-            condition.CompareOp = DBBase.CompareOp.NotEq
-            condition.LogicOp = DBBase.LogicOp.And_
+            condition.CompareOp = DBCommon.CompareOp.NotEqual
+            condition.LogicOp = DBCommon.LogicOp.And
             conditions.Add(condition)
             If BPROCESS_ID <> "" Then
-                condition = New DBBase.ConditionItem
+                condition = New DBCommon.ConditionItem
                 condition.FldName = "BPROCESS_ID"
-                condition.FldDataType = DBBase.FieldDataType.FT_String
+                condition.FldDataType = DBCommon.FieldDataType.FldString
                 condition.FldValue = BPROCESS_ID
-                condition.CompareOp = DBBase.CompareOp.Eq
-                condition.LogicOp = DBBase.LogicOp.And_
+                condition.CompareOp = DBCommon.CompareOp.Equal
+                condition.LogicOp = DBCommon.LogicOp.And
                 conditions.Add(condition)
             End If
             ds = AppDB.QueryData(sysParams, conditions, mTable, "*", "", "")

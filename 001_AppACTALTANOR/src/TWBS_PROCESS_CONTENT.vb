@@ -10,21 +10,21 @@ Public Class TWBS_PROCESS_CONTENT
         Dim Ds As DataSet
         Dim Result As String = ""
         Try
-            Dim conditions As New DBBase.ConditionCollection
-            Dim condition As New DBBase.ConditionItem
+            Dim conditions As New DBCommon.ConditionCollection
+            Dim condition As New DBCommon.ConditionItem
             condition.FldName = "BPRECESS_C_CODE"
-            condition.FldDataType = DBBase.FieldDataType.FT_String
+            condition.FldDataType = DBCommon.FieldDataType.FldString
             condition.FldValue = BPRECESS_C_CODE
-            condition.CompareOp = DBBase.CompareOp.Eq
-            condition.LogicOp = DBBase.LogicOp.And_
+            condition.CompareOp = DBCommon.CompareOp.Equal
+            condition.LogicOp = DBCommon.LogicOp.And
             conditions.Add(condition)
 
-            Dim condition1 As New DBBase.ConditionItem
+            Dim condition1 As New DBCommon.ConditionItem
             condition1.FldName = "BPRECESS_C_PRECESS_ID"
-            condition1.FldDataType = DBBase.FieldDataType.FT_String
+            condition1.FldDataType = DBCommon.FieldDataType.FldString
             condition1.FldValue = BPRECESS_C_PRECESS_ID
-            condition1.CompareOp = DBBase.CompareOp.Eq
-            condition1.LogicOp = DBBase.LogicOp.And_
+            condition1.CompareOp = DBCommon.CompareOp.Equal
+            condition1.LogicOp = DBCommon.LogicOp.And
             conditions.Add(condition1)
 
             Ds = AppDB.QueryData(sysParams, conditions, mTable, "*", "", "")
@@ -45,14 +45,14 @@ Public Class TWBS_PROCESS_CONTENT
         Dim Ds As DataSet = Nothing
         Dim Result As String = ""
         Try
-            Dim conditions As New DBBase.ConditionCollection
-            Dim condition As New DBBase.ConditionItem
-            condition = New DBBase.ConditionItem
+            Dim conditions As New DBCommon.ConditionCollection
+            Dim condition As New DBCommon.ConditionItem
+            condition = New DBCommon.ConditionItem
             condition.FldName = "BPRECESS_C_ID"
-            condition.FldDataType = DBBase.FieldDataType.FT_String
+            condition.FldDataType = DBCommon.FieldDataType.FldString
             condition.FldValue = PRECESS_C_ID
-            condition.CompareOp = DBBase.CompareOp.Eq
-            condition.LogicOp = DBBase.LogicOp.And_
+            condition.CompareOp = DBCommon.CompareOp.Equal
+            condition.LogicOp = DBCommon.LogicOp.And
             conditions.Add(condition)
             Ds = AppDB.QueryData(sysParams, conditions, mTable, "*", "", "")
         Catch ex As Exception

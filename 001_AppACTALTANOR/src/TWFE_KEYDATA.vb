@@ -22,7 +22,7 @@ Public Class TWFE_KEYDATA
 
             If KEYDATA_ID <> "" Then
                 cond.FldName = "KEYDATA_ID"
-                cond.FldDataType = FieldDataType.String
+                cond.FldDataType = FieldDataType.FldString
                 cond.FldValue = KEYDATA_ID
                 cond.CompareOp = CompareOp.Equal
                 cond.LogicOp = LogicOp.And
@@ -32,7 +32,7 @@ Public Class TWFE_KEYDATA
             If strType <> "" Then
                 cond = New ConditionItem
                 cond.FldName = "KEYDATA_TYPE"
-                cond.FldDataType = FieldDataType.String
+                cond.FldDataType = FieldDataType.FldString
                 cond.FldValue = strType
                 cond.CompareOp = CompareOp.Equal
                 cond.LogicOp = LogicOp.And
@@ -42,7 +42,7 @@ Public Class TWFE_KEYDATA
             If strName <> "" Then
                 cond = New ConditionItem
                 cond.FldName = "KEYDATA_NAME"
-                cond.FldDataType = FieldDataType.String
+                cond.FldDataType = FieldDataType.FldString
                 cond.FldValue = strName
                 cond.CompareOp = CompareOp.Like
                 cond.LogicOp = LogicOp.And
@@ -94,7 +94,7 @@ Public Class TWFE_KEYDATA
             Dim cond As New ConditionItem
 
             cond.FldName = "KEYDATA_ID"
-            cond.FldDataType = FieldDataType.String
+            cond.FldDataType = FieldDataType.FldString
             cond.FldValue = strID
             cond.CompareOp = CompareOp.Equal
             cond.LogicOp = LogicOp.And
@@ -185,7 +185,7 @@ Public Class TWFE_KEYDATA
             Dim cond As New ConditionItem
 
             cond.FldName = "KEYDATA_NAME"
-            cond.FldDataType = FieldDataType.String
+            cond.FldDataType = FieldDataType.FldString
             cond.FldValue = KEYDATA_NAME
             cond.CompareOp = CompareOp.Equal
             cond.LogicOp = LogicOp.And
@@ -194,7 +194,7 @@ Public Class TWFE_KEYDATA
             If KEYDATA_ID <> "" Then
                 cond = New ConditionItem
                 cond.FldName = "KEYDATA_ID"
-                cond.FldDataType = FieldDataType.String
+                cond.FldDataType = FieldDataType.FldString
                 cond.FldValue = KEYDATA_ID
                 cond.CompareOp = CompareOp.Like
                 cond.LogicOp = LogicOp.And

@@ -27,7 +27,7 @@ Public Class VHEADSHIP_USER
             If USER_HEADSHIP.Trim <> "" Then
                 cond = New ConditionItem
                 cond.FldName = "USER_HEADSHIP"
-                cond.FldDataType = FieldDataType.String
+                cond.FldDataType = FieldDataType.FldString
                 cond.FldValue = USER_HEADSHIP.Trim
                 cond.CompareOp = CompareOp.Like
                 cond.LogicOp = LogicOp.And
@@ -62,7 +62,7 @@ Public Class VHEADSHIP_USER
 
             cond = New ConditionItem
             cond.FldName = "USER_ID"
-            cond.FldDataType = FieldDataType.String
+            cond.FldDataType = FieldDataType.FldString
             cond.FldValue = UserID
             cond.CompareOp = CompareOp.NotEqual
             cond.LogicOp = LogicOp.And

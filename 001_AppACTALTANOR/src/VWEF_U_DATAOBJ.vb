@@ -26,14 +26,14 @@ Public Class VWEF_U_DATAOBJ
 
             cond = New ConditionItem
             cond.FldName = "ROLEU_USER"
-            cond.FldDataType = FieldDataType.String
+            cond.FldDataType = FieldDataType.FldString
             cond.FldValue = USER_ID
             cond.CompareOp = CompareOp.Equal
             cond.LogicOp = LogicOp.And
             conds.Add(cond)
             cond = New ConditionItem
             cond.FldName = "ROLEO_OBJECT_CATALOG"
-            cond.FldDataType = FieldDataType.String
+            cond.FldDataType = FieldDataType.FldString
             cond.FldValue = strType
             cond.CompareOp = CompareOp.Equal
             cond.LogicOp = LogicOp.And
@@ -68,14 +68,14 @@ Public Class VWEF_U_DATAOBJ
 
             cond = New ConditionItem
             cond.FldName = "ROLEU_USER"
-            cond.FldDataType = FieldDataType.String
+            cond.FldDataType = FieldDataType.FldString
             cond.FldValue = USER_ID
             cond.CompareOp = CompareOp.Equal
             cond.LogicOp = LogicOp.And
             conds.Add(cond)
             cond = New ConditionItem
             cond.FldName = "ROLEO_OBJECT_CATALOG"
-            cond.FldDataType = FieldDataType.String
+            cond.FldDataType = FieldDataType.FldString
             cond.FldValue = strType
             cond.CompareOp = CompareOp.Equal
             cond.LogicOp = LogicOp.And
