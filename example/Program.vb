@@ -11,6 +11,7 @@ Module Program
         Dim rest() As String = args.Skip(1).ToArray()
         Try
             If ExApply.Run(job, rest) Then Return 0
+            If Actal.Run(job, rest) Then Return 0
         Catch ex As Exception
             Console.WriteLine("error: " & ex.ToString())
             Return 1
