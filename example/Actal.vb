@@ -1,6 +1,6 @@
 ' AppACTALTANOR's jobs, direct mode against the SQL Server stand-in: T1 login, T2 master-data lists,
 ' T3 roles and data rights, T4 workflow designer tables, T5 key data. Each job first puts in the rows
-' of data/actal.tsv (or the file named by ACTAL_ROWS) and prints what the classes return.
+' of data/actal.tsv and prints what the classes return.
 Imports App_AC_TALTANOR
 
 Module Actal
@@ -10,7 +10,7 @@ Module Actal
 
     Function Run(ByVal job As String, ByVal args() As String) As Boolean
         If Not {"T1", "T2", "T3", "T4", "T5"}.Contains(job) Then Return False
-        PutRows(If(Environment.GetEnvironmentVariable("ACTAL_ROWS"), IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data/actal.tsv")))
+        PutRows(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data/actal.tsv"))
         Dim a = Function(i As Integer, d As String) If(args.Length > i, args(i), d)
         Select Case job
             Case "T1" : T1(a(0, "zhang"), a(1, "secret"), a(2, "wrong"))
