@@ -305,6 +305,7 @@ Public Class Session
                         cols(i).BaseCol = Convert.ToString(s("BaseColumnName"))
                         cols(i).IsKey = s("IsKey") IsNot DBNull.Value AndAlso CBool(s("IsKey"))
                         cols(i).Identity = s("IsAutoIncrement") IsNot DBNull.Value AndAlso CBool(s("IsAutoIncrement"))
+                        cols(i).NotNull = s("AllowDBNull") IsNot DBNull.Value AndAlso Not CBool(s("AllowDBNull"))
                     Next
                 End If
                 While Not fmtOnly AndAlso r.Read()
