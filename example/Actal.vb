@@ -62,11 +62,11 @@ Module Actal
 
     Private Sub T3(ByVal user As String, ByVal catalog As String)
         Show("roles of " & user & " at " & P(0), New TROLE_USER().GetRoleByUser(P, user), "ROLEU_ROLE")
-        Show("users of R02 at " & P(0), New TROLE_USER().GetUserByRole(P, "R02"), "ROLEU_USER")
+        Show("users of R01 at " & P(0), New TROLE_USER().GetUserByRole(P, "R01"), "ROLEU_USER")
         DBBase.AppDB.DelData(P, "TROLE_OBJ", "ROLEO_OBJECT", "D01")
         Call New TROLE_OBJ().Add_ROLE_OBJ(P, "R01", P(0), "D01", "DEPT")
         Show("objects of R01 (D01 added)", New TROLE_OBJ().GetRoleOBJ(P, "R01"), "ROLEO_OBJECT", "ROLEO_OBJECT_CATALOG")
-        Show("VUSER_DATAOBJ " & user & "/" & catalog, New VUSER_DATAOBJ().Get_UserDataObj(P, user, catalog), "ROLEU_ROLE", "ROLEO_OBJECT")
+        Show("VUSER_DATAOBJ " & user & "/" & catalog, New VUSER_DATAOBJ().Get_UserDataObj(P, user, catalog), "ROLEO_ROLE", "ROLEO_OBJECT")
         Dim ids As String = New VWEF_U_DATAOBJ().Get_UserProcessID(P, user, catalog)
         Console.WriteLine("Get_UserProcessID = " & ids)
         Show("processes these rights open", If(ids = "", Nothing, New TWBS_PROCESS().Get_PROCESS(P, "", ids, "", "")), "BPROCESS_ID", "BPROCESS_NAME")
