@@ -14,7 +14,7 @@ Public Class Col
     Public IsDate As Boolean       ' declared date: read as text, parsed here
     Public Identity As Boolean
     Public IsKey As Boolean
-    Public NotNull As Boolean      ' declared NOT NULL (known in browse mode)
+    Public NotNull As Boolean      ' declared NOT NULL: SqlCommandBuilder leaves a null out of its INSERT
     Public BaseTable As String = ""
     Public BaseCol As String = ""
 End Class

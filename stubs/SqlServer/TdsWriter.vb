@@ -110,8 +110,8 @@ Public Class TdsWriter
         U16(cols.Length)
         For Each c As Col In cols
             I32(0)
-            ' nullable unless NOT NULL, updatability "unknown" (not read-only), identity
-            U16(&H8 Or If(c.NotNull, 0, &H1) Or If(c.Identity, &H10, 0))
+            ' nullable unless declared NOT NULL, updatability "unknown" (not read-only), identity
+            U16(If(c.NotNull, &H8, &H9) Or If(c.Identity, &H10, 0))
             B(c.Type)
             Select Case c.Type
                 Case NVarChar
