@@ -5,7 +5,7 @@ Imports App_AC_TALTANOR
 
 Module Actal
 
-    Private ReadOnly P() As String = {"S0001", "U0101", "Data Source=127.0.0.1,1433;Initial Catalog=ERP;User ID=sa;Password=sa",
+    Private ReadOnly P() As String = {"S0001", "UA101", "Data Source=127.0.0.1,1433;Initial Catalog=ERP;User ID=sa;Password=sa",
         AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c), "GB", "HSS01", "0", "http://127.0.0.1:8080/WebService.asmx"}
 
     Function Run(ByVal job As String, ByVal args() As String) As Boolean
@@ -14,10 +14,10 @@ Module Actal
         Dim a = Function(i As Integer, d As String) If(args.Length > i, args(i), d)
         Select Case job
             Case "T1" : T1(a(0, "zhang"), a(1, "secret"), a(2, "wrong"))
-            Case "T2" : T2(a(0, "S0001"), a(1, "HSS01"))
-            Case "T3" : T3(a(0, "U0101"), a(1, "PROCESS"))
-            Case "T4" : T4(a(0, "采购流程"))
-            Case "T5" : T5(a(0, "BILL"))
+            Case "T2" : T2(a(0, "S0091"), a(1, "HSA1"))
+            Case "T3" : T3(a(0, "UA101"), a(1, "PROCESS"))
+            Case "T4" : T4(a(0, "演示采购流程"))
+            Case "T5" : T5(a(0, "DEMO"))
         End Select
         Return True
     End Function
@@ -56,55 +56,55 @@ Module Actal
         Show("THS_SYSTEM of " & site, New THS_SYSTEM().Get_THS_SYSTEM(P, site), "HSS_ID", "HSS_NAME")
         Show("TAUDIT_TYPE active, " & site & "/" & hs, New TAUDIT_TYPE().Get_TAUDIT_TYPE(P, site, hs), "AUDIT_TYPE_CODE", "AUDIT_TYPE_NAME")
         Show("TDEPARTMENT active", New TDEPARTMENT().Get_DEPARTMENT(P), "DEPARTMENT_ID", "DEPARTMENT_NAME")
-        Show("THEADSHIP active under HS00", New THEADSHIP().Get_THEADSHIP(P, "HS00"), "HEADSHIP_ID", "HEADSHIP_NAME")
-        Show("TUI menu under UI00", New TUI().Get_TUI(P, "UI00"), "UI_ID", "UI_TYPE", "UI_DESCRIPTION")
+        Show("THEADSHIP active under HA0", New THEADSHIP().Get_THEADSHIP(P, "HA0"), "HEADSHIP_ID", "HEADSHIP_NAME")
+        Show("TUI menu under UA0", New TUI().Get_TUI(P, "UA0"), "UI_SID", "UI_TYPE", "UI_DESCRIPTION")
     End Sub
 
     Private Sub T3(ByVal user As String, ByVal catalog As String)
         Show("roles of " & user & " at " & P(0), New TROLE_USER().GetRoleByUser(P, user), "ROLEU_ROLE")
-        Show("users of R01 at " & P(0), New TROLE_USER().GetUserByRole(P, "R01"), "ROLEU_USER")
-        DBBase.AppDB.DelData(P, "TROLE_OBJ", "ROLEO_OBJECT", "D01")
-        Call New TROLE_OBJ().Add_ROLE_OBJ(P, "R01", P(0), "D01", "DEPT")
-        Show("objects of R01 (D01 added)", New TROLE_OBJ().GetRoleOBJ(P, "R01"), "ROLEO_OBJECT", "ROLEO_OBJECT_CATALOG")
+        Show("users of RA1 at " & P(0), New TROLE_USER().GetUserByRole(P, "RA1"), "ROLEU_USER")
+        DBBase.AppDB.DelData(P, "TROLE_OBJ", "ROLEO_OBJECT", "DA1")
+        Call New TROLE_OBJ().Add_ROLE_OBJ(P, "RA1", P(0), "DA1", "DEPT")
+        Show("objects of RA1 (DA1 added)", New TROLE_OBJ().GetRoleOBJ(P, "RA1"), "ROLEO_OBJECT", "ROLEO_OBJECT_CATALOG")
         Show("VUSER_DATAOBJ " & user & "/" & catalog, New VUSER_DATAOBJ().Get_UserDataObj(P, user, catalog), "ROLEO_ROLE", "ROLEO_OBJECT")
         Dim ids As String = New VWEF_U_DATAOBJ().Get_UserProcessID(P, user, catalog)
         Console.WriteLine("Get_UserProcessID = " & ids)
         Show("processes these rights open", If(ids = "", Nothing, New TWBS_PROCESS().Get_PROCESS(P, "", ids, "", "")), "BPROCESS_ID", "BPROCESS_NAME")
-        Show("VHEADSHIP_USER with headship HS01", New VHEADSHIP_USER().Get_THEADSHIP_USER(P, "%,HS01,%"), "USER_ID", "USER_NAME")
+        Show("VHEADSHIP_USER with headship HA1", New VHEADSHIP_USER().Get_THEADSHIP_USER(P, "HA1"), "USER_ID", "USER_NAME", "HEADSHIP_NAME")
         Show("users other than " & user, New VHEADSHIP_USER().Get_USERList(P, user), "USER_ID", "USER_NAME")
     End Sub
 
     Private Sub T4(ByVal name As String)
         Dim proc As New TWBS_PROCESS()
-        DBBase.AppDB.DelData(P, "TWBS_PROCESS", "BPROCESS_NAME", "请购流程")
+        DBBase.AppDB.DelData(P, "TWBS_PROCESS", "BPROCESS_NAME", "演示请购流程")
         DBBase.AppDB.DelData(P, "TWBS_PROCESS", "BPROCESS_NAME", name)
-        Dim id As String = proc.Add_PROCESS(P, "请购流程", "FEE", "A", "", "F01", "BILL", "1", "S0001", "HSS01", "<svg/>", "").Tables(0).Rows(0)("BPROCESS_ID").ToString()
-        Console.WriteLine("Add_PROCESS -> " & id & ", Get_PROCESS_ID(请购流程) = " & proc.Get_PROCESS_ID(P, "请购流程"))
-        proc.modify_P_Name(P, id, name, "FEE", "BILL", "S0001", "HSS01", "P901")
-        Show("FEE processes of S0001/HSS01 after renaming " & id, proc.Get_PROCESS(P, "FEE", "", "S0001", "HSS01"), "BPROCESS_ID", "BPROCESS_NAME", "BPROCESS_RELATION")
+        Dim id As String = proc.Add_PROCESS(P, "演示请购流程", "FEE", "A", "", "F01", "BILL", "1", "S0091", "HSA1", "<svg/>", "").Tables(0).Rows(0)("BPROCESS_ID").ToString()
+        Console.WriteLine("Add_PROCESS -> " & id & ", Get_PROCESS_ID(演示请购流程) = " & proc.Get_PROCESS_ID(P, "演示请购流程"))
+        proc.modify_P_Name(P, id, name, "FEE", "BILL", "S0091", "HSA1", "PA01")
+        Show("FEE processes of S0091/HSA1 after renaming " & id, proc.Get_PROCESS(P, "FEE", "", "S0091", "HSA1"), "BPROCESS_ID", "BPROCESS_NAME", "BPROCESS_RELATION")
         Dim pc As New TWBS_PROCESS_CONTENT()
-        Dim cid As String = pc.Get_PRECESS_C_ID(P, "N2", "P901")
-        Show("content N2 of P901 = " & cid, pc.Get_PC_Content(P, cid), "BPRECESS_C_CODE", "BPROCESS_C_NAME")
+        Dim cid As String = pc.Get_PRECESS_C_ID(P, "N2", "PA01")
+        Show("content N2 of PA01 = " & cid, pc.Get_PC_Content(P, cid), "BPRECESS_C_CODE", "BPROCESS_C_NAME")
         DBBase.AppDB.DelData(P, "TWBS_PC_HEADSHIP", "BPC_HEADSHIP_PC_ID", cid)
         DBBase.AppDB.DelData(P, "TWBS_ACTION", "BACTION_PC_ID", cid)
         Dim hs As New TWBS_PC_HEADSHIP()
-        hs.Add_PC_HEADSHIP(P, cid, "HS01")
-        hs.Add_PC_HEADSHIP(P, cid, "HS00")
+        hs.Add_PC_HEADSHIP(P, cid, "HA1")
+        hs.Add_PC_HEADSHIP(P, cid, "HA0")
         Show("headships of " & cid, hs.Get_PC_THEADSHIP(P, cid), "BPC_HEADSHIP_ID", "BPC_HEADSHIP_HS_ID")
         Dim act As New TWBS_ACTION()
         act.Add_TWBS_ACTION(P, "AGREE01", cid, "同意", "AGREE", "Y", "N", "请审批", "")
         act.Add_TWBS_ACTION(P, "BACK01", cid, "退回", "BACK", "Y", "Y", "已退回", "")
         Show("actions of " & cid, act.Get_BACTION_PC_ID(P, cid), "BACTION_ID", "BACTION_CODE", "BACTION_NAME")
         Dim cl As New TWBS_CONDITION_LIST()
-        Show("conditions of G901", cl.Get_CONDITION_LIST(P, "G901"), "BCONDITION_L_ID", "BCONDITION_L_INDEX", "BCONDITION_L_NAME")
-        cl.modAuto_CL_Index(P, "G901")
-        Show("re-indexed", cl.Get_CONDITION_LIST(P, "G901"), "BCONDITION_L_ID", "BCONDITION_L_INDEX", "BCONDITION_L_NAME")
-        cl.modify_CL_FlagAndIndex(P, "L902", "0", "1")
-        cl.modAuto_CL_Index(P, "G901", True)
-        Show("L902 moved to 1, re-indexed", cl.Get_CONDITION_LIST(P, "G901"), "BCONDITION_L_ID", "BCONDITION_L_INDEX", "BCONDITION_L_NAME")
-        Show("results of G901", New TWBS_CONDITION_RESULT().Get_CONDITION_RESULT(P, "G901"), "BCONDITION_R_ID", "BCONDITION_R_VALUE")
+        Show("conditions of GA01", cl.Get_CONDITION_LIST(P, "GA01"), "BCONDITION_L_ID", "BCONDITION_L_INDEX", "BCONDITION_L_NAME")
+        cl.modAuto_CL_Index(P, "GA01")
+        Show("re-indexed", cl.Get_CONDITION_LIST(P, "GA01"), "BCONDITION_L_ID", "BCONDITION_L_INDEX", "BCONDITION_L_NAME")
+        cl.modify_CL_FlagAndIndex(P, "LA02", "0", "1")
+        cl.modAuto_CL_Index(P, "GA01", True)
+        Show("LA02 moved to 1, re-indexed", cl.Get_CONDITION_LIST(P, "GA01"), "BCONDITION_L_ID", "BCONDITION_L_INDEX", "BCONDITION_L_NAME")
+        Show("results of GA01", New TWBS_CONDITION_RESULT().Get_CONDITION_RESULT(P, "GA01"), "BCONDITION_R_ID", "BCONDITION_R_VALUE")
         proc.modify_P_Flag(P, id, "0")
-        Show("FEE processes after hiding " & id, proc.Get_PROCESS(P, "FEE", "", "S0001", "HSS01"), "BPROCESS_ID", "BPROCESS_NAME")
+        Show("FEE processes after hiding " & id, proc.Get_PROCESS(P, "FEE", "", "S0091", "HSA1"), "BPROCESS_ID", "BPROCESS_NAME")
     End Sub
 
     Private Sub T5(ByVal type As String)
