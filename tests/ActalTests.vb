@@ -98,7 +98,7 @@ Public Class ActalTests
         Assert.Equal(id, proc.Get_PROCESS_ID(p, "T4请购流程"))
         proc.modify_P_Name(p, id, "T4采购流程", "T4", "BILL", "S4001", "H4001", "R")
         Assert.Equal("", proc.Get_PROCESS_ID(p, "T4请购流程"))
-        Assert.Equal("采购流程|R|<svg/>", proc.Get_PROCESS_Content(p, id).Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) r("BPROCESS_NAME") & "|" & r("BPROCESS_RELATION") & "|" & r("BPROCESS_CONTENT")).Single())
+        Assert.Equal("T4采购流程|R|<svg/>", proc.Get_PROCESS_Content(p, id).Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) r("BPROCESS_NAME") & "|" & r("BPROCESS_RELATION") & "|" & r("BPROCESS_CONTENT")).Single())
         Assert.Equal(id, Col(proc.Get_PROCESS(p, "T4", "", "S4001", "H4001"), "BPROCESS_ID"))
         Assert.Equal("", Col(proc.Get_PROCESS(p, "T4", "", "S4001", "H4001", "('" & id & "')"), "BPROCESS_ID"))
 
