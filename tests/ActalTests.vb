@@ -2,11 +2,27 @@ Imports App_AC_TALTANOR
 Imports Xunit
 
 ' T1-T5: AppACTALTANOR's table classes against the SQL Server stand-in, direct mode. Each test puts
-' in its own rows (keys unique to the test) through AppDB.AddNew, as the host's screens do.
+' in its own rows (keys unique to the test) through AppDB.AddNew, as the host's screens do, and
+' deletes them afterwards, so that other parts' tests count the tables as their rows left them.
 Public Class ActalTests
+    Implements IDisposable
 
-    Private Shared Sub Put(ByVal table As String, ParamArray ByVal fields() As String)
+    Private ReadOnly madeRows As New List(Of String())
+
+    Private Sub Put(ByVal table As String, ParamArray ByVal fields() As String)
         DBBase.AppDB.AddNew(Sys.Params(), table, "", fields)
+        Made(table, fields(0).Split("〓"c))
+    End Sub
+
+    ' Rows to delete after the test: those of table whose field (key(0)) holds key(1).
+    Private Sub Made(ByVal table As String, ByVal key() As String)
+        madeRows.Add({table, key(0), key(1)})
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each m() As String In madeRows
+            DBBase.AppDB.DelData(Sys.Params(), m(0), m(1), m(2))
+        Next
     End Sub
 
     Private Shared Function Col(ByVal ds As DataSet, ByVal name As String) As String
@@ -39,11 +55,11 @@ Public Class ActalTests
         Put("TDEPARTMENT", "DEPARTMENT_ID〓D2002", "DEPARTMENT_ACTIVE〓N")
         Put("THEADSHIP", "HEADSHIP_ID〓HS2001", "HEADSHIP_PARENT_HEADSHIP〓HS2000", "HEADSHIP_ACTIVE〓Y")
         Put("THEADSHIP", "HEADSHIP_ID〓HS2002", "HEADSHIP_PARENT_HEADSHIP〓HS2000", "HEADSHIP_ACTIVE〓N")
-        Put("TUI", "UI_SITE〓S0001", "UI_MID〓M2000", "UI_SID〓UI2001", "UI_TYPE〓M", "UI_DESCRIPTION〓单据")
-        Put("TUI", "UI_SITE〓S0001", "UI_MID〓M2000", "UI_SID〓UI2002", "UI_TYPE〓B", "UI_DESCRIPTION〓按钮")
-        Put("TUI", "UI_SITE〓S0001", "UI_MID〓M2000", "UI_SID〓UI2003", "UI_TYPE〓P")
-        Put("TUI", "UI_SITE〓S0001", "UI_MID〓M2000", "UI_SID〓UI2004", "UI_TYPE〓I", "UI_DESCRIPTION〓")
-        Put("TUI", "UI_SITE〓S0001", "UI_MID〓M2009", "UI_SID〓UI2005", "UI_TYPE〓I", "UI_DESCRIPTION〓其他")
+        Put("TUI", "UI_SID〓UI2001", "UI_SITE〓S0001", "UI_MID〓M2000", "UI_TYPE〓M", "UI_DESCRIPTION〓单据")
+        Put("TUI", "UI_SID〓UI2002", "UI_SITE〓S0001", "UI_MID〓M2000", "UI_TYPE〓B", "UI_DESCRIPTION〓按钮")
+        Put("TUI", "UI_SID〓UI2003", "UI_SITE〓S0001", "UI_MID〓M2000", "UI_TYPE〓P")
+        Put("TUI", "UI_SID〓UI2004", "UI_SITE〓S0001", "UI_MID〓M2000", "UI_TYPE〓I", "UI_DESCRIPTION〓")
+        Put("TUI", "UI_SID〓UI2005", "UI_SITE〓S0001", "UI_MID〓M2009", "UI_TYPE〓I", "UI_DESCRIPTION〓其他")
         Assert.Contains("S2001", Col(New TSITE().Get_TSITE(p), "SITE_ID"))
         Assert.Equal("H2001", Col(New THS_SYSTEM().Get_THS_SYSTEM(p, "S2001"), "HSS_ID"))
         Assert.Equal("A2001", Col(New TAUDIT_TYPE().Get_TAUDIT_TYPE(p, "S2001", "H2001"), "AUDIT_TYPE_CODE"))
@@ -66,6 +82,7 @@ Public Class ActalTests
         Put("TWBS_PROCESS", "BPROCESS_ID〓P3001", "BPROCESS_FLAG〓1")
         Put("TWBS_PROCESS", "BPROCESS_ID〓P3002", "BPROCESS_FLAG〓1")
         Put("TWBS_PROCESS", "BPROCESS_ID〓P3003", "BPROCESS_FLAG〓1")
+        Made("TROLE_OBJ", {"ROLEO_ROLE", "R3001"})
         Call New TROLE_OBJ().Add_ROLE_OBJ(p, "R3001", "S0001", "P3001", "PROCESS")
         Call New TROLE_OBJ().Add_ROLE_OBJ(p, "R3001", "S0001", "P3002", "PROCESS")
         Call New TROLE_OBJ().Add_ROLE_OBJ(p, "R3001", "S0001", "D3001", "DEPT")
@@ -94,6 +111,9 @@ Public Class ActalTests
     Public Sub T4_DesignerAddsRenamesAndHidesAProcessWithItsParts()
         Dim p() As String = Sys.Params()
         Dim proc As New TWBS_PROCESS()
+        Made("TWBS_PC_HEADSHIP", {"BPC_HEADSHIP_PC_ID", "C4001"})
+        Made("TWBS_ACTION", {"BACTION_PC_ID", "C4001"})
+        Made("TWBS_PROCESS", {"BPROCESS_TYPE", "T4"})
         Dim id As String = proc.Add_PROCESS(p, "T4请购流程", "T4", "C", "", "F1", "BILL", "1", "S4001", "H4001", "<svg/>", "").Tables(0).Rows(0)("BPROCESS_ID").ToString()
         Assert.Equal(id, proc.Get_PROCESS_ID(p, "T4请购流程"))
         proc.modify_P_Name(p, id, "T4采购流程", "T4", "BILL", "S4001", "H4001", "R")
@@ -156,6 +176,7 @@ Public Class ActalTests
     Public Sub T5_KeyDataIsAddedChangedAndRead()
         Dim p() As String = Sys.Params()
         Dim kd As New TWFE_KEYDATA()
+        Made("TWFE_KEYDATA", {"KEYDATA_TYPE", "T5BILL"})
         Dim id As String = kd.AddKeyData(p, "T5金额", "AMOUNT", "T5BILL", "", "金额", "BILL_AMOUNT", "N", "", "", "", "TBILL", "", "", "").Tables(0).Rows(0)("KEYDATA_ID").ToString()
         kd.AddKeyData(p, "T5部门", "DEPT", "T5BILL", "", "部门", "BILL_DEPT", "S", "", "", "", "TBILL", "", "", "")
         Assert.Equal(id, kd.Get_KEYDATA_ID(p, "T5金额"))
