@@ -5,8 +5,7 @@ Imports App_AC_TALTANOR
 
 Module Actal
 
-    Private ReadOnly P() As String = {"S0001", "UA101", "Data Source=127.0.0.1,1433;Initial Catalog=ERP;User ID=sa;Password=sa",
-        AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c), "GB", "HSS01", "0", "http://127.0.0.1:8080/WebService.asmx"}
+    Private ReadOnly P() As String = Program.SysParams()
 
     Function Run(ByVal job As String, ByVal args() As String) As Boolean
         If Not {"T1", "T2", "T3", "T4", "T5"}.Contains(job) Then Return False
