@@ -8,9 +8,9 @@ Imports DBCommon
 Module BillJobs
 
     Private Function Params(ByVal args() As String) As String()
-        Dim mode As String = If(args.Contains("cs"), "1", "0")
-        Return New String() {"S0001", "U0001", "Data Source=127.0.0.1,1433;Initial Catalog=ERP;User ID=sa;Password=sa",
-            AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c), "GB", "HSS01", mode, "http://127.0.0.1:8080/WebService.asmx"}
+        Dim sp() As String = Program.SysParams()
+        If args.Contains("cs") Then sp(6) = "1"
+        Return sp
     End Function
 
     Private Function Input(ByVal args() As String, ByVal name As String) As String
@@ -49,9 +49,9 @@ Module BillJobs
             Case "B4"
                 Dim template As String = Input(args, "autobill.xml")
                 Dim auto As New AutoBill()
-                auto.dowith_AutoBill(sp, template, "B-TEMPLATE", "FV02", "T-C", Nothing)
+                auto.dowith_AutoBill(sp, Numbered(template, "A" & Now.ToString("HHmmssfff")), "B-TEMPLATE", "FV02", "T-C", Nothing)
                 Show(sp, "TBILL", "BILL_SIGN_TYPE", "AUTO")
-                Print(AppDB.getDataSet(sp, "select BILLC_BILL_ID, BILLC_SEQ, BILLC_USER, BILLC_AMOUNT from TBILL_CONTENT where BILLC_BILL_ID in (select BILL_ID from TBILL where BILL_SIGN_TYPE='AUTO')"), "TBILL_CONTENT")
+                Print(AppDB.getDataSet(sp, "select BILLC_ID, BILLC_BILL_ID, BILLC_USER, BILLC_AMOUNT from TBILL_CONTENT where BILLC_BILL_ID in (select BILL_ID from TBILL where BILL_SIGN_TYPE='AUTO')"), "TBILL_CONTENT")
                 Print(AppDB.getDataSet(sp, "select BILLD_ID, BILLD_BILL_ID, BILLD_FORMV_ID, BILLD_CREATE_USER from TBILL_DATA"), "TBILL_DATA")
             Case "B5"
                 Console.WriteLine("GenerateBillNo: " & BillNoGenerator.GenerateBillNo(sp, "HSS01", Nothing))
@@ -67,7 +67,7 @@ Module BillJobs
                 budget.insert_Budget_Data(sp, Input(args, "budget.xml"), "B-BUDGET-2024")
                 Print(AppDB.getDataSet(sp, "select BUDGETD_ID, BUDGETD_BILL_ID, BUDGETD_HSS, BUDGETD_DEPARTMENT, BUDGETD_PROJECT, BUDGETD_YEAR, BUDGETD_MONTH, BUDGETD_SUBJECT_BUDGET, BUDGETD_AMOUNT, BUDGETD_BUDGET, BUDGETD_CREATE_USER from TBUDGET_DATA where BUDGETD_BILL_ID='B-BUDGET-2024'"), "TBUDGET_DATA")
             Case "B7"
-                ' 行政部's 2024 budgets: 差旅费 (F01, rigid) 1000, 办公费 (F02, soft) 200. A bill of 700
+                ' 财务部's 2024 budgets: 差旅费 (F01, rigid) 1000, 办公费 (F02, soft) 200. A bill of 700
                 ' on 差旅费 is submitted, then one of 400 more, then one of 250 on 办公费; the host
                 ' stores the budget lines each submit returns, and checks the last two.
                 Dim xml As String = Input(args, "bill.xml")
@@ -78,7 +78,7 @@ Module BillJobs
                     Console.WriteLine("BudgetControlJudge " & id & ": " & control.BudgetControlJudge(sp, id, note, Nothing))
                     Console.WriteLine("  " & note)
                 Next
-                Print(control.GetBudgetData(sp, "HSS01", "1", "3", #3/15/2024#, "SB01", "D01", "", "", False, Nothing), "GetBudgetData 差旅费 行政部 2024")
+                Print(control.GetBudgetData(sp, "HSS01", "1", "3", #3/15/2024#, "SB01", "D01", "", "", False, Nothing), "GetBudgetData 差旅费 财务部 2024")
         End Select
         Return True
     End Function
@@ -89,6 +89,7 @@ Module BillJobs
     Private Function Submit(ByVal sp() As String, ByRef xml As String, ByVal booBudget As String, Optional ByVal storeBudget As Boolean = False) As String
         Dim id As String = "", saved As String = ""
         BillDowith.BillAdd(sp, "", xml, "", "FV01", "T-C", id, saved, "", "", "", Nothing)
+        saved = Numbered(saved, id)
         AppDB.ExecuteSql(sp, "insert into TBILL_ATTACHMENT_TEMP (BILLATT_ID, BILLATT_BILL_ID, BILLATT_NAME, BILLATT_PATH) values ('A" & id & "', '" & id & "', '发票.pdf', 'upload/" & id & "/发票.pdf')")
         Dim tip As String = "", ok As Boolean
         Dim ds As DataSet = New BillDowith().BillSubmit(sp, id, saved, False, True, tip, ok, "", "T-C", booBudget, "NEW", "", Nothing)
@@ -103,6 +104,19 @@ Module BillJobs
             Print(lines, "  TBILL_BUDGET stored")
         End If
         Return id
+    End Function
+
+    ' The XML with its content lines numbered prefix-1, prefix-2, ... (BILLC_ID, as the form numbers
+    ' the lines of a new bill).
+    Private Function Numbered(ByVal xml As String, ByVal prefix As String) As String
+        Dim doc As New Xml.XmlDocument()
+        doc.LoadXml(xml)
+        Dim n As Integer = 0
+        For Each line As Xml.XmlNode In doc.SelectNodes("//XmlData/SaveTable/TBILL_CONTENT/BILLC_ID")
+            n += 1
+            line.InnerText = prefix & "-" & n
+        Next
+        Return doc.OuterXml
     End Function
 
     ' The bill XML with its first content line only, on the given fee and amount.

@@ -22,10 +22,10 @@ Module Bills
     ' A bill's form XML: the TBILL node and one TBILL_CONTENT node per fee and amount.
     Function BillXml(ByVal dept As String, ByVal user As String, ByVal hss As String, ByVal ParamArray lines() As Object) As String
         Dim x As New Text.StringBuilder("<XmlData><SaveTable><TBILL><BILL_ID></BILL_ID><BILL_NO></BILL_NO>")
-        x.AppendFormat("<BILL_USER>{0}</BILL_USER><BILL_DEPARTMENT>{1}</BILL_DEPARTMENT><BILL_PROJECT>P01</BILL_PROJECT><BILL_HS_SYSTEM>{2}</BILL_HS_SYSTEM>", user, dept, hss)
+        x.AppendFormat("<BILL_USER>{0}</BILL_USER><BILL_DEPARTMENT>{1}</BILL_DEPARTMENT><BILL_PROJECT>PJ01</BILL_PROJECT><BILL_HS_SYSTEM>{2}</BILL_HS_SYSTEM>", user, dept, hss)
         x.Append("<BILL_AMOUNT>1</BILL_AMOUNT><BILL_BUDGET_DATE>2024-03-15</BILL_BUDGET_DATE><BILL_BARCODE></BILL_BARCODE></TBILL>")
         For i As Integer = 0 To lines.Length - 1 Step 2
-            x.AppendFormat("<TBILL_CONTENT><BILLC_BILL_ID></BILLC_BILL_ID><BILLC_SEQ>{0}</BILLC_SEQ><BILLC_USER></BILLC_USER><BILLC_DEPARTMENT></BILLC_DEPARTMENT><BILLC_PROJECT></BILLC_PROJECT>", i \ 2 + 1)
+            x.AppendFormat("<TBILL_CONTENT><BILLC_ID>{0}</BILLC_ID><BILLC_BILL_ID></BILLC_BILL_ID><BILLC_USER></BILLC_USER><BILLC_DEPARTMENT></BILLC_DEPARTMENT><BILLC_PROJECT></BILLC_PROJECT>", Guid.NewGuid().ToString("N"))
             x.AppendFormat("<BILLC_HANDLER_DATE>2024-03-15</BILLC_HANDLER_DATE><BILLC_SUBJECT_FEE>{0}</BILLC_SUBJECT_FEE><BILLC_FACT_DATE>2024-03-12</BILLC_FACT_DATE>", lines(i))
             x.AppendFormat("<BILLC_AMOUNT>{0}</BILLC_AMOUNT><BILLC_CURR_AMOUNT>{0}</BILLC_CURR_AMOUNT><BILLC_ACC_CURR_AMOUNT>0</BILLC_ACC_CURR_AMOUNT></TBILL_CONTENT>", lines(i + 1))
         Next
@@ -42,18 +42,18 @@ Module Bills
         Return New BillDowith().BillSubmit(Sys.Params(mode), id, xml, False, True, tip, ok, "", "T-C", booBudget, "NEW", "", Nothing)
     End Function
 
-    ' A subject of its own (type 1: by department, roll 0, by year) with a 2024 budget for dept.
+    ' A subject of its own (type 1: by department, roll 0, by year) with a 2024 budget for dept;
+    ' each test has its own subject, so that its budgets and spending meet no other test's.
     Sub AddBudget(ByVal subject As String, ByVal fee As String, ByVal rigid As String, ByVal dept As String, ByVal amount As Decimal)
         Exec("insert into TSUBJECT_BUDGET (SUBJECTB_ID, SUBJECTB_NAME, SUBJECTB_TYPE, SUBJECTB_RIGID, SUBJECTB_ROLL, SUBJECTB_CONTROL_MODE) values ('" & subject & "', '" & subject & "科目', '1', '" & rigid & "', 0, '3')")
         Exec("insert into TSUBJECT_FEE (SUBJECTF_ID, SUBJECTF_NAME, SUBJECTF_SUB_BUDGET) values ('" & fee & "', '" & fee & "', '" & subject & "')")
-        Exec("insert into TDEPARTMENT (DEPARTMENT_ID, DEPARTMENT_NAME) values ('" & dept & "', '" & dept & "部')")
-        Exec("insert into TBUDGET_DATA (BUDGETD_HSS, BUDGETD_DEPARTMENT, BUDGETD_PROJECT, BUDGETD_YEAR, BUDGETD_MONTH, BUDGETD_SUBJECT_BUDGET, BUDGETD_AMOUNT, BUDGETD_FLAG, BUDGETD_BUDGET) values ('HSS01', '" & dept & "', 'P01', 2024, 0, '" & subject & "', " & amount & ", '', 'BC01')")
+        Exec("insert into TBUDGET_DATA (BUDGETD_HSS, BUDGETD_DEPARTMENT, BUDGETD_PROJECT, BUDGETD_YEAR, BUDGETD_MONTH, BUDGETD_SUBJECT_BUDGET, BUDGETD_AMOUNT, BUDGETD_FLAG, BUDGETD_BUDGET) values ('HSS01', '" & dept & "', 'PJ01', 2024, 0, '" & subject & "', " & amount & ", '', 'BC01')")
     End Sub
 
     ' A submitted bill (flag NEW) of dept with one stored budget line, as the host stores them.
     Sub BillWithLine(ByVal id As String, ByVal flag As String, ByVal subject As String, ByVal dept As String, ByVal amount As Decimal)
         Exec("insert into TBILL (BILL_ID, BILL_SITE, BILL_HS_SYSTEM, BILL_FLAG, BILL_USER, BILL_DEPARTMENT, BILL_BUDGET_DATE) values ('" & id & "', 'S0001', 'HSS01', '" & flag & "', 'U0001', '" & dept & "', '2024-03-15')")
-        Exec("insert into TBILL_BUDGET (BILLB_BILL_ID, BILLB_SEQ, BILLB_USER, BILLB_DEPARTMENT, BILLB_PROJECT, BILLB_SUBJECT_BUDGET, BILLB_AMOUNT) values ('" & id & "', 1, 'U0001', '" & dept & "', 'P01', '" & subject & "', " & amount & ")")
+        Exec("insert into TBILL_BUDGET (BILLB_ID, BILLB_BILL_ID, BILLB_USER, BILLB_DEPARTMENT, BILLB_PROJECT, BILLB_SUBJECT_BUDGET, BILLB_AMOUNT) values ('" & id & "-1', '" & id & "', 'U0001', '" & dept & "', 'PJ01', '" & subject & "', " & amount & ")")
     End Sub
 
 End Module
@@ -64,12 +64,12 @@ Public Class BillJobTests
     <Fact>
     Public Sub B1_DraftIsSavedWithAnIdAndATemporaryNumber()
         Dim saved As String = ""
-        Dim id As String = Draft(BillXml("TD1", "U0001", "HSS01", "F01", 300), saved)
+        Dim id As String = Draft(BillXml("D01", "U0001", "HSS01", "F01", 300), saved)
         Assert.Matches("^B\d{6}$", id)
         Dim bill As DataRow = Rows("select * from TBILL where BILL_ID='" & id & "'")(0)
         Assert.Equal("DFT", bill("BILL_FLAG"))
         Assert.StartsWith("TEMP_HSS01_", bill("BILL_NO").ToString())
-        Assert.Equal("TD1", bill("BILL_DEPARTMENT"))
+        Assert.Equal("D01", bill("BILL_DEPARTMENT"))
         Assert.Equal("S0001", bill("BILL_SITE"))
         Assert.Equal("FV01", bill("BILL_TEMPLATE"))
         Assert.Equal("U0001", bill("BILL_CREATE_USER"))
@@ -81,9 +81,9 @@ Public Class BillJobTests
 
     <Fact>
     Public Sub B2_SubmitNumbersStoresAndExecutesTheBill()
-        AddBudget("TSB2", "TF2", "Y", "TD2", 1000)
+        AddBudget("TSB2", "TF2", "Y", "D01", 1000)
         Dim saved As String = ""
-        Dim id As String = Draft(BillXml("TD2", "U0001", "HSS01", "TF2", 300, "TF2", 200), saved)
+        Dim id As String = Draft(BillXml("D01", "U0001", "HSS01", "TF2", 300, "TF2", 200), saved)
         Exec("insert into TBILL_ATTACHMENT_TEMP (BILLATT_ID, BILLATT_BILL_ID, BILLATT_NAME) values ('T2', '" & id & "', 'a.pdf')")
         Dim counter As Integer = CInt(Rows("select BILLNOF_VALUE from TBILLNO_FACTORY where BILLNOF_HS_SYSTEM='HSS01'")(0)(0))
         Dim tip As String = "", ok As Boolean
@@ -115,9 +115,9 @@ Public Class BillJobTests
 
     <Fact>
     Public Sub B3_DeleteRemovesTheBillAndEveryDetail()
-        AddBudget("TSB3", "TF3", "Y", "TD3", 1000)
+        AddBudget("TSB3", "TF3", "Y", "D01", 1000)
         Dim saved As String = "", tip As String = "", ok As Boolean
-        Dim id As String = Draft(BillXml("TD3", "U0001", "HSS01", "TF3", 300), saved)
+        Dim id As String = Draft(BillXml("D01", "U0001", "HSS01", "TF3", 300), saved)
         Submit(id, saved, "Y", tip, ok)
         Assert.True(ok, tip)
         Assert.True(BillDowith.BillDel(Sys.Params(), id))
@@ -128,12 +128,12 @@ Public Class BillJobTests
 
     <Fact>
     Public Sub B4_AutoBillMakesOneSubmittedBillPerLine()
-        Dim template As String = BillXml("TD4", "", "HSS01", "F02", 120, "F02", 80).Replace("<BILLC_USER></BILLC_USER>", "<BILLC_USER>{u}</BILLC_USER>").Replace("<BILL_AMOUNT>1</BILL_AMOUNT>", "<BILL_AMOUNT></BILL_AMOUNT><BILL_ACC_AMOUNT></BILL_ACC_AMOUNT>")
+        Dim template As String = BillXml("D01", "", "HSS01", "F02", 120, "F02", 80).Replace("<BILLC_USER></BILLC_USER>", "<BILLC_USER>{u}</BILLC_USER>").Replace("<BILL_AMOUNT>1</BILL_AMOUNT>", "<BILL_AMOUNT></BILL_AMOUNT><BILL_ACC_AMOUNT></BILL_ACC_AMOUNT>")
         Dim at As Integer = template.IndexOf("{u}")
         template = template.Substring(0, at) & "U0001" & template.Substring(at + 3).Replace("{u}", "U0002")
         Dim result As DataSet = New AutoBill().dowith_AutoBill(Sys.Params(), template, "B-T4", "FV04", "T-C", Nothing)
         Assert.Null(result)
-        Dim made As DataRowCollection = Rows("select * from TBILL where BILL_DEPARTMENT='TD4' order by BILL_USER")
+        Dim made As DataRowCollection = Rows("select * from TBILL where BILL_TEMPLATE='FV04' order by BILL_USER")
         Assert.Equal(2, made.Count)
         Assert.Equal("U0001 U0002", made(0)("BILL_USER").ToString() & " " & made(1)("BILL_USER").ToString())
         Assert.Equal({120D, 80D}, {CDec(made(0)("BILL_AMOUNT")), CDec(made(1)("BILL_AMOUNT"))})
@@ -165,7 +165,7 @@ Public Class BillJobTests
 
     <Fact>
     Public Sub B6_BudgetDataFromABillHasARowPerNonzeroAmount()
-        Dim xml As String = "<XmlData><SaveTable><TBILL><BILL_HS_SYSTEM>HSS01</BILL_HS_SYSTEM><BILL_DEPARTMENT>TD6</BILL_DEPARTMENT><BILL_PROJECT>P01</BILL_PROJECT>" &
+        Dim xml As String = "<XmlData><SaveTable><TBILL><BILL_HS_SYSTEM>HSS01</BILL_HS_SYSTEM><BILL_DEPARTMENT>TD6</BILL_DEPARTMENT><BILL_PROJECT>PJ01</BILL_PROJECT>" &
             "<BILL_USER>U0002</BILL_USER><BUDGET_CONTROLS_ID>BC02</BUDGET_CONTROLS_ID><YEAR_NAME>2024</YEAR_NAME></TBILL>" &
             "<TBILL_CONTENT><BILLC_SUBJECT_FEE>SB01</BILLC_SUBJECT_FEE><ALLYEAR>6000</ALLYEAR><MONTH01>500</MONTH01><MONTH02>0</MONTH02><MONTH03>450</MONTH03></TBILL_CONTENT>" &
             "<TBILL_CONTENT><BILLC_SUBJECT_FEE>SB02</BILLC_SUBJECT_FEE><ALLYEAR>1200</ALLYEAR></TBILL_CONTENT></SaveTable></XmlData>"
@@ -174,19 +174,19 @@ Public Class BillJobTests
             Select(Function(r) r("BUDGETD_SUBJECT_BUDGET").ToString() & "/" & CInt(r("BUDGETD_MONTH")) & "/" & CDec(r("BUDGETD_AMOUNT")).ToString("0")).ToArray()
         Assert.Equal({"SB01/0/6000", "SB01/1/500", "SB01/3/450", "SB02/0/1200"}, got)
         Dim first As DataRow = Rows("select * from TBUDGET_DATA where BUDGETD_BILL_ID='B-T6'")(0)
-        Assert.Equal("HSS01 TD6 P01 BC02 U0002 ", String.Join(" ", {first("BUDGETD_HSS"), first("BUDGETD_DEPARTMENT"), first("BUDGETD_PROJECT"), first("BUDGETD_BUDGET"), first("BUDGETD_CREATE_USER"), first("BUDGETD_USER")}))
+        Assert.Equal("HSS01 TD6 PJ01 BC02 U0002 ", String.Join(" ", {first("BUDGETD_HSS"), first("BUDGETD_DEPARTMENT"), first("BUDGETD_PROJECT"), first("BUDGETD_BUDGET"), first("BUDGETD_CREATE_USER"), first("BUDGETD_USER")}))
         Assert.Equal(2024, CInt(first("BUDGETD_YEAR")))
     End Sub
 
     <Fact>
     Public Sub B7_BudgetControlJudgeChecksTheBillAgainstItsBudget()
-        AddBudget("TSB7", "TF7", "Y", "TD7", 1000)
-        BillWithLine("B-T7A", "NEW", "TSB7", "TD7", 700)
-        BillWithLine("B-T7B", "DFT", "TSB7", "TD7", 200)
+        AddBudget("TSB7", "TF7", "Y", "D01", 1000)
+        BillWithLine("B-T7A", "NEW", "TSB7", "D01", 700)
+        BillWithLine("B-T7B", "DFT", "TSB7", "D01", 200)
         Dim note As String = ""
         Assert.True(New BudgetControl().BudgetControlJudge(Sys.Params(), "B-T7B", note, Nothing), note)
-        Assert.Equal("<span style='color:#00ff00'>TSB7科目 TD7部部门2024年度预算:预算金额：1000.00,已用金额：700.00,本单金额：200.00</span><br>", note)
-        Dim ds As DataSet = New BudgetControl().GetBudgetData(Sys.Params(), "HSS01", "1", "3", #3/15/2024#, "TSB7", "TD7", "", "", False, Nothing)
+        Assert.Equal("<span style='color:#00ff00'>TSB7科目 财务部部门2024年度预算:预算金额：1000.00,已用金额：700.00,本单金额：200.00</span><br>", note)
+        Dim ds As DataSet = New BudgetControl().GetBudgetData(Sys.Params(), "HSS01", "1", "3", #3/15/2024#, "TSB7", "D01", "", "", False, Nothing)
         Assert.Equal(1000D, CDec(ds.Tables(0).Rows(0)("BUDGETD_AMOUNT")))
         Assert.Equal("DPT", ds.Tables(0).Rows(0)("BUDGETD_FLAG"))
     End Sub
@@ -199,7 +199,7 @@ Public Class BillRuleTests
     <Fact>
     Public Sub AuditSubmitMovesTheLoanRepaymentsAndPaysTheRest()
         Dim saved As String = "", tip As String = "", ok As Boolean
-        Dim id As String = Draft(BillXml("TDL", "U0001", "HSS01", "F02", 500), saved)
+        Dim id As String = Draft(BillXml("D01", "U0001", "HSS01", "F02", 500), saved)
         Submit(id, saved, "N", tip, ok)
         Assert.True(ok, tip)
         Exec("insert into TBILL_LOAN_PAY_TEMP (BILLLP_ID, BILLLP_BILL, BILLLP_LOAN_BILL, BILLLP_AMOUNT) values ('TL', '" & id & "', 'B-LOAN', 300)")
@@ -214,9 +214,9 @@ Public Class BillRuleTests
 
     <Fact>
     Public Sub SubmitInClientServerModeGoesThroughTheWebService()
-        AddBudget("TSBC", "TFC", "Y", "TDCS", 1000)
+        AddBudget("TSBC", "TFC", "Y", "D01", 1000)
         Dim saved As String = "", tip As String = "", ok As Boolean
-        Dim id As String = Draft(BillXml("TDCS", "U0001", "HSS01", "TFC", 300), saved, "1")
+        Dim id As String = Draft(BillXml("D01", "U0001", "HSS01", "TFC", 300), saved, "1")
         Submit(id, saved, "Y", tip, ok, "1")
         Assert.True(ok, tip)
         Assert.Equal("NEW", Rows("select BILL_FLAG from TBILL where BILL_ID='" & id & "'")(0)(0))
@@ -237,26 +237,26 @@ Public Class BillRuleTests
 
     <Fact>
     Public Sub BillOverARigidBudgetIsRefusedOneOverASoftBudgetPassesWithANote()
-        AddBudget("TSBR", "TFR", "Y", "TDR", 1000)
-        AddBudget("TSBS", "TFS", "N", "TDS", 1000)
-        BillWithLine("B-TR1", "NEW", "TSBR", "TDR", 700)
-        BillWithLine("B-TR2", "NEW", "TSBR", "TDR", 400)
-        BillWithLine("B-TS1", "NEW", "TSBS", "TDS", 700)
-        BillWithLine("B-TS2", "NEW", "TSBS", "TDS", 600)
+        AddBudget("TSBR", "TFR", "Y", "D01", 1000)
+        AddBudget("TSBS", "TFS", "N", "D01", 1000)
+        BillWithLine("B-TR1", "NEW", "TSBR", "D01", 700)
+        BillWithLine("B-TR2", "NEW", "TSBR", "D01", 400)
+        BillWithLine("B-TS1", "NEW", "TSBS", "D01", 700)
+        BillWithLine("B-TS2", "NEW", "TSBS", "D01", 600)
         ' Cancelled bills spend nothing.
-        BillWithLine("B-TS3", "CANCEL", "TSBS", "TDS", 5000)
+        BillWithLine("B-TS3", "CANCEL", "TSBS", "D01", 5000)
         Dim note As String = ""
         Assert.False(New BudgetControl().BudgetControlJudge(Sys.Params(), "B-TR2", note, Nothing))
-        Assert.Equal("<span style='color:#ff9900'>TSBR科目 TDR部部门2024年度预算:预算金额：1000.00,已用金额：700.00,本单金额：400.00超出预算！</span><br>", note)
+        Assert.Equal("<span style='color:#ff9900'>TSBR科目 财务部部门2024年度预算:预算金额：1000.00,已用金额：700.00,本单金额：400.00超出预算！</span><br>", note)
         Assert.True(New BudgetControl().BudgetControlJudge(Sys.Params(), "B-TS2", note, Nothing))
-        Assert.Equal("<span style='color:#ff0000'>TSBS科目 TDS部部门2024年度预算:预算金额：1000.00,已用金额：700.00,本单金额：600.00超出预算！</span><br>", note)
+        Assert.Equal("<span style='color:#ff0000'>TSBS科目 财务部部门2024年度预算:预算金额：1000.00,已用金额：700.00,本单金额：600.00超出预算！</span><br>", note)
     End Sub
 
     <Fact>
     Public Sub FailedSubmitRemovesTheBill()
         ' U0002 has no default bank account: no payee.
         Dim saved As String = "", tip As String = "", ok As Boolean = True
-        Dim id As String = Draft(BillXml("TDC", "U0002", "HSS01", "F02", 100), saved)
+        Dim id As String = Draft(BillXml("D01", "U0002", "HSS01", "F02", 100), saved)
         Exec("insert into TBILL_ATTACHMENT_TEMP (BILLATT_ID, BILLATT_BILL_ID, BILLATT_NAME) values ('TC', '" & id & "', 'a.pdf')")
         Submit(id, saved, "N", tip, ok)
         Assert.False(ok)
@@ -265,11 +265,11 @@ Public Class BillRuleTests
         Assert.Equal(0, Count("TBILL_CONTENT", "BILLC_BILL_ID", id))
         Assert.Equal(1, Count("TBILL_ATTACHMENT_TEMP", "BILLATT_BILL_ID", id))
         ' A bill over a year budget that refuses (mode 1) at execution: its execution rows go too.
-        AddBudget("TSBE", "TFE", "Y", "TDE", 100)
-        id = Draft(BillXml("TDE", "U0001", "HSS01", "TFE", 300), saved)
+        AddBudget("TSBE", "TFE", "Y", "D01", 100)
+        id = Draft(BillXml("D01", "U0001", "HSS01", "TFE", 300), saved)
         Submit(id, saved, "Y", tip, ok)
         Assert.False(ok)
-        Assert.StartsWith("2024|0|1|TDE|TDE部|TSBE|TSBE科目|100|300|300|0|-200◆", tip)
+        Assert.StartsWith("2024|0|1|D01|财务部|TSBE|TSBE科目|100|300|300|0|-200◆", tip)
         Assert.Equal(0, Count("TBILL", "BILL_ID", id))
         Assert.Equal(0, Count("TBUDGET_EXECUTE", "BDE_BILL_ID", id))
     End Sub
@@ -278,11 +278,11 @@ Public Class BillRuleTests
     Public Sub AccountingSystemSwitchesDecideTheSubmitChecks()
         Exec("insert into THS_SYSTEM (HSS_ID, HSS_IS_BUDGET, HSS_BUDGET_TABLE, HSS_BORROW_MSG, HSS_APPLY_BUDGET, HSS_SUBMIT_MSG, HSS_ACCOUNT_MSG) values ('HSSW', 'Y', 'TBILL_HANDLER', 'N', 'N', 'Y', 'N')")
         Exec("insert into TBILLNO_FACTORY (BILLNOF_SITE, BILLNOF_HS_SYSTEM, BILLNOF_PREFIX, BILLNOF_SUFFIX, BILLNOF_LENGTH, BILLNOF_VALUE) values ('S0001', 'HSSW', 'W', '', 3, 0)")
-        AddBudget("TSBW", "TFW", "Y", "TDW", 100)
+        AddBudget("TSBW", "TFW", "Y", "D01", 100)
         Dim saved As String = "", tip As String = "", ok As Boolean
         ' Budget lines already stored for the draft (as the host stores them) are over the rigid budget.
-        Dim id As String = Draft(BillXml("TDW", "U0001", "HSSW", "TFW", 300), saved)
-        Exec("insert into TBILL_BUDGET (BILLB_BILL_ID, BILLB_SEQ, BILLB_USER, BILLB_DEPARTMENT, BILLB_SUBJECT_BUDGET, BILLB_AMOUNT) values ('" & id & "', 1, 'U0001', 'TDW', 'TSBW', 300)")
+        Dim id As String = Draft(BillXml("D01", "U0001", "HSSW", "TFW", 300), saved)
+        Exec("insert into TBILL_BUDGET (BILLB_ID, BILLB_BILL_ID, BILLB_USER, BILLB_DEPARTMENT, BILLB_SUBJECT_BUDGET, BILLB_AMOUNT) values ('" & id & "-1', '" & id & "', 'U0001', 'D01', 'TSBW', 300)")
         Exec("update TBUDGET_DATA set BUDGETD_HSS='HSSW' where BUDGETD_SUBJECT_BUDGET='TSBW'")
         Submit(id, saved, "N", tip, ok)
         Assert.False(ok)
@@ -290,15 +290,15 @@ Public Class BillRuleTests
         Assert.Equal(0, Count("TBILL", "BILL_ID", id))
         ' Without the submit switch the budget is not checked.
         Exec("update THS_SYSTEM set HSS_SUBMIT_MSG='N' where HSS_ID='HSSW'")
-        id = Draft(BillXml("TDW", "U0001", "HSSW", "TFW", 300), saved)
-        Exec("insert into TBILL_BUDGET (BILLB_BILL_ID, BILLB_SEQ, BILLB_USER, BILLB_DEPARTMENT, BILLB_SUBJECT_BUDGET, BILLB_AMOUNT) values ('" & id & "', 1, 'U0001', 'TDW', 'TSBW', 300)")
+        id = Draft(BillXml("D01", "U0001", "HSSW", "TFW", 300), saved)
+        Exec("insert into TBILL_BUDGET (BILLB_ID, BILLB_BILL_ID, BILLB_USER, BILLB_DEPARTMENT, BILLB_SUBJECT_BUDGET, BILLB_AMOUNT) values ('" & id & "-1', '" & id & "', 'U0001', 'D01', 'TSBW', 300)")
         Submit(id, saved, "N", tip, ok)
         Assert.True(ok, tip)
         ' The refused bill above used up W001: the counter moves before the checks.
         Assert.Equal("W002", Rows("select BILL_NO from TBILL where BILL_ID='" & id & "'")(0)(0))
         ' A budget system without its budget table fails every submit.
         Exec("update THS_SYSTEM set HSS_BUDGET_TABLE='' where HSS_ID='HSSW'")
-        id = Draft(BillXml("TDW", "U0001", "HSSW", "TFW", 10), saved)
+        id = Draft(BillXml("D01", "U0001", "HSSW", "TFW", 10), saved)
         Submit(id, saved, "N", tip, ok)
         Assert.False(ok)
         Assert.Contains("核算系统没有设置预算数据表！", tip)
