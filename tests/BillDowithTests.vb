@@ -2,8 +2,8 @@ Imports BILL_DOWITH
 Imports DBCommon
 Imports Xunit
 
-' BILLDOWITH against the SQL Server stand-in (db/50_billdowith.sql). Each test works on its own
-' department (and, for budgets, its own subject) so that the budgets and spending of one test
+' BILLDOWITH against the SQL Server stand-in (db/50_billdowith.sql). Bills are 财务部's (D01); each
+' test that checks a budget has a subject of its own, so that the budgets and spending of one test
 ' never meet those of another.
 Module Bills
 
