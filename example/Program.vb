@@ -13,6 +13,7 @@ Module Program
             If ExApply.Run(job, rest) Then Return 0
             If Data.Run(job, rest) Then Return 0
             If AppClassJobs.Run(job, rest) Then Return 0
+            If WFEApiJobs.Run(job, rest) Then Return 0
         Catch ex As Exception
             Console.WriteLine("error: " & ex.ToString())
             Return 1

@@ -29,7 +29,7 @@ Public Class VWEF_TASK_PROCESS : Inherits DBase
             Dim CondiItem As New ConditionItem '查询条件
             If TASK_ID <> "" Then
                 CondiItem = New ConditionItem
-                CondiItem.FldName = "TASK_FORM_ID" '字段名   
+                CondiItem.FldName = "TASK_ID" '字段名   
                 CondiItem.FldDataType = FieldDataType.FldNumber '字段类型   
                 CondiItem.FldValue = TASK_ID '用户名  
                 CondiItem.CompareOp = CompareOp.Equal '比较关系   

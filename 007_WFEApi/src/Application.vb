@@ -306,6 +306,7 @@ Public Class Application
                         Dim strBill As String = "update TBILL set BILL_FLAG='" & SqlText(strBillFlag) & "',BILL_CURRENT_HEADSHIP='" & SqlText(strHeadShip) & "' where BILL_ID='" & SqlText(Form_ID) & "'"
                         DbUtil.ExecuteSql(getSysParams(sysParams), strBill)
                     End If
+                    blnResult = True
                 End If
                 ts.Complete()
             Catch ex As Exception
