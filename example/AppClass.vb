@@ -36,9 +36,9 @@ Module AppClassJobs
 
     ''' <summary>A template process: begin -> N1 (department head, H2) -> N2 (general manager, H1) -> end,
     ''' each edge its own row; N1 runs when the bill's amount is above 0 and mails its handlers.</summary>
-    Function MakeTemplate(ByVal p() As String) As String
+    Function MakeTemplate(ByVal p() As String, Optional ByVal formType As String = "X1") As String
         Dim svg As String = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data/appclass/flow.svg"))
-        Dim id As String = New AC.BProcess().Add_PROCESS(p, "费用报销流程", "B", "0", "", "", "▓X1▓", "", "S0001", "HSS01", svg, "示例").Tables(0).Rows(0)("BPROCESS_ID").ToString()
+        Dim id As String = New AC.BProcess().Add_PROCESS(p, "费用报销流程", "B", "0", "", "", "▓" & formType & "▓", "", "S0001", "HSS01", svg, "示例").Tables(0).Rows(0)("BPROCESS_ID").ToString()
         Dim pc As New AC.BProcess_Content()
         Dim node = Function(code As String, name As String, kind As String) pc.Add_PROCESS_CONTENT(p, id, code, name, "", kind, "", "node", "", "", "")
         Dim edge = Function(code As String, up As String, down As String) pc.Add_PROCESS_CONTENT(p, id, code, "", "", "", "", "line", up, down, "")
@@ -59,12 +59,12 @@ Module AppClassJobs
         Return id
     End Function
 
-    ''' <summary>A bill of type X1 filled in by zhangsan (headship H3) for the given amount.</summary>
-    Function MakeBill(ByVal p() As String, ByVal amount As Decimal) As String
+    ''' <summary>A bill of type X1 (or the type given) filled in by zhangsan (headship H3) for the given amount.</summary>
+    Function MakeBill(ByVal p() As String, ByVal amount As Decimal, Optional ByVal formType As String = "X1") As String
         Dim db As New DBCommon.DBase("TBILL")
         Dim ds As DataSet = db.GetStruct(p)
         Dim id As String = "BX" & DateTime.Now.ToString("yyMMddHHmmssfff")
-        AddRow(ds, "BILL_ID", id, "BILL_NO", "NO-" & id.Substring(2), "BILL_AUDIT_TYPE", "X1", "BILL_SITE", "S0001", "BILL_HS_SYSTEM", "HSS01",
+        AddRow(ds, "BILL_ID", id, "BILL_NO", "NO-" & id.Substring(2), "BILL_AUDIT_TYPE", formType, "BILL_SITE", "S0001", "BILL_HS_SYSTEM", "HSS01",
                "BILL_USER", "U0001", "BILL_AMOUNT", amount, "BILL_HEADSHIP", "H3", "BILL_FLAG", "NEW")
         Return db.Add(p, ds).Tables(0).Rows(0)("BILL_ID").ToString()
     End Function
