@@ -7,19 +7,12 @@ Imports WF = WFEApi
 
 Module WFEApiJobs
 
-    ''' <summary>All eight sysParams, as the host passes them, for the given user.</summary>
-    Function Params(Optional ByVal user As String = "U0001") As String()
-        Dim p() As String = Program.SysParams()
-        p(1) = user
-        Return p
-    End Function
-
     Function Run(ByVal job As String, ByVal args() As String) As Boolean
         Select Case job
-            Case "W1" : JobW1(Params())
-            Case "W2" : JobW2(Params())
-            Case "W3" : JobW3(Params())
-            Case "W4" : JobW4(Params())
+            Case "W1" : JobW1(AppClassJobs.Params())
+            Case "W2" : JobW2(AppClassJobs.Params())
+            Case "W3" : JobW3(AppClassJobs.Params())
+            Case "W4" : JobW4(AppClassJobs.Params())
             Case Else : Return False
         End Select
         Return True
@@ -59,7 +52,7 @@ Module WFEApiJobs
         Dim bill As String = Started(p)
         Dim task As String = AppClassJobs.OpenTask(p, bill)
         Dim api As New WF.Application()
-        Dim lisi() As String = Params("U0002")
+        Dim lisi() As String = AppClassJobs.Params("U0002")
         Dim steps As New List(Of KeyValuePair(Of WF.Application.EnumTaskStatus, String)) From {
             New KeyValuePair(Of WF.Application.EnumTaskStatus, String)(WF.Application.EnumTaskStatus.NewTask, ""),
             New KeyValuePair(Of WF.Application.EnumTaskStatus, String)(WF.Application.EnumTaskStatus.Agree, "同意"),
@@ -93,11 +86,11 @@ Module WFEApiJobs
         Dim bill As String = Started(p)
         Dim api As New WF.Application()
         Dim first As String = AppClassJobs.OpenTask(p, bill)
-        Console.WriteLine("lisi agrees to " & first & ": " & api.TaskModStatus(Params("U0002"), WF.Application.EnumTaskStatus.Agree, first, "同意"))
+        Console.WriteLine("lisi agrees to " & first & ": " & api.TaskModStatus(AppClassJobs.Params("U0002"), WF.Application.EnumTaskStatus.Agree, first, "同意"))
         AC.Common.getFormTask(p)
         AC.Common.getFormTask(p)
         Dim second As String = AppClassJobs.OpenTask(p, bill)
-        Dim wangwu() As String = Params("U0003")
+        Dim wangwu() As String = AppClassJobs.Params("U0003")
         Console.WriteLine("wangwu: TaskDoAction(AddSign, " & second & ", users ▓U0001▓) = " & api.TaskDoAction(wangwu, WF.Application.EnumTaskAction.AddSign, second, "▓U0001▓", ""))
         Console.WriteLine("before the rollback:")
         ShowBill(p, bill)
