@@ -14,6 +14,7 @@ Module Program
             If Vallevan.Run(job, rest) Then Return 0
             If Data.Run(job, rest) Then Return 0
             If AppClassJobs.Run(job, rest) Then Return 0
+            If WFEApiJobs.Run(job, rest) Then Return 0
             If Actal.Run(job, rest) Then Return 0
             If BillJobs.Run(job, rest) Then Return 0
         Catch ex As Exception
