@@ -472,7 +472,7 @@ Public Class Engine
 
                             Dim DT_task As New WFEApi.Application
                             '修改单据状态
-                            DT_task.TaskModStatus(sysParams, WFEApi.Application.EnumTaskStatus.A, TaskID, "系统自动完成")
+                            DT_task.TaskModStatus(sysParams, WFEApi.Application.EnumTaskStatus.Agree, TaskID, "系统自动完成")
 
                         Case "AutoBill".ToUpper
                             Dim sqlp As String = "update TWFE_TASK set TASK_STATUS='A',TASK_RESULT='自动分发单据处理' where  (TASK_KIND = 'AutoBill') AND (TASK_STATUS = 'N') and TASK_FORM_ID ='" & Form_ID & "'"

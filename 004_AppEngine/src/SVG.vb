@@ -69,7 +69,7 @@ Public Class SVG
 
             End If
         Catch ex As Exception
-            DBBase.ApplicationLog.WriteToFile(sysParams, ex, " 获得单据流程内容出错！8976678231")
+            DBCommon.ApplicationLog.WriteToFile(sysParams, ex, " 获得单据流程内容出错！8976678231")
         End Try
 
         Dim vc As New PerfectSVG.VectorControl.VectorControl
@@ -112,7 +112,7 @@ Public Class SVG
                     End Select
                 End If
             Catch ex As Exception
-                DBBase.ApplicationLog.WriteToFile(sysParams, ex, " 处理流程状态出错！8976678231")
+                DBCommon.ApplicationLog.WriteToFile(sysParams, ex, " 处理流程状态出错！8976678231")
             Finally
                 vc.Dispose()
             End Try

@@ -11,17 +11,17 @@ Public Class TBILL
         Dim ds As DataSet = Nothing
 
         Try
-            Dim cc As New DBBase.ConditionCollection
-            Dim ci As New DBBase.ConditionItem
+            Dim cc As New DBCommon.ConditionCollection
+            Dim ci As New DBCommon.ConditionItem
 
             ' With an empty BILL_ID no condition is added, so every bill row is returned.
             If BILL_ID <> "" Then
-                ci = New DBBase.ConditionItem
+                ci = New DBCommon.ConditionItem
                 ci.FldName = "BILL_ID"
-                ci.FldDataType = DBBase.FieldDataType.NvarChar
+                ci.FldDataType = DBCommon.FieldDataType.FldString
                 ci.FldValue = BILL_ID
-                ci.CompareOp = DBBase.CompareOp.Equals
-                ci.LogicOp = DBBase.LogicOp.AND_
+                ci.CompareOp = DBCommon.CompareOp.Equal
+                ci.LogicOp = DBCommon.LogicOp.And
                 cc.Add(ci)
             End If
 
@@ -30,7 +30,7 @@ Public Class TBILL
 
         Catch ex As System.Exception
             Dim curMethod As String = "Public Function Get_TBILL(ByVal sysParams As String(), ByVal BILL_ID As String) As DataSet"
-            DBBase.ApplicationLog.WriteToFile(sysParams, ex, curMethod)
+            DBCommon.ApplicationLog.WriteToFile(sysParams, ex, curMethod)
         End Try
 
         Return ds
@@ -45,14 +45,14 @@ Public Class TBILL
 
         Dim HeadShip As String = ""
         Try
-            Dim cc As New DBBase.ConditionCollection
-            Dim ci As New DBBase.ConditionItem
+            Dim cc As New DBCommon.ConditionCollection
+            Dim ci As New DBCommon.ConditionItem
             ' Unlike Get_TBILL, this filter is always added, even when BILL_ID is empty.
             ci.FldName = "BILL_ID"
-            ci.FldDataType = DBBase.FieldDataType.NvarChar
+            ci.FldDataType = DBCommon.FieldDataType.FldString
             ci.FldValue = BILL_ID
-            ci.CompareOp = DBBase.CompareOp.Equals
-            ci.LogicOp = DBBase.LogicOp.AND_
+            ci.CompareOp = DBCommon.CompareOp.Equal
+            ci.LogicOp = DBCommon.LogicOp.And
             cc.Add(ci)
             Dim ds As DataSet = DBBase.AppDB.QueryData(sysParams, cc, mTable, "BILL_IVC_HEADSHIP,BILL_HEADSHIP")
             If ds.Tables(0).Rows.Count > 0 Then
@@ -66,7 +66,7 @@ Public Class TBILL
 
         Catch ex As System.Exception
             Dim curMethod As String = "Public Function Get_FormHeadShip(ByVal sysParams As String()"
-            DBBase.ApplicationLog.WriteToFile(sysParams, ex, curMethod)
+            DBCommon.ApplicationLog.WriteToFile(sysParams, ex, curMethod)
         End Try
 
         Return HeadShip
@@ -126,7 +126,7 @@ Public Class TBILL
 
         Catch ex As System.Exception
             Dim curMethod As String = " Public Sub modify_Bill_Status(ByVal sysParams As String(), ByVal BILL_ID As String, ByVal BILL_FLAG As String)"
-            DBBase.ApplicationLog.WriteToFile(sysParams, ex, curMethod)
+            DBCommon.ApplicationLog.WriteToFile(sysParams, ex, curMethod)
         End Try
     End Sub
     Sub modify_Bill_Image(ByVal sysParams() As String, _
@@ -147,7 +147,7 @@ Public Class TBILL
 
         Catch ex As System.Exception
             Dim curMethod As String = "Public Sub modify_Bill_Image(ByVal sysParams As String(), ByVal BILL_ID As String, ByVal BILL_IMAGE As String, ByVal BILL_IVC_IMAGE As String)"
-            DBBase.ApplicationLog.WriteToFile(sysParams, ex, curMethod)
+            DBCommon.ApplicationLog.WriteToFile(sysParams, ex, curMethod)
         End Try
     End Sub
 End Class

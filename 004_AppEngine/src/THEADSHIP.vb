@@ -14,23 +14,23 @@ Public Class THEADSHIP
 
         Dim UserDS As DataSet = Nothing
         Try
-            Dim cc As New DBBase.ConditionCollection
-            Dim ci As New DBBase.ConditionItem
+            Dim cc As New DBCommon.ConditionCollection
+            Dim ci As New DBCommon.ConditionItem
             ci.FldName = "HEADSHIP_ACTIVE"
-            ci.FldDataType = DBBase.FieldDataType.NvarChar
+            ci.FldDataType = DBCommon.FieldDataType.FldString
             ci.FldValue = "Y"
-            ci.CompareOp = DBBase.CompareOp.Equals
-            ci.LogicOp = DBBase.LogicOp.AND_
+            ci.CompareOp = DBCommon.CompareOp.Equal
+            ci.LogicOp = DBCommon.LogicOp.And
             cc.Add(ci)
 
 
             If HEADSHIP_PARENT_HEADSHIP <> "" Then
-                ci = New DBBase.ConditionItem
+                ci = New DBCommon.ConditionItem
                 ci.FldName = "HEADSHIP_PARENT_HEADSHIP"
-                ci.FldDataType = DBBase.FieldDataType.NvarChar
+                ci.FldDataType = DBCommon.FieldDataType.FldString
                 ci.FldValue = HEADSHIP_PARENT_HEADSHIP
-                ci.CompareOp = DBBase.CompareOp.Equals
-                ci.LogicOp = DBBase.LogicOp.AND_
+                ci.CompareOp = DBCommon.CompareOp.Equal
+                ci.LogicOp = DBCommon.LogicOp.And
                 cc.Add(ci)
             End If
 
@@ -38,7 +38,7 @@ Public Class THEADSHIP
 
         Catch ex As System.Exception
             Dim curMethod As String = "Public Function Get_User(ByVal sysParams As String()"
-            DBBase.ApplicationLog.WriteToFile(sysParams, ex, curMethod)
+            DBCommon.ApplicationLog.WriteToFile(sysParams, ex, curMethod)
         End Try
 
         Return UserDS
@@ -51,23 +51,23 @@ Public Class THEADSHIP
 
         Dim UserDS As DataSet = Nothing
         Try
-            Dim cc As New DBBase.ConditionCollection
-            Dim ci As New DBBase.ConditionItem
+            Dim cc As New DBCommon.ConditionCollection
+            Dim ci As New DBCommon.ConditionItem
             ci.FldName = "HEADSHIP_ACTIVE"
-            ci.FldDataType = DBBase.FieldDataType.NvarChar
+            ci.FldDataType = DBCommon.FieldDataType.FldString
             ci.FldValue = "Y"
-            ci.CompareOp = DBBase.CompareOp.Equals
-            ci.LogicOp = DBBase.LogicOp.AND_
+            ci.CompareOp = DBCommon.CompareOp.Equal
+            ci.LogicOp = DBCommon.LogicOp.And
             cc.Add(ci)
 
 
             If HEADSHIP_ID <> "" Then
-                ci = New DBBase.ConditionItem
+                ci = New DBCommon.ConditionItem
                 ci.FldName = "HEADSHIP_ID"
-                ci.FldDataType = DBBase.FieldDataType.NvarChar
+                ci.FldDataType = DBCommon.FieldDataType.FldString
                 ci.FldValue = HEADSHIP_ID
-                ci.CompareOp = DBBase.CompareOp.Equals
-                ci.LogicOp = DBBase.LogicOp.AND_
+                ci.CompareOp = DBCommon.CompareOp.Equal
+                ci.LogicOp = DBCommon.LogicOp.And
                 cc.Add(ci)
             End If
 
@@ -75,7 +75,7 @@ Public Class THEADSHIP
 
         Catch ex As System.Exception
             Dim curMethod As String = "Public Function Get_USER_THEADSHIP(ByVal sysParams As String()"
-            DBBase.ApplicationLog.WriteToFile(sysParams, ex, curMethod)
+            DBCommon.ApplicationLog.WriteToFile(sysParams, ex, curMethod)
         End Try
 
         Return UserDS
@@ -88,25 +88,25 @@ Public Class THEADSHIP
     ByVal HEADSHIP_ID As String) As String
         Dim HEADSHIP_PARENT_HEADSHIP As String = ""
         Try
-            Dim cc As New DBBase.ConditionCollection
-            Dim ci As New DBBase.ConditionItem
+            Dim cc As New DBCommon.ConditionCollection
+            Dim ci As New DBCommon.ConditionItem
             ci.FldName = "HEADSHIP_ACTIVE"
-            ci.FldDataType = DBBase.FieldDataType.NvarChar
+            ci.FldDataType = DBCommon.FieldDataType.FldString
             ci.FldValue = "Y"
-            ci.CompareOp = DBBase.CompareOp.Equals
-            ci.LogicOp = DBBase.LogicOp.AND_
+            ci.CompareOp = DBCommon.CompareOp.Equal
+            ci.LogicOp = DBCommon.LogicOp.And
             cc.Add(ci)
 
 
             ' With an empty ID there is no ID filter, so the parent of the first active row is
             ' returned.
             If HEADSHIP_ID <> "" Then
-                ci = New DBBase.ConditionItem
+                ci = New DBCommon.ConditionItem
                 ci.FldName = "HEADSHIP_ID"
-                ci.FldDataType = DBBase.FieldDataType.NvarChar
+                ci.FldDataType = DBCommon.FieldDataType.FldString
                 ci.FldValue = HEADSHIP_ID
-                ci.CompareOp = DBBase.CompareOp.Equals
-                ci.LogicOp = DBBase.LogicOp.AND_
+                ci.CompareOp = DBCommon.CompareOp.Equal
+                ci.LogicOp = DBCommon.LogicOp.And
                 cc.Add(ci)
             End If
 
@@ -117,7 +117,7 @@ Public Class THEADSHIP
 
         Catch ex As System.Exception
             Dim curMethod As String = "Public Function Get_UpHEADSHIP(ByVal sysParams As String()"
-            DBBase.ApplicationLog.WriteToFile(sysParams, ex, curMethod)
+            DBCommon.ApplicationLog.WriteToFile(sysParams, ex, curMethod)
         End Try
 
         Return HEADSHIP_PARENT_HEADSHIP

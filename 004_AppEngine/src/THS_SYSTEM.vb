@@ -13,13 +13,13 @@ Public Class THS_SYSTEM
     Function Get_HSSHeadShip(ByVal sysParams() As String, ByVal HSS_ID As String) As String
         Dim HeadShip As String = ""
         Try
-            Dim cc As New DBBase.ConditionCollection
-            Dim ci As New DBBase.ConditionItem
+            Dim cc As New DBCommon.ConditionCollection
+            Dim ci As New DBCommon.ConditionItem
             ci.FldName = "HSS_ID"
-            ci.FldDataType = DBBase.FieldDataType.NvarChar
+            ci.FldDataType = DBCommon.FieldDataType.FldString
             ci.FldValue = HSS_ID
-            ci.CompareOp = DBBase.CompareOp.Equals
-            ci.LogicOp = DBBase.LogicOp.AND_
+            ci.CompareOp = DBCommon.CompareOp.Equal
+            ci.LogicOp = DBCommon.LogicOp.And
             cc.Add(ci)
             Dim ds As DataSet = DBBase.AppDB.QueryData(sysParams, cc, mTable, "HSS_HEADSHIP")
             If ds.Tables(0).Rows.Count > 0 Then
@@ -28,7 +28,7 @@ Public Class THS_SYSTEM
 
         Catch ex As System.Exception
             Dim curMethod As String = " Public Function Get_FormHeadShip(ByVal sysParams As String(), ByVal HSS_ID As String) As String"
-            DBBase.ApplicationLog.WriteToFile(sysParams, ex, curMethod)
+            DBCommon.ApplicationLog.WriteToFile(sysParams, ex, curMethod)
         End Try
 
         Return HeadShip

@@ -28,20 +28,20 @@ Public Class TWBS_ACTION
             Dim ccA As New ConditionCollection
             Dim ciA As New ConditionItem
             ciA.FldName = "BACTION_PC_ID"
-            ciA.FldDataType = FieldDataType.STRING
+            ciA.FldDataType = FieldDataType.FldString
             ciA.FldValue = ACTION_PC_ID
             ciA.CompareOp = CompareOp.Like
-            ciA.LogicOp = LogicOp.AND_
+            ciA.LogicOp = LogicOp.And
             ccA.Add(ciA)
 
             ciA = New ConditionItem
             ciA.FldName = "BACTION_NAME"
-            ciA.FldDataType = FieldDataType.STRING
+            ciA.FldDataType = FieldDataType.FldString
             ' booResult is both the name to match and, on a hit, the name read back from the
             ' row.
             ciA.FldValue = booResult
             ciA.CompareOp = CompareOp.Equal
-            ciA.LogicOp = LogicOp.AND_
+            ciA.LogicOp = LogicOp.And
             ccA.Add(ciA)
 
             dtAction = AppDB.QueryData(sysParams, ccA, mTable, "*", "", "")

@@ -20,19 +20,19 @@ Public Class TWBS_CONDITION_LIST
             Dim ccL As New ConditionCollection
             Dim ciL As New ConditionItem
             ciL.FldName = "BCONDITION_L_CG_ID"
-            ciL.FldDataType = FieldDataType.STRING
+            ciL.FldDataType = FieldDataType.FldString
             ciL.FldValue = strCG_ID
             ciL.CompareOp = CompareOp.Equal
-            ciL.LogicOp = LogicOp.AND_
+            ciL.LogicOp = LogicOp.And
             ccL.Add(ciL)
 
             ' Rows with any flag other than "0" are left out.
             ciL = New ConditionItem
             ciL.FldName = "BCONDITION_L_FLAG"
-            ciL.FldDataType = FieldDataType.STRING
+            ciL.FldDataType = FieldDataType.FldString
             ciL.FldValue = "0"
             ciL.CompareOp = CompareOp.Equal
-            ciL.LogicOp = LogicOp.AND_
+            ciL.LogicOp = LogicOp.And
             ccL.Add(ciL)
 
             ' Ordered by index, with the last-change time breaking ties, so rows sharing an
@@ -55,18 +55,18 @@ Public Class TWBS_CONDITION_LIST
             Dim ccL As New ConditionCollection
             Dim ciL As New ConditionItem
             ciL.FldName = "BCONDITION_L_CG_ID"
-            ciL.FldDataType = FieldDataType.STRING
+            ciL.FldDataType = FieldDataType.FldString
             ciL.FldValue = strCG_ID
             ciL.CompareOp = CompareOp.Equal
-            ciL.LogicOp = LogicOp.AND_
+            ciL.LogicOp = LogicOp.And
             ccL.Add(ciL)
 
             ciL = New ConditionItem
             ciL.FldName = "BCONDITION_L_FLAG"
-            ciL.FldDataType = FieldDataType.STRING
+            ciL.FldDataType = FieldDataType.FldString
             ciL.FldValue = "0"
             ciL.CompareOp = CompareOp.Equal
-            ciL.LogicOp = LogicOp.AND_
+            ciL.LogicOp = LogicOp.And
             ccL.Add(ciL)
 
             ' The status filter applies only when a status is given; empty means rows of every
@@ -74,10 +74,10 @@ Public Class TWBS_CONDITION_LIST
             If strStatus <> "" Then
                 ciL = New ConditionItem
                 ciL.FldName = "BCONDITION_L_STATUS"
-                ciL.FldDataType = FieldDataType.STRING
+                ciL.FldDataType = FieldDataType.FldString
                 ciL.FldValue = strStatus
                 ciL.CompareOp = CompareOp.Equal
-                ciL.LogicOp = LogicOp.AND_
+                ciL.LogicOp = LogicOp.And
                 ccL.Add(ciL)
             End If
 

@@ -19,18 +19,18 @@ Public Class TWBS_CONDITION_RESULT
             Dim ccL As New ConditionCollection
             Dim ciL As New ConditionItem
             ciL.FldName = "BCONDITION_R_CG_ID"
-            ciL.FldDataType = FieldDataType.STRING
+            ciL.FldDataType = FieldDataType.FldString
             ciL.FldValue = strCG_ID
             ciL.CompareOp = CompareOp.Equal
-            ciL.LogicOp = LogicOp.AND_
+            ciL.LogicOp = LogicOp.And
             ccL.Add(ciL)
 
             ciL = New ConditionItem
             ciL.FldName = "BCONDITION_R_FLAG"
-            ciL.FldDataType = FieldDataType.STRING
+            ciL.FldDataType = FieldDataType.FldString
             ciL.FldValue = "0"
             ciL.CompareOp = CompareOp.Equal
-            ciL.LogicOp = LogicOp.AND_
+            ciL.LogicOp = LogicOp.And
             ccL.Add(ciL)
 
             ' No order clause is passed, so row order is whatever the database returns.

@@ -23,10 +23,10 @@ Public Class TWBS_PROCESS
             Dim ci As New ConditionItem
 
             ci.FldName = "BPROCESS_ID"
-            ci.FldDataType = FieldDataType.STRING
+            ci.FldDataType = FieldDataType.FldString
             ci.FldValue = PROCESS_ID
             ci.CompareOp = CompareOp.Equal
-            ci.LogicOp = LogicOp.AND_
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             dt = AppDB.QueryData(sysParams, cc, mTable, "*", "", "")

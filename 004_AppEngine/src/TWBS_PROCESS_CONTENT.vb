@@ -22,10 +22,10 @@ Public Class TWBS_PROCESS_CONTENT
             Dim ccC As New ConditionCollection
             Dim ciC As New ConditionItem
             ciC.FldName = "BPRECESS_C_ID"
-            ciC.FldDataType = FieldDataType.STRING
+            ciC.FldDataType = FieldDataType.FldString
             ciC.FldValue = PRECESS_C_ID
             ciC.CompareOp = CompareOp.Equal
-            ciC.LogicOp = LogicOp.AND_
+            ciC.LogicOp = LogicOp.And
             ccC.Add(ciC)
 
             dtC = AppDB.QueryData(sysParams, ccC, mTable, "*", "", "")
@@ -55,20 +55,20 @@ Public Class TWBS_PROCESS_CONTENT
             Dim ccC As New ConditionCollection
             Dim ciC As New ConditionItem
             ciC.FldName = "BPROCESS_C_E_UP"
-            ciC.FldDataType = FieldDataType.STRING
+            ciC.FldDataType = FieldDataType.FldString
             ' A missing step yields an empty code here, so the filter then compares the up
             ' field with an empty string.
             ciC.FldValue = Get_PC_Code(sysParams, PRECESS_C_ID)
             ciC.CompareOp = CompareOp.Equal
-            ciC.LogicOp = LogicOp.AND_
+            ciC.LogicOp = LogicOp.And
             ccC.Add(ciC)
 
             ciC = New ConditionItem
             ciC.FldName = "BPRECESS_C_PRECESS_ID"
-            ciC.FldDataType = FieldDataType.STRING
+            ciC.FldDataType = FieldDataType.FldString
             ciC.FldValue = PRECESS_ID
             ciC.CompareOp = CompareOp.Equal
-            ciC.LogicOp = LogicOp.AND_
+            ciC.LogicOp = LogicOp.And
             ccC.Add(ciC)
 
 

@@ -24,10 +24,10 @@ Public Class TWFE_PC_HEADSHIP
             If PC_HEADSHIP_PC_ID <> "" Then
                 ciM = New ConditionItem
                 ciM.FldName = "PC_HEADSHIP_PC_ID"
-                ciM.FldDataType = FieldDataType.STRING
+                ciM.FldDataType = FieldDataType.FldString
                 ciM.FldValue = PC_HEADSHIP_PC_ID
                 ciM.CompareOp = CompareOp.Equal
-                ciM.LogicOp = LogicOp.AND_
+                ciM.LogicOp = LogicOp.And
                 ccM.Add(ciM)
             End If
 
@@ -56,10 +56,10 @@ Public Class TWFE_PC_HEADSHIP
             If PC_HEADSHIP_PC_ID <> "" Then
                 ciM = New ConditionItem
                 ciM.FldName = "PC_HEADSHIP_PC_ID"
-                ciM.FldDataType = FieldDataType.STRING
+                ciM.FldDataType = FieldDataType.FldString
                 ciM.FldValue = PC_HEADSHIP_PC_ID
                 ciM.CompareOp = CompareOp.Equal
-                ciM.LogicOp = LogicOp.AND_
+                ciM.LogicOp = LogicOp.And
                 ccM.Add(ciM)
             End If
 
@@ -90,17 +90,17 @@ Public Class TWFE_PC_HEADSHIP
             Dim ciM As New ConditionItem
             ciM = New ConditionItem
             ciM.FldName = "PC_HEADSHIP_PC_ID"
-            ciM.FldDataType = FieldDataType.STRING
+            ciM.FldDataType = FieldDataType.FldString
             ciM.FldValue = PC_HEADSHIP_PC_ID
             ciM.CompareOp = CompareOp.Equal
-            ciM.LogicOp = LogicOp.AND_
+            ciM.LogicOp = LogicOp.And
             ccM.Add(ciM)
             ciM = New ConditionItem
             ciM.FldName = "PC_HEADSHIP_HS_ID"
-            ciM.FldDataType = FieldDataType.STRING
+            ciM.FldDataType = FieldDataType.FldString
             ciM.FldValue = PC_HEADSHIP_HS_ID
             ciM.CompareOp = CompareOp.Equal
-            ciM.LogicOp = LogicOp.AND_
+            ciM.LogicOp = LogicOp.And
             ccM.Add(ciM)
 
             dtM = AppDB.QueryData(sysParams, ccM, mTable, "*", "", "")

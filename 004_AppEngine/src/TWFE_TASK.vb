@@ -110,10 +110,10 @@ Public Class TWFE_TASK
             Dim ci As New ConditionItem
 
             ci.FldName = "TASK_ID"
-            ci.FldDataType = FieldDataType.STRING
+            ci.FldDataType = FieldDataType.FldString
             ci.FldValue = TASK_ID
             ci.CompareOp = CompareOp.Equal
-            ci.LogicOp = LogicOp.AND_
+            ci.LogicOp = LogicOp.And
             cc.Add(ci)
 
             dt = AppDB.QueryData(sysParams, cc, mTable, "*", "", "")

@@ -22,38 +22,38 @@ Public Class VWEF_TASK_USER
         Try
             ' All four filters are always added and joined with AND, so a row must match the form,
             ' process type, node and task id exactly.
-            Dim cdts As New DBBase.ConditionCollection
-            Dim cdt As DBBase.ConditionItem
+            Dim cdts As New DBCommon.ConditionCollection
+            Dim cdt As DBCommon.ConditionItem
 
-            cdt = New DBBase.ConditionItem
+            cdt = New DBCommon.ConditionItem
             cdt.FldName = "TASK_FORM_ID"
-            cdt.FldDataType = FieldDataType.Char
+            cdt.FldDataType = FieldDataType.FldString
             cdt.FldValue = TASK_FORM_ID
-            cdt.CompareOp = CompareOp.Eq
+            cdt.CompareOp = CompareOp.Equal
             cdt.LogicOp = LogicOp.And
             cdts.Add(cdt)
 
-            cdt = New DBBase.ConditionItem
+            cdt = New DBCommon.ConditionItem
             cdt.FldName = "TASK_PROCESS_TYPE"
-            cdt.FldDataType = FieldDataType.Char
+            cdt.FldDataType = FieldDataType.FldString
             cdt.FldValue = TASK_PROCESS_TYPE
-            cdt.CompareOp = CompareOp.Eq
+            cdt.CompareOp = CompareOp.Equal
             cdt.LogicOp = LogicOp.And
             cdts.Add(cdt)
 
-            cdt = New DBBase.ConditionItem
+            cdt = New DBCommon.ConditionItem
             cdt.FldName = "TASK_CONDTION_G_ID"
-            cdt.FldDataType = FieldDataType.Char
+            cdt.FldDataType = FieldDataType.FldString
             cdt.FldValue = TASK_CONDTION_G_ID
-            cdt.CompareOp = CompareOp.Eq
+            cdt.CompareOp = CompareOp.Equal
             cdt.LogicOp = LogicOp.And
             cdts.Add(cdt)
 
-            cdt = New DBBase.ConditionItem
+            cdt = New DBCommon.ConditionItem
             cdt.FldName = "TASK_PROCESS_ID"
-            cdt.FldDataType = FieldDataType.Char
+            cdt.FldDataType = FieldDataType.FldString
             cdt.FldValue = TASK_PROCESS_ID
-            cdt.CompareOp = CompareOp.Eq
+            cdt.CompareOp = CompareOp.Equal
             cdt.LogicOp = LogicOp.And
             cdts.Add(cdt)
 

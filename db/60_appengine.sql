@@ -1,0 +1,66 @@
+-- AppEngine (004): what its engine (jobs E1-E5) reads and writes besides AppClass's tables
+-- (10_appclass.sql: templates, tasks, bills, users) and BILLDOWITH's (50_billdowith.sql: TBILL_DATA).
+
+-- The scanned image of a bill, by the bill's barcode; a node with BPROCESS_C_FLAG '1' waits for it.
+CREATE TABLE TBILL_IMAGE (
+    BI_ID NVARCHAR(20) NOT NULL PRIMARY KEY,
+    BI_BILL_BARCODE NVARCHAR(60) NULL
+);
+
+-- Mail the engine queues: MS_FLAG 0 to send, 2 held until its task (MS_TASK_ID) is handled, when
+-- the engine sets 0 and puts the task's status in MS_SUBJECT; MS_TYPE toaudit, tosubmit, ..._wait.
+CREATE TABLE TWFE_MAIL_SEND (
+    MS_ID NVARCHAR(20) NOT NULL PRIMARY KEY,
+    MS_TO_EMAIL NVARCHAR(200) NULL,
+    MS_TYPE NVARCHAR(20) NULL,
+    MS_SUBJECT NVARCHAR(200) NULL,
+    MS_CONTENT NVARCHAR(MAX) NULL,
+    MS_SEND_NAME NVARCHAR(100) NULL,
+    MS_FORM_ID NVARCHAR(50) NULL,
+    MS_TASK_ID NVARCHAR(20) NULL,
+    MS_FLAG INT NOT NULL DEFAULT 0,
+    MS_STATUS NVARCHAR(20) NOT NULL DEFAULT ''
+);
+
+-- A headship handed to another user (USERA_ID) from one day to another.
+CREATE TABLE TUSER_AUTH (
+    USERA_ID NVARCHAR(20) NOT NULL,
+    USERA_AUTH_HEADSHIP NVARCHAR(20) NOT NULL,
+    USERA_AUTH_TIME DATETIME NULL,
+    USERA_UNAUTH_TIME DATETIME NULL,
+    PRIMARY KEY (USERA_ID, USERA_AUTH_HEADSHIP)
+);
+
+-- How a bill of an audit type is tied to the apply bill it names (BILL_APPLY, a bill number):
+-- '一次关联' uses the apply bill up once the bill is closed or refused.
+CREATE TABLE TFORM_UNION (
+    FORMU_AUDIT_TYPE NVARCHAR(20) NOT NULL PRIMARY KEY,
+    FORM_UNION_TYPE NVARCHAR(20) NULL
+);
+
+-- The users of each headship with their names (the engine's name for VHAEDSHIP_USERNAME).
+CREATE VIEW VHEADSHIP_USERNAME AS
+SELECT V.USER_ID, U.USER_NAME, V.HEADSHIP_ID, V.HS_NAME
+FROM VHAEDSHIP_USERNAME V INNER JOIN TUSER U ON U.USER_ID = V.USER_ID;
+
+-- Mail addresses of the users of each headship, per site.
+CREATE VIEW VHS_USER_MAIL AS
+SELECT UH.USERH_USER, UH.USERH_HEADSHIP, UH.USERH_SITE, U.USER_EMAIL
+FROM TUSER_HEADSHIP UH INNER JOIN TUSER U ON U.USER_ID = UH.USERH_USER;
+
+-- Handed-over headships with the mail address and site of the user who holds them.
+CREATE VIEW VUSER_AUTH AS
+SELECT A.USERA_ID, A.USERA_AUTH_HEADSHIP, A.USERA_AUTH_TIME, A.USERA_UNAUTH_TIME, U.USER_EMAIL, U.USER_SITE
+FROM TUSER_AUTH A INNER JOIN TUSER U ON U.USER_ID = A.USERA_ID;
+
+-- A bill's form XML with the bill's form type (BILL_TEMPLATE_TYPE, as BILLDOWITH saves it).
+CREATE VIEW VBILL_DATA AS
+SELECT D.*, B.BILL_TEMPLATE_TYPE AS FORM_TYPE
+FROM TBILL_DATA D INNER JOIN TBILL B ON B.BILL_ID = D.BILLD_BILL_ID;
+
+CREATE VIEW VBILL_UNION AS
+SELECT B.BILL_ID, B.BILL_NO, B.BILL_APPLY, U.FORM_UNION_TYPE
+FROM TBILL B LEFT JOIN TFORM_UNION U ON U.FORMU_AUDIT_TYPE = B.BILL_AUDIT_TYPE;
+
+INSERT INTO TIDF (IDF_SITE, IDF_TABLE, IDF_COL, IDF_PREFIX, IDF_SUFFIX, IDF_LENGTH, IDF_VALUE, IDF_STEP)
+VALUES ('S0001', 'TWFE_MAIL_SEND', 'MS_ID', 'ML', '', 6, 0, 1);
