@@ -17,6 +17,7 @@ Module Program
             If WFEApiJobs.Run(job, rest) Then Return 0
             If Actal.Run(job, rest) Then Return 0
             If BillJobs.Run(job, rest) Then Return 0
+            If EngineJobs.Run(job, rest) Then Return 0
         Catch ex As Exception
             Console.WriteLine("error: " & ex.ToString())
             Return 1
