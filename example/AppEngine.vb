@@ -140,7 +140,7 @@ Module EngineJobs
             End If
         Next
         Dim chart As New Xml.XmlDocument()
-        chart.LoadXml(Query(p, "SELECT TASK_SVG FROM TWFE_TASK WHERE TASK_FORM_ID = @p0 AND TASK_SVG IS NOT NULL ORDER BY TASK_UPDATE DESC", a).Rows(0)(0).ToString())
+        chart.LoadXml(Query(p, "SELECT TASK_SVG FROM TWFE_TASK WHERE TASK_FORM_ID = @p0 AND TASK_SVG IS NOT NULL ORDER BY TASK_UPDATE DESC, TASK_ID DESC", a).Rows(0)(0).ToString())
         Console.WriteLine("chart of " & a & ":")
         For Each el As Xml.XmlElement In chart.DocumentElement.ChildNodes.OfType(Of Xml.XmlElement)()
             Console.WriteLine("  " & el.GetAttribute("id") & " fill=" & el.GetAttribute("fill") & " stroke=" & el.GetAttribute("stroke") & " label=" & el.GetAttribute("labelText").Replace(vbCr, "").Replace(vbLf, "\n"))
