@@ -1,10 +1,13 @@
 ' AppClass's jobs A1-A12 (shared/PLAN.md) on rows this module puts in: a template process of two
-' approval steps (data/appclass/flow.svg), bills of type X1 for it, and the reference rows of
+' approval steps (data/appclass/flow.svg), bills of this run's own type for it, and the reference rows of
 ' db/10_appclass.sql (users zhangsan/lisi/wangwu, password 123456; headships H3 -> H2 -> H1).
 Imports System.Windows.Forms
 Imports AC = AppClass
 
 Module AppClassJobs
+
+    ''' <summary>This run's form type, so that a run's bills see only the template the run made.</summary>
+    ReadOnly RunType As String = "X" & DateTime.Now.ToString("HHmmssfff")
 
     ''' <summary>The host's sysParams, user U0001 unless given.</summary>
     Function Params(Optional ByVal user As String = "U0001") As String()
@@ -37,7 +40,8 @@ Module AppClassJobs
 
     ''' <summary>A template process: begin -> N1 (department head, H2) -> N2 (general manager, H1) -> end,
     ''' each edge its own row; N1 runs when the bill's amount is above 0 and mails its handlers.</summary>
-    Function MakeTemplate(ByVal p() As String, Optional ByVal formType As String = "X1") As String
+    Function MakeTemplate(ByVal p() As String, Optional ByVal formType As String = Nothing) As String
+        formType = If(formType, RunType)
         Dim svg As String = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data/appclass/flow.svg"))
         Dim id As String = New AC.BProcess().Add_PROCESS(p, "费用报销流程", "B", "0", "", "", "▓" & formType & "▓", "", "S0001", "HSS01", svg, "示例").Tables(0).Rows(0)("BPROCESS_ID").ToString()
         Dim pc As New AC.BProcess_Content()
@@ -60,8 +64,9 @@ Module AppClassJobs
         Return id
     End Function
 
-    ''' <summary>A bill of type X1 (or the type given) filled in by zhangsan (headship H3) for the given amount.</summary>
-    Function MakeBill(ByVal p() As String, ByVal amount As Decimal, Optional ByVal formType As String = "X1") As String
+    ''' <summary>A bill of this run's type (or the type given) filled in by zhangsan (headship H3) for the given amount.</summary>
+    Function MakeBill(ByVal p() As String, ByVal amount As Decimal, Optional ByVal formType As String = Nothing) As String
+        formType = If(formType, RunType)
         Dim db As New DBCommon.DBase("TBILL")
         Dim ds As DataSet = db.GetStruct(p)
         Dim id As String = "BX" & DateTime.Now.ToString("yyMMddHHmmssfff")
@@ -132,7 +137,7 @@ Module AppClassJobs
         AddRow(ds, "PUNION_ID", "PU" & id, "PUNION_PROCESS_ID", id, "PUNION_SITE_ID", "S0001", "PUNION_SYSTEM_ID", "HSS01", "PUNION_TYPE", "B")
         union.Add(p, ds)
         Console.WriteLine("TWBS_PUNION.Get_PROCESS_ID(B) = " & New AC.TWBS_PUNION().Get_PROCESS_ID(p, "B"))
-        Console.WriteLine("BProcess.Get_PROCESS_TYPE_ID(▓X1▓) = " & New AC.BProcess().Get_PROCESS_TYPE_ID(p, "▓X1▓"))
+        Console.WriteLine("BProcess.Get_PROCESS_TYPE_ID(▓" & RunType & "▓) = " & New AC.BProcess().Get_PROCESS_TYPE_ID(p, "▓" & RunType & "▓") & " (made " & id & ")")
     End Sub
 
     Sub JobA2(ByVal p() As String)

@@ -81,14 +81,7 @@ Module Data
                 ' <table> add col=value... | get key=value | delete key=value | bdelete key=value | list
                 Dim biz As New DBase(args(0))
                 Select Case args(1)
-                    Case "add"
-                        Dim ds As DataSet = biz.GetStruct(sp)
-                        Dim row As DataRow = ds.Tables(0).NewRow()
-                        For Each pair As String In args.Skip(2)
-                            row(pair.Split("="c)(0)) = pair.Split("="c)(1)
-                        Next
-                        ds.Tables(0).Rows.Add(row)
-                        Show(biz.Add(sp, ds))
+                    Case "add" : Show(biz.Add(sp, WithRow(biz.GetStruct(sp), args.Skip(2))))
                     Case "get" : Show(biz.GetItemByKey(sp, Fields(args(2))))
                     Case "delete" : Console.WriteLine("deleted: " & biz.Delete(sp, Fields(args(2))))
                     Case "bdelete" : Console.WriteLine("business deleted: " & biz.BusinessDelete(sp, Fields(args(2))))
@@ -96,10 +89,18 @@ Module Data
                 Show(biz.GetList(sp))
                 Console.WriteLine("count: " & biz.GetRecordCount(sp))
             Case "D9"
-                ' <table> [page size] [page no]: DBBase's DalBase list, then the audit log
+                ' <table> [page size] [page no] | add col=value... | delete key=value: DBBase's DalBase, then the table's audit log
                 Dim dal As New DBBase.DalBase(args(0), sp)
-                Show(If(args.Length > 2, dal.GetList(sp, CInt(args(1)), CInt(args(2))), dal.GetList(sp)))
+                Select Case If(args.Length > 1, args(1), "")
+                    Case "add" : Show(dal.Add(sp, WithRow(dal.GetStruct(sp), args.Skip(2))))
+                    Case "delete" : Console.WriteLine("deleted: " & dal.Delete(sp, Fields(args(2))))
+                End Select
+                Show(If(args.Length > 2 AndAlso IsNumeric(args(1)), dal.GetList(sp, CInt(args(1)), CInt(args(2))), dal.GetList(sp)))
                 Console.WriteLine("count: " & dal.GetRecordCount(sp))
+                Console.WriteLine("audit log (TSYS_LOG):")
+                Dim log As New ConditionCollection()
+                log.Add(New ConditionItem() With {.FldName = "SYS_LOG_TABLE", .FldValue = args(0), .CompareOp = CompareOp.Equal, .FldDataType = FieldDataType.FldString, .LogicOp = LogicOp.And})
+                Show(AppDB.QueryData(sp, log, "TSYS_LOG", "SYS_LOG_ID, SYS_LOG_ACTION, SYS_LOG_USER", "", "ORDER BY SYS_LOG_ID"))
             Case "D11"
                 Console.WriteLine(New ACException(sp, args(0)).Message)
                 ApplicationLog.WriteToFile(sp, New ACException(sp, args(0)), "example D11")
@@ -114,6 +115,16 @@ Module Data
 
     Private Function Pairs(ByVal args As IEnumerable(Of String)) As String()
         Return args.Select(Function(a) a.Replace("=", "〓")).ToArray()
+    End Function
+
+    ''' <summary>The table's structure with one row of the given col=value pairs added.</summary>
+    Private Function WithRow(ByVal ds As DataSet, ByVal pairs As IEnumerable(Of String)) As DataSet
+        Dim row As DataRow = ds.Tables(0).NewRow()
+        For Each pair As String In pairs
+            row(pair.Split("="c)(0)) = pair.Split("="c)(1)
+        Next
+        ds.Tables(0).Rows.Add(row)
+        Return ds
     End Function
 
     Private Function Fields(ByVal pair As String) As FieldCollection

@@ -88,9 +88,18 @@ Module Vallevan
 
     ''' <summary>Puts one row in (replacing the row of the same key): "FIELD〓value" pairs, the key first.</summary>
     Sub Put(ByVal p() As String, ByVal table As String, ByVal ParamArray fields() As String)
-        Dim key() As String = fields(0).Split("〓"c)
-        DBBase.AppDB.DelData(p, table, key(0), key(1))
-        DBBase.AppDB.AddNew(p, table, "", fields)
+        PutRows(p, table, {fields})
+    End Sub
+
+    ''' <summary>Puts rows in as Put does, deleting the rows of every key first, so that rows sharing a key all stand.</summary>
+    Sub PutRows(ByVal p() As String, ByVal table As String, ByVal rows As IEnumerable(Of String()))
+        For Each fields As String() In rows
+            Dim key() As String = fields(0).Split("〓"c)
+            DBBase.AppDB.DelData(p, table, key(0), key(1))
+        Next
+        For Each fields As String() In rows
+            DBBase.AppDB.AddNew(p, table, "", fields)
+        Next
     End Sub
 
     ''' <summary>Rows of one table, given as "A|B|..." each: the columns' names, ":n" a number, ":d" a date.</summary>
@@ -143,12 +152,14 @@ Module Vallevan
             Put(p, "TBILL", "BILL_ID〓" & v(0), "BILL_NO〓" & v(1), "FORM_CODE〓" & v(2), "BILL_FLAG〓" & v(3), "BILL_REMARK〓" & v(4))
         Next
         ' id (the table numbers its rows), budget bill, department, subject, year, month, amount
+        Dim budgets As New List(Of String())
         For Each d As String In {"BD01|YB1|D1|S1|2024|0|12000", "BD02|YB1|D1|S2|2024|0|6000", "BD03|YB2|D2|S1|2024|0|8000", "BD04|YB1|D1|S1|2024|1|1000",
                                  "BD05|YB1|D1|S1|2024|2|1500", "BD06|YB1|D1|S2|2024|1|500", "BD07|YB2|D2|S1|2024|1|700", "BD08|YB3|D3|S2|2024|0|3000",
                                  "BD09|YB3|D3|S2|2024|3|250", "BD10|YB4|D1|S1|2024|2|300", "BD11|YB1|D1|S1|2023|0|9999"}
             Dim v() As String = d.Split("|"c)
-            Put(p, "TBUDGET_DATA", "BUDGETD_BILL_ID〓" & v(1), "BUDGETD_DEPARTMENT〓" & v(2), "BUDGETD_SUBJECT_BUDGET〓" & v(3), "BUDGETD_YEAR〓" & v(4), "BUDGETD_MONTH〓" & v(5), "BUDGETD_AMOUNT〓" & v(6))
+            budgets.Add({"BUDGETD_BILL_ID〓" & v(1), "BUDGETD_DEPARTMENT〓" & v(2), "BUDGETD_SUBJECT_BUDGET〓" & v(3), "BUDGETD_YEAR〓" & v(4), "BUDGETD_MONTH〓" & v(5), "BUDGETD_AMOUNT〓" & v(6)})
         Next
+        PutRows(p, "TBUDGET_DATA", budgets)
         ' id, bill, fee subject, budget subject, amount, department, month (each bill takes from the year and the month)
         For Each e As String In {"E1|B1|F1|S1|800|D1|0", "E2|B1|F1|S1|800|D1|1", "E3|B2|F2|S2|300|D1|0", "E4|B2|F2|S2|300|D1|1",
                                  "E5|B3|F1|S1|999|D1|0", "E6|B4|F1|S1|450|D2|0", "E7|B4|F1|S1|450|D2|1"}

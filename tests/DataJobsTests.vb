@@ -108,15 +108,24 @@ Public Class DataJobsTests
     End Sub
 
     <Fact>
-    Public Sub TableAccessPagesAndAuditsDeletes()
-        DbUtil.ExecuteSql(sp, "INSERT INTO TTEST (TT_ID, TT_CODE) VALUES ('a', 'A'), ('b', 'B'), ('c', 'C')")
+    Public Sub TableAccessPagesAndAuditsAddsAndDeletes()
+        DbUtil.ExecuteSql(sp, "INSERT INTO TTEST (TT_ID, TT_CODE, TT_ACTIVE) VALUES ('a', 'A', 'Y'), ('b', 'B', 'Y'), ('c', 'C', 'Y'), ('d', 'D', 'N')")
         Dim dal As New DBBase.DalBase("TTEST", sp)
+        Dim adds As Integer = CInt(DbUtil.ExecuteScalar(sp, "SELECT COUNT(*) FROM TSYS_LOG WHERE SYS_LOG_TABLE = 'TTEST' AND SYS_LOG_ACTION = 'ADD'"))
+        ' The list leaves the inactive row out, and an add after it still takes its key from the TIDF rule.
         Assert.Equal("c", dal.GetList(sp, 2, 2).Tables(0).Rows.Cast(Of DataRow).Single()("TT_ID"))
+        Dim ds As DataSet = dal.GetStruct(sp)
+        ds.Tables(0).Rows.Add(ds.Tables(0).NewRow())
+        ds.Tables(0).Rows(0)("TT_CODE") = "E"
+        Assert.Equal("T00010X", dal.Add(sp, ds).Tables(0).Rows(0)("TT_ID"))
+        ds.Tables(0).Rows(0)("TT_CODE") = "A"
+        Assert.Throws(Of ACException)(Function() dal.Add(sp, ds))
+        Assert.Equal(adds + 1, CInt(DbUtil.ExecuteScalar(sp, "SELECT COUNT(*) FROM TSYS_LOG WHERE SYS_LOG_TABLE = 'TTEST' AND SYS_LOG_ACTION = 'ADD'")))
         Dim key As New FieldCollection()
         key.Add(New Field() With {.FldName = "TT_ID", .FldValue = "b", .FldDataType = FieldDataType.FldString})
         Dim before As Integer = CInt(DbUtil.ExecuteScalar(sp, "SELECT COUNT(*) FROM TSYS_LOG WHERE SYS_LOG_TABLE = 'TTEST' AND SYS_LOG_ACTION = 'DELETE'"))
         Assert.True(dal.Delete(sp, key))
-        Assert.Equal(2, dal.GetRecordCount(sp))
+        Assert.Equal(4, dal.GetRecordCount(sp))
         Assert.Equal(before + 1, CInt(DbUtil.ExecuteScalar(sp, "SELECT COUNT(*) FROM TSYS_LOG WHERE SYS_LOG_TABLE = 'TTEST' AND SYS_LOG_ACTION = 'DELETE' AND SYS_LOG_USER = 'U0001'")))
     End Sub
 

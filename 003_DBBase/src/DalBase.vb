@@ -48,6 +48,8 @@ Public Class DalBase
     Private Function GetActiveField(ByVal sysParams() As String) As String
         Dim sRet As String = ""
         Dim sWhere As String = " DM_ESPECIAL_COL = 'AC' And DM_TABLE = '" & m_tableName & "'"
+        Dim fldCol As FieldCollection = GetDmFields(sysParams, sWhere)
+        If Not fldCol Is Nothing Then sRet = fldCol(0).FldName
         Return sRet
     End Function
 
@@ -68,7 +70,20 @@ Public Class DalBase
     Private Function GetHSsystemField(ByVal sysParams() As String) As String
         Dim sRet As String = ""
         Dim sWhere As String = " DM_TABLE = '" & m_tableName & "' And DM_ESPECIAL_COL = 'HS'"
+        Dim fldCol As FieldCollection = GetDmFields(sysParams, sWhere)
+        If Not fldCol Is Nothing Then sRet = fldCol(0).FldName
         Return sRet
+    End Function
+
+    'TDM中符合条件的字段集合, 没有时为 Nothing
+    Private Function GetDmFields(ByVal sysParams() As String, ByVal sWhere As String) As FieldCollection
+        Dim ds As DataSet = AppDB.getDataSet(sysParams, "Select DM_COL, DM_COL_TYPE From TDM Where" & sWhere, "TDM", "", "", "", Nothing)
+        If ds.Tables(0).Rows.Count = 0 Then Return Nothing
+        Dim fldCol As New FieldCollection
+        For Each dr As DataRow In ds.Tables(0).Rows
+            fldCol.Add(New Field() With {.FldName = dr("DM_COL").ToString.Trim, .FldDataType = GetColType(dr("DM_COL_TYPE").ToString)})
+        Next
+        Return fldCol
     End Function
 
     Private Function GetSqlSelect() As String
@@ -91,7 +106,7 @@ Public Class DalBase
     '业务关键字段集合
     Public Function GetpkBusinessFileds(ByVal sysParams() As String) As FieldCollection
         Dim sWhere As String = " DM_TABLE = '" & m_tableName & "' And DM_BUSINESS_KEY = 1"
-        Dim pkBusFields As New FieldCollection
+        Dim pkBusFields As FieldCollection = GetDmFields(sysParams, sWhere)
 
         Return pkBusFields
     End Function
@@ -99,7 +114,7 @@ Public Class DalBase
     '主键集合
     Public Function GetpkFileds(ByVal sysParams() As String) As FieldCollection
         Dim sWhere As String = " DM_TABLE = '" & m_tableName & "' And DM_KEY = 1"
-        Dim pkFields As New FieldCollection
+        Dim pkFields As FieldCollection = GetDmFields(sysParams, sWhere)
 
         Return pkFields
     End Function
@@ -350,18 +365,18 @@ Public Class DalBase
     '查询所有记录  WHERE EXISTS ( SELECT 1 FROM RO where HS_PUBLIC or (in the right sys_id ))
     Public Overridable Function GetList(ByVal sysParams() As String) As DataSet
         m_ActiveField = GetActiveField(sysParams)
-        m_RecordIDField = GetHSsystemField(sysParams)
+        m_HSsystemField = GetHSsystemField(sysParams)
         Dim sSql As String = ""
 
         If "" <> m_ActiveField.Trim & "" Then
             sSql = m_sqlSelect.Trim & " WHERE " & m_ActiveField & " = 'Y'"
-            If "" <> m_RecordIDField.Trim & "" Then
-                sSql = sSql & " AND " & m_RecordIDField & " in (" & GetHSsystem(sysParams) & ")"
+            If "" <> m_HSsystemField.Trim & "" Then
+                sSql = sSql & " AND " & m_HSsystemField & " in (" & GetHSsystem(sysParams) & ")"
             End If
         Else
             sSql = m_sqlSelect.Trim
-            If "" <> m_RecordIDField.Trim & "" Then
-                sSql = sSql & " WHERE " & m_RecordIDField & " in (" & GetHSsystem(sysParams) & ")"
+            If "" <> m_HSsystemField.Trim & "" Then
+                sSql = sSql & " WHERE " & m_HSsystemField & " in (" & GetHSsystem(sysParams) & ")"
             End If
         End If
         Return AppDB.getDataSet(sysParams, sSql, m_tableName, "", "", "", Nothing)
@@ -370,18 +385,18 @@ Public Class DalBase
     '查询所有记录分页显示
     Public Overridable Function GetList(ByVal sysParams() As String, ByVal colNames As String) As DataSet
         m_ActiveField = GetActiveField(sysParams)
-        m_RecordIDField = GetHSsystemField(sysParams)
+        m_HSsystemField = GetHSsystemField(sysParams)
         Dim sSql As String = ""
 
         If "" <> m_ActiveField.Trim & "" Then
             sSql = m_sqlSelect.Trim.Replace("*", " " & colNames & " ") & " WHERE " & m_ActiveField & " = 'Y'"
-            If "" <> m_RecordIDField.Trim & "" Then
-                sSql = sSql & " AND " & m_RecordIDField & " in (" & GetHSsystem(sysParams) & ")"
+            If "" <> m_HSsystemField.Trim & "" Then
+                sSql = sSql & " AND " & m_HSsystemField & " in (" & GetHSsystem(sysParams) & ")"
             End If
         Else
             sSql = m_sqlSelect.Trim.Replace("*", " " & colNames & " ")
-            If "" <> m_RecordIDField.Trim & "" Then
-                sSql = sSql & " WHERE " & m_RecordIDField & " in (" & GetHSsystem(sysParams) & ")"
+            If "" <> m_HSsystemField.Trim & "" Then
+                sSql = sSql & " WHERE " & m_HSsystemField & " in (" & GetHSsystem(sysParams) & ")"
             End If
         End If
         Return AppDB.getDataSet(sysParams, sSql, m_tableName, "", "", "", Nothing)
@@ -391,18 +406,18 @@ Public Class DalBase
     '查询所有记录分页显示
     Public Overridable Function GetList(ByVal sysParams() As String, ByVal pageSize As Integer, ByVal pageNo As Integer) As DataSet
         m_ActiveField = GetActiveField(sysParams)
-        m_RecordIDField = GetHSsystemField(sysParams)
+        m_HSsystemField = GetHSsystemField(sysParams)
         Dim sSql As String = ""
 
         If "" <> m_ActiveField.Trim & "" Then
             sSql = m_sqlSelect.Trim & " WHERE " & m_ActiveField & " = 'Y'"
-            If "" <> m_RecordIDField.Trim & "" Then
-                sSql = sSql & " AND " & m_RecordIDField & " in (" & GetHSsystem(sysParams) & ")"
+            If "" <> m_HSsystemField.Trim & "" Then
+                sSql = sSql & " AND " & m_HSsystemField & " in (" & GetHSsystem(sysParams) & ")"
             End If
         Else
             sSql = m_sqlSelect.Trim
-            If "" <> m_RecordIDField.Trim & "" Then
-                sSql = sSql & " WHERE " & m_RecordIDField & " in (" & GetHSsystem(sysParams) & ")"
+            If "" <> m_HSsystemField.Trim & "" Then
+                sSql = sSql & " WHERE " & m_HSsystemField & " in (" & GetHSsystem(sysParams) & ")"
             End If
         End If
         Return DbUtil.GetDataSetPage(sysParams, AppDB.getDataSet(sysParams, sSql), pageSize, pageNo)
@@ -411,18 +426,18 @@ Public Class DalBase
     '查询所有记录分页显示
     Public Overridable Function GetList(ByVal sysParams() As String, ByVal colNames As String, ByVal pageSize As Integer, ByVal pageNo As Integer) As DataSet
         m_ActiveField = GetActiveField(sysParams)
-        m_RecordIDField = GetHSsystemField(sysParams)
+        m_HSsystemField = GetHSsystemField(sysParams)
         Dim sSql As String = ""
 
         If "" <> m_ActiveField.Trim & "" Then
             sSql = m_sqlSelect.Trim.Replace("*", " " & colNames & " ") & " WHERE " & m_ActiveField & " = 'Y'"
-            If "" <> m_RecordIDField.Trim & "" Then
-                sSql = sSql & " AND " & m_RecordIDField & " in (" & GetHSsystem(sysParams) & ")"
+            If "" <> m_HSsystemField.Trim & "" Then
+                sSql = sSql & " AND " & m_HSsystemField & " in (" & GetHSsystem(sysParams) & ")"
             End If
         Else
             sSql = m_sqlSelect.Trim.Replace("*", " " & colNames & " ")
-            If "" <> m_RecordIDField.Trim & "" Then
-                sSql = sSql & " WHERE " & m_RecordIDField & " in (" & GetHSsystem(sysParams) & ")"
+            If "" <> m_HSsystemField.Trim & "" Then
+                sSql = sSql & " WHERE " & m_HSsystemField & " in (" & GetHSsystem(sysParams) & ")"
             End If
         End If
         Return DbUtil.GetDataSetPage(sysParams, AppDB.getDataSet(sysParams, sSql), pageSize, pageNo)
