@@ -93,8 +93,8 @@ Module Vallevan
 
     ''' <summary>Puts rows in as Put does, deleting the rows of every key first, so that rows sharing a key all stand.</summary>
     Sub PutRows(ByVal p() As String, ByVal table As String, ByVal rows As IEnumerable(Of String()))
-        For Each fields As String() In rows
-            Dim key() As String = fields(0).Split("〓"c)
+        For Each pair As String In rows.Select(Function(f) f(0)).Distinct()
+            Dim key() As String = pair.Split("〓"c)
             DBBase.AppDB.DelData(p, table, key(0), key(1))
         Next
         For Each fields As String() In rows
