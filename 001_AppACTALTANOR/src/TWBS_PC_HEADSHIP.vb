@@ -40,7 +40,7 @@ Public Class TWBS_PC_HEADSHIP
         Dim Parms(2) As String
         ' The code is 14 timestamp digits followed by Random.Next(100, 999), which ranges from 100
         ' to 998, giving 17 characters.
-        Parms(0) = "BPC_HEADSHIP_CODE" & "〓" & Format(Now, "yyyyMMddhhmmss") & ObjR.next(100, 999).ToString
+        Parms(0) = "BPC_HEADSHIP_CODE" & "〓" & Format(Now, "yyyyMMddHHmmss") & ObjR.next(100, 999).ToString
         Parms(1) = "BPC_HEADSHIP_PC_ID" & "〓" & PC_HEADSHIP_PC_ID
         Parms(2) = "BPC_HEADSHIP_HS_ID" & "〓" & PC_HEADSHIP_HS_ID
         Add_PC_HEADSHIP = AppDB.AddNew(sysParams, "TWBS_PC_HEADSHIP", "BPC_HEADSHIP_ID", Parms, True, Nothing)
