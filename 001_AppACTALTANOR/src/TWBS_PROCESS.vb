@@ -171,8 +171,8 @@ Public Class TWBS_PROCESS
         Dim ObjR
         ObjR = New System.Random
         Dim Parms(11) As String
-        ' The code uses the same timestamp plus three random digits as BPC_HEADSHIP_CODE.
-        Parms(0) = "BPROCESS_CODE" & "〓" & Format(Now, "yyyyMMddhhmmss") & ObjR.next(100, 999).ToString
+        ' The code uses a timestamp plus three random digits, like BPC_HEADSHIP_CODE.
+        Parms(0) = "BPROCESS_CODE" & "〓" & Format(Now, "yyyyMMddHHmmss") & ObjR.next(100, 999).ToString
         Parms(1) = "BPROCESS_NAME" & "〓" & BPROCESS_NAME
         Parms(2) = "BPROCESS_TYPE" & "〓" & BPROCESS_TYPE
         Parms(3) = "BPROCESS_CLASS" & "〓" & BPROCESS_CLASS
