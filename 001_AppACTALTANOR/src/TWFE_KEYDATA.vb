@@ -120,7 +120,7 @@ Public Class TWFE_KEYDATA
 
     ''' <summary>
     ''' There is no Try block here, so a failing insert reaches the caller. modifyKeyData logs the
-    ''' error instead.
+    ''' error and then rethrows it.
     ''' </summary>
     Public Function AddKeyData(ByVal sysParams As String(), ByVal KEYDATA_NAME As String, ByVal KEYDATA_VALUE As String, ByVal KEYDATA_TYPE As String, ByVal KEYDATA_F_PARAMS As String, ByVal KEYDATA_F_NAME As String, ByVal KEYDATA_F_FIELD As String, ByVal KEYDATA_F_TYPE As String, ByVal KEYDATA_F_RELATION As String, ByVal KEYDATA_F_VALUE As String, ByVal KEYDATA_D_TYPE As String, ByVal KEYDATA_D_TABLE As String, ByVal KEYDATA_D_NAME As String, ByVal KEYDATA_D_VALUE As String, ByVal KEYDATA_D_SQL As String) As DataSet
         ' strFlds(13) declares 14 slots, indexes 0 to 13, each holding a column name, the 〓
@@ -145,8 +145,8 @@ Public Class TWFE_KEYDATA
     End Function
     ''' <summary>
     ''' Overwrites all fourteen columns of the row with this KEYDATA_ID. Every argument must
-    ''' therefore carry the value to keep, not only the changed ones. Errors are logged and not
-    ''' rethrown, so the caller cannot tell that the update failed.
+    ''' therefore carry the value to keep, not only the changed ones. Errors are logged and then
+    ''' rethrown, so the caller learns that the update failed.
     ''' </summary>
     Public Sub modifyKeyData(ByVal sysParams As String(), ByVal KEYDATA_ID As String, ByVal KEYDATA_NAME As String, ByVal KEYDATA_VALUE As String, ByVal KEYDATA_TYPE As String, ByVal KEYDATA_F_PARAMS As String, ByVal KEYDATA_F_NAME As String, ByVal KEYDATA_F_FIELD As String, ByVal KEYDATA_F_TYPE As String, ByVal KEYDATA_F_RELATION As String, ByVal KEYDATA_F_VALUE As String, ByVal KEYDATA_D_TYPE As String, ByVal KEYDATA_D_TABLE As String, ByVal KEYDATA_D_NAME As String, ByVal KEYDATA_D_VALUE As String, ByVal KEYDATA_D_SQL As String)
         Try
@@ -169,8 +169,9 @@ Public Class TWFE_KEYDATA
         Catch ex As Exception
             Dim strMtd As String
 
-            strMtd = "public bool SetPrivilege(string[] sysParams, DataSet ds)"
+            strMtd = "Public Sub modifyKeyData(ByVal sysParams As String(), ByVal KEYDATA_ID As String, ...)"
             ApplicationLog.WriteToFile(sysParams, ex, strMtd, Nothing)
+            Throw
         End Try
 
     End Sub
