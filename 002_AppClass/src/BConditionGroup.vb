@@ -102,7 +102,7 @@ Public Class BConditionGroup
             oCond.FldName = "BTCONDITION_G_STATUS"
             oCond.FldDataType = FieldDataType.FldString
             oCond.FldValue = strStatus
-            oCond.CompareOp = CompareOp.IsNull
+            oCond.CompareOp = CompareOp.Equal
             oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
             '可以按照排序号检索数据
@@ -179,7 +179,7 @@ Public Class BConditionGroup
         drNew = dstResult.Tables(0).NewRow()
         ' The code is the 14-character timestamp from Format plus a value from Random.Next(100,
         ' 999), which yields 100 to 998. Codes are therefore 17 characters long.
-        drNew("BTCONDITION_G_CODE") = Format(Now, "yyyyMMddhhmmss") + rdmTemp.next(100, 999).ToString()
+        drNew("BTCONDITION_G_CODE") = Format(Now, "yyyyMMddHHmmss") + rdmTemp.next(100, 999).ToString()
         drNew("BTCONDITION_G_PC_ID") = TCONDITION_G_PC_ID
         drNew("BTCONDITION_G_NAME") = TCONDITION_G_NAME
         drNew("BTCONDITION_G_STATUS") = TCONDITION_G_STATUS
