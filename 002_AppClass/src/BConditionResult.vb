@@ -96,7 +96,7 @@ Public Class BConditionResult
         ' Random.Next(100, 999), which returns 100 to 998 because the upper bound is exclusive, so
         ' it is always 17 characters long. idx is declared As Object, so Next is bound late and
         ' needs Option Strict Off.
-        drNewRow.Item("BCONDITION_R_CODE") = Format(Now(), "yyyyMMddhhmmss") & idx.next(100, 999).ToString
+        drNewRow.Item("BCONDITION_R_CODE") = Format(Now(), "yyyyMMddHHmmss") & idx.next(100, 999).ToString
         drNewRow.Item("BCONDITION_R_CG_ID") = CONDITION_R_CG_ID
         drNewRow.Item("BCONDITION_R_VALUE") = CONDITION_R_VALUE
         drNewRow.Item("BCONDITION_R_MEMBEI") = CONDITION_R_MEMBEI
