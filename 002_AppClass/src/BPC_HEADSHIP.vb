@@ -43,7 +43,7 @@ Public Class BPC_HEADSHIP
         ' The code is the formatted current time followed directly by g_AppCount, with no
         ' separator. The counter is advanced after the row is built, so the next call gets a
         ' different suffix.
-        newRow("BPC_HEADSHIP_CODE") = Format(Now, "yyyyMMddhhmmss") & g_AppCount.ToString
+        newRow("BPC_HEADSHIP_CODE") = Format(Now, "yyyyMMddHHmmss") & g_AppCount.ToString
         newRow("BPC_HEADSHIP_PC_ID") = PC_HEADSHIP_PC_ID
         newRow("BPC_HEADSHIP_HS_ID") = PC_HEADSHIP_HS_ID
         ds.Tables(0).Rows.Add(newRow)
