@@ -284,7 +284,7 @@ Public Class BProcess
 
         ' The code is a 14-digit timestamp followed by Next(100, 999), which yields 100 to 998.
         ' The suffix is always three digits, so the code is always 17 characters.
-        newRow("BPROCESS_CODE") = Format(Now(), "yyyyMMddhhmmss") & MyRandom.next(100, 999).ToString
+        newRow("BPROCESS_CODE") = Format(Now(), "yyyyMMddHHmmss") & MyRandom.next(100, 999).ToString
         newRow("BPROCESS_NAME") = BPROCESS_NAME
         newRow("BPROCESS_TYPE") = BPROCESS_TYPE
         newRow("BPROCESS_CLASS") = BPROCESS_CLASS
