@@ -358,7 +358,7 @@ Public Class Common
         Dim i As Integer = 0
         If dsFA.Tables(0).Rows.Count > 0 Then
             For i = 0 To dsFA.Tables(0).Columns.Count - 1
-                strFormContent = strFormContent & dsFA.Tables(0).Columns(i).ColumnName & "：" & dsFA.Tables(0).Rows(0)(i).ToString & "<br>"
+                strFormContent = strFormContent & dsFA.Tables(0).Columns(i).ColumnName & "：" & HttpUtility.HtmlEncode(dsFA.Tables(0).Rows(0)(i).ToString) & "<br>"
             Next
         End If
         Return strFormContent
@@ -680,7 +680,7 @@ Public Class Common
                             myControl.Add(newctlConditionItem)
                             ctlCol = myControl
                             intCol = 5
-                            intRow = 2
+                            intRow = 3
                         End If
                 End Select
             Case "1.1.1.3"
@@ -1248,7 +1248,6 @@ Public Class Common
                     newctlConditionItem.DataType = dr("FC_DATA_TYPE").ToString()
                     newctlConditionItem.EmptyCheck = dr("FC_EMPTY_CHECK").ToString()
                     newctlConditionItem.FldDataType = dr("FC_FIELD_TYPE").ToString()
-                    newctlConditionItem.CtlApplyName = dr("FC_COMPAREOP").ToString()
                     i = i + 1
                     myControl.Add(newctlConditionItem)
                 Next
