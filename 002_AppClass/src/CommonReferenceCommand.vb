@@ -131,6 +131,7 @@ Public Class GetCommonData
 
         booChange = False
         If booUnion Then
+            RemoveHandler comName.SelectedIndexChanged, AddressOf comName_SelectedIndexChanged
             AddHandler comName.SelectedIndexChanged, AddressOf comName_SelectedIndexChanged
         End If
         booChange = True
@@ -155,6 +156,7 @@ Public Class GetCommonData
                     Exit For
                 End If
             Next
+            If i = comV.Items.Count Then comV.SelectedIndex = 0
         End If
     End Sub
 #Region "事件"
@@ -282,6 +284,7 @@ Public Class GetListData
 
         booChange = False
         If booUnion Then
+            RemoveHandler listName.SelectedIndexChanged, AddressOf comName_SelectedIndexChanged
             AddHandler listName.SelectedIndexChanged, AddressOf comName_SelectedIndexChanged
         End If
         booChange = True
