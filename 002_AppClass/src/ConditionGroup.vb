@@ -152,7 +152,7 @@ Public Class ConditionGroup
 
         ' The code is a 14-digit timestamp followed by Random.Next(100, 999). Its upper bound is
         ' exclusive, so the suffix is three digits from 100 to 998, giving 17 characters in all.
-        newRow("TCONDITION_G_CODE") = Format(Now, "yyyyMMddhhmmss") & objRan.next(100, 999).ToString
+        newRow("TCONDITION_G_CODE") = Format(Now, "yyyyMMddHHmmss") & objRan.next(100, 999).ToString
         newRow("TCONDITION_G_PC_ID") = TCONDITION_G_PC_ID
         newRow("TCONDITION_G_NAME") = TCONDITION_G_NAME
         newRow("TCONDITION_G_STATUS") = TCONDITION_G_STATUS
