@@ -56,7 +56,7 @@ Public Class ConditionResult
         ' The code is a 14-digit timestamp followed by Random.Next(100, 999). The upper bound
         ' is exclusive, so the suffix runs from 100 to 998 and the code is 17 characters long.
         ' myRnd is declared As Object, so next is bound late at run time.
-        dr("CONDITION_R_CODE") = Format(Now, "yyyyMMddhhmmss") & myRnd.next(100, 999).ToString
+        dr("CONDITION_R_CODE") = Format(Now, "yyyyMMddHHmmss") & myRnd.next(100, 999).ToString
         dr("CONDITION_R_CG_ID") = CONDITION_R_CG_ID
         dr("CONDITION_R_VALUE") = CONDITION_R_VALUE
         dr("CONDITION_R_MEMBEI") = CONDITION_R_MEMBEI
