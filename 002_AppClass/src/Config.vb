@@ -36,22 +36,25 @@ Public Class Config
    ' Rewrites the whole file from memory. Values changed with SetValue are lost unless Save is
    ' called.
    Dim sw As StreamWriter = New StreamWriter(FileName, False, Encoding.UTF8)
-   Dim xtw As XmlTextWriter = New XmlTextWriter(sw)
-   xtw.WriteStartDocument()
-   xtw.WriteStartElement("configuration")
+   Try
+    Dim xtw As XmlTextWriter = New XmlTextWriter(sw)
+    xtw.WriteStartDocument()
+    xtw.WriteStartElement("configuration")
 
-   Dim key As String
-   ' Each key must be a valid XML element name, or WriteStartElement throws.
-   For Each key In m_settings.AllKeys
-    xtw.WriteStartElement(key)
-    xtw.WriteString(m_settings(key))
+    Dim key As String
+    ' Each key must be a valid XML element name, or WriteStartElement throws.
+    For Each key In m_settings.AllKeys
+     xtw.WriteStartElement(key)
+     xtw.WriteString(m_settings(key))
+     xtw.WriteEndElement()
+    Next
     xtw.WriteEndElement()
-   Next
-   xtw.WriteEndElement()
-   xtw.WriteEndDocument()
+    xtw.WriteEndDocument()
 
-   xtw.Close()
-   sw.Close()
+    xtw.Close()
+   Finally
+    sw.Close()
+   End Try
   End Sub
 
 
