@@ -277,6 +277,16 @@ Public Class AppBase
             End If
             '得到对应的角色
             Dim dsRoleUser As DataSet = New RoleUser().GetRoleByUser(sysParams, sysParams(1))
+            ' A user with no roles is allowed no rows when hasPrivilege is set.
+            If hasPrivilege AndAlso dsRoleUser.Tables(0).Rows.Count = 0 Then
+                Dim ci As New ConditionItem
+                ci.FldDataType = FieldDataType.FldString
+                ci.FldName = "1"
+                ci.FldValue = "2"
+                ci.CompareOp = CompareOp.Equal
+                ci.LogicOp = LogicOp.And
+                cc.Add(ci)
+            End If
             '构造查询有权限的页面的内嵌查询条件
             For i As Integer = 0 To dsRoleUser.Tables(0).Rows.Count - 1
                 Dim ci As New ConditionItem
