@@ -25,6 +25,7 @@ Public Class EnAction
             rwPC = dstPC.Tables(0).Rows(0)
             For Each rwPC In dstPC.Tables(0).Rows
                 If rwPC.Item("process_c_status").ToString = "" Then
+                    strDowith = ""
                     '转向处理
                     If rwPC.Item("PROCESS_C_KIND").ToString <> "" And rwPC.Item("PROCESS_C_KIND").ToString <> "NULL" Then
                         ' A result of "No*" means the node lists no headships, and "" means no
@@ -302,7 +303,7 @@ Public Class EnAction
         strMKContent = Replace(strMail, "[任务编号][/任务编号]", "<任务编号>[TaskID]" & strTaskID & "[/TaskID]</任务编号>")
         strMKContent = Replace(strMKContent, "[审批意见][/审批意见]", "<审批意见>[审批意见] [/审批意见]</审批意见>")
         strMKContent = Replace(strMKContent, "[审批结果][/审批结果]", "<审批结果>[审批结果] [/审批结果]</审批结果>")
-        strMKContent = Replace(strMKContent, "[表单内容][/表单内容]", "[表单内容>[表单内容]<br>" & Common.getFormContent(sysParams, strFormID, strFormFiled, strFiled, strTable) & "[/表单内容]")
+        strMKContent = Replace(strMKContent, "[表单内容][/表单内容]", "<表单内容>[表单内容]<br>" & Common.getFormContent(sysParams, strFormID, strFormFiled, strFiled, strTable) & "[/表单内容]</表单内容>")
 
         Return strMKContent
     End Function
@@ -352,7 +353,7 @@ Public Class EnAction
 
         If Not strHS = "" Then
             strHS = Replace(strHS, "▓▓", "▓")
-            strCon = strHS.Split("▓")
+            strCon = strHS.Split(New Char() {"▓"c}, StringSplitOptions.RemoveEmptyEntries)
             strHS = ""
             For Each s As String In strCon
                 strHS = strHS & "'" & Replace(s, "'", "''") & "',"
@@ -374,7 +375,7 @@ Public Class EnAction
         End If
         If Not strUser = "" Then
             strUser = Replace(strUser, "▓▓", "▓")
-            strCon = strUser.Split("▓")
+            strCon = strUser.Split(New Char() {"▓"c}, StringSplitOptions.RemoveEmptyEntries)
             strUser = ""
             For Each s As String In strCon
                 strUser = strUser & "'" & Replace(s, "'", "''") & "',"
