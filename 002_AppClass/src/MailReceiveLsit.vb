@@ -4,6 +4,8 @@
 Public Class MailReceiveLsit
     Inherits DBCommon.DBase
 
+    Private Shared ReadOnly _codeRandom As New Random
+
     Public Sub New()
         MyBase.new("TWFE_MAIL_RESEIVE_LIST")
     End Sub
@@ -71,11 +73,15 @@ Public Class MailReceiveLsit
 
 
         Dim st As DataSet = MyBase.GetStruct(sysParams)
-        Dim ra As New Random
+        Dim ra As Random = _codeRandom
         Dim dr As DataRow = st.Tables(0).NewRow
         ' The code is 14 digits of the current time followed by three random digits from 100 to
         ' 998, giving 17 characters in all.
-        dr.Item("MAIL_RL_CODE") = Format(Now, "yyyyMMddhhmmss") & ra.Next(100, 999).ToString
+        Dim rn As Integer
+        SyncLock ra
+            rn = ra.Next(100, 999)
+        End SyncLock
+        dr.Item("MAIL_RL_CODE") = Format(Now, "yyyyMMddHHmmss") & rn.ToString
         dr("MAIL_RL_FROM") = MAIL_RL_FROM
         dr("MAIL_RL_FROM_NAME") = MAIL_RL_FROM_NAME
         dr("MAIL_RL_TO") = MAIL_RL_TO
