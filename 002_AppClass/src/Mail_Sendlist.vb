@@ -4,6 +4,8 @@
 Public Class Mail_Sendlist
     Inherits DBCommon.DBase
 
+    Private Shared ReadOnly codeRandom As New Random
+
     Public Sub New()
         MyBase.new("TWFE_MAIL_SENDLIST")
     End Sub
@@ -121,11 +123,13 @@ Public Class Mail_Sendlist
 
 
         Dim st As DataSet = MyBase.GetStruct(sysParams)
-        Dim ra As New Random
+        Dim ra As Random = codeRandom
         Dim dr As DataRow = st.Tables(0).NewRow
         ' The code is 14 digits of the current time followed by three random digits from 100 to
         ' 998, giving 17 characters in all.
-        dr.Item("MAIL_SL_CODE") = Format(Now, "yyyyMMddhhmmss") & ra.Next(100, 999).ToString
+        SyncLock ra
+            dr.Item("MAIL_SL_CODE") = Format(Now, "yyyyMMddHHmmss") & ra.Next(100, 999).ToString
+        End SyncLock
         dr("MAIL_SL_FORM") = MAIL_SL_FORM
         dr("MAIL_SL_TO") = MAIL_SL_TO
         dr("MAIL_SL_CC") = MAIL_SL_CC
