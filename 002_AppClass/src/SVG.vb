@@ -37,9 +37,9 @@ Public Class SVG
 
             pro = New Process
             SS1 = pro.Get_SvgContent(sysParams, PID)
-            ' Document loads from a path, so the content goes through this one file, which every
-            ' call overwrites.
-            str1 = AppDomain.CurrentDomain.BaseDirectory & "\tmpSvg.svg"
+            ' Document loads from a path, so the content goes through a file of its own for each
+            ' call.
+            str1 = AppDomain.CurrentDomain.BaseDirectory & "\tmpSvg_" & Guid.NewGuid().ToString("N") & ".svg"
             My.Computer.FileSystem.WriteAllText(str1, SS1, False)
             v = New Document
             v.Load(str1)
@@ -73,6 +73,7 @@ Public Class SVG
             imagePath = sysParams(3) & "\TaskImage\" & FormID & "_" & PID & ".gif"
             v.ExportWholeImage(imagePath)
             System.Windows.Forms.Application.DoEvents()
+            File.Delete(str1)
 
             BillImages = New TBILL
             ' Removing the root leaves a stored path that starts with \TaskImage\.
