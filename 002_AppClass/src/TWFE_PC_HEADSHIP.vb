@@ -62,7 +62,7 @@ Public Class TWFE_PC_HEADSHIP
         Dim r As New Random
         Dim dr As DataRow
         dr = ds.Tables(0).NewRow
-        dr("PC_HEADSHIP_CODE") = Format(Now(), "yyyyMMddhhmmss") & g_AppCount.ToString
+        dr("PC_HEADSHIP_CODE") = Format(Now(), "yyyyMMddHHmmss") & g_AppCount.ToString
         dr("PC_HEADSHIP_PC_ID") = PC_HEADSHIP_PC_ID
         dr("PC_HEADSHIP_HS_ID") = PC_HEADSHIP_HS_ID
         ds.Tables(0).Rows.Add(dr)
