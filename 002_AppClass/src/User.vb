@@ -80,6 +80,7 @@ Public Class User
             End If
         Catch ex As Exception
             PreHandleBllException(sysParams, Me, "public bool checkPWD(string[] sysParams, string userid, string pwd)", ex)
+            Throw ex
         End Try
         Return result
     End Function
