@@ -219,10 +219,10 @@ Public Class UserXml
     Public Sub xml_DelNode(ByVal strType As String)
         Dim root As XmlNodeList
         root = XmlDoc.SelectSingleNode("User").ChildNodes '' 搜索子节点
-        For Each xn As XmlNode In root    ''遍历节点
+        For Each xn As XmlNode In root.Cast(Of XmlNode)().ToList()    ''遍历节点
             Dim xe As XmlElement = CType(xn, XmlElement)
             If xe.GetAttribute(TypeField) = strType Then
-                xe.RemoveAll()
+                xe.ParentNode.RemoveChild(xe)
             Else
                 If xe.GetAttribute(TypeField) = strType Then
                     xe.RemoveAttribute(TypeField)   ''设置属性
@@ -258,9 +258,9 @@ Public Class UserXml
                 sel = xe.ChildNodes
                 s = "<?xml version=""1.0"" encoding=""GB2312"" ?>" & vbCrLf
                 s = s & "<User>" & vbCrLf
-                s = s & "<UserType Type=""" & strType & """>" & vbCrLf
+                s = s & "<UserType Type=""" & Security.SecurityElement.Escape(strType) & """>" & vbCrLf
                 For Each xnn As XmlNode In sel
-                    s = s & "<" & xnn.Name & ">" & xnn.InnerText & "</" & xnn.Name & ">" & vbCrLf
+                    s = s & "<" & xnn.Name & ">" & Security.SecurityElement.Escape(xnn.InnerText) & "</" & xnn.Name & ">" & vbCrLf
                 Next
                 s = s & "</UserType>" & vbCrLf
                 s = s & "</User>"
