@@ -279,13 +279,17 @@ Public Class AppDB
 
     Public Shared Function DoWithTIDF(ByVal sysParams() As String, ByVal Table As String, ByVal Key As String) As DataSet
         Try
-            Dim SQL As String = "select  TOP 1 " & Key & " from " & Table & " order by " & Key & " DESC"
-            Dim ds As DataSet = getDataSet(sysParams, SQL)
-            If ds.Tables(0).Rows.Count > 0 Then
-                Dim iMax As Long = CLng(GetNumbers(ds.Tables(0).Rows(0).Item(Key).ToString()))
-                Dim sqlReset As String = "update TIDF set idf_value=" & iMax & " where idf_col ='" & Replace(Key, "'", "''") & "' and idf_site='" & Replace(sysParams(0), "'", "''") & "' and idf_table='" & Replace(Table, "'", "''") & "'"
-                ExecuteSql(sysParams, sqlReset)
-            End If
+            Dim ds As DataSet = Nothing
+            For Each sKey As String In Key.Split(",")
+                If sKey = "" Then Continue For
+                Dim SQL As String = "select  TOP 1 " & sKey & " from " & Table & " order by " & sKey & " DESC"
+                ds = getDataSet(sysParams, SQL)
+                If ds.Tables(0).Rows.Count > 0 Then
+                    Dim iMax As Long = CLng(GetNumbers(ds.Tables(0).Rows(0).Item(sKey).ToString()))
+                    Dim sqlReset As String = "update TIDF set idf_value=" & iMax & " where idf_col ='" & Replace(sKey, "'", "''") & "' and idf_site='" & Replace(sysParams(0), "'", "''") & "' and idf_table='" & Replace(Table, "'", "''") & "'"
+                    ExecuteSql(sysParams, sqlReset)
+                End If
+            Next
             Return ds
         Catch ex As Exception
             Dim StrMethod As String = "   Private Function DoWithTIDF(ByVal sysParams As String(), ByVal Table As String, ByVal Key As String) As DataSet"
