@@ -62,7 +62,8 @@ Public Class Proc
                 sglConnection.Open()
                 Dim sglCommand As New OleDbCommand()
                 sglCommand.Connection = sglConnection
-                sglCommand.CommandType = CommandType.StoredProcedure
+                sglCommand.CommandText = GoSQL
+                sglCommand.CommandType = CommandType.Text
                 sglCommand.ExecuteNonQuery()
                 ReturnValue = True
 
