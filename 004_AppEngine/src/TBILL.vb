@@ -107,6 +107,8 @@ Public Class TBILL
                     Else
                         s(1) = "BILL_CURRENT_HEADSHIP〓" & BILL_CURRENT_HEADSHIP
                     End If
+                ElseIf ProcessType = "P" Then
+                    s(1) = "BILL_IVC_HEADSHIP〓"
                 Else
                     s(1) = "BILL_CURRENT_HEADSHIP〓"
                 End If
