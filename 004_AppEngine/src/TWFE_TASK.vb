@@ -52,11 +52,11 @@ Public Class TWFE_TASK
             ' "〓", then the value.
             Dim strFlds() As String = New String(22) {}
             ' The code is 14 time digits plus a 3-digit random suffix, 17 characters in all.
-            ' "hh" is the 12-hour clock, so 14:05:09 gives 020509, the same as 02:05:09.
+            ' "HH" is the 24-hour clock, so 14:05:09 gives 140509 and 02:05:09 gives 020509.
             ' Random.Next excludes its upper bound, so the suffix runs from 100 to 998. Codes
             ' are not unique by construction: two tasks created in the same second can share
             ' one.
-            strFlds(0) = "TASK_CODE〓" & Format(Now, "yyyyMMddhhmmss") & rdm.next(100, 999).ToString
+            strFlds(0) = "TASK_CODE〓" & Format(Now, "yyyyMMddHHmmss") & rdm.next(100, 999).ToString
             strFlds(1) = "TASK_PROCESS_ID〓" & TASK_PROCESS_ID
             strFlds(2) = "TASK_CONDTION_G_ID〓" & TASK_CONDTION_G_ID
             strFlds(3) = "TASK_CONDTION_R_ID〓" & TASK_CONDTION_R_ID
