@@ -50,8 +50,9 @@ Public NotInheritable Class ApplicationLog
                 EventLog.CreateEventSource("Calvatia_WFE_log", "Calvatia_WFE_log")
             End If
 
-            Dim mylog1 As New EventLog("Calvatia_WFE_log", Environment.MachineName, "Calvatia_WFE_log")
-            mylog1.WriteEntry(msg, EventLogEntryType.Error)
+            Using mylog1 As New EventLog("Calvatia_WFE_log", Environment.MachineName, "Calvatia_WFE_log")
+                mylog1.WriteEntry(msg, EventLogEntryType.Error)
+            End Using
         Catch
             'Dont throw an error because if the log fail then the application can not be informed
             'and it should not break the application.
