@@ -194,7 +194,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "DataSet GetItemByKey(string[] sysParams,FieldCollection fldCol)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return dv
     End Function
@@ -207,7 +207,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "DataSet GetItemByBusinessKey(string[] sysParams,FieldCollection fldCol)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return dv
     End Function
@@ -221,7 +221,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "FieldCollection GetpkBusinessFileds(string[] sysParams)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return fldCol
     End Function
@@ -234,7 +234,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "FieldCollection GetpkFileds(string[] sysParams)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return fldCol
     End Function
@@ -249,7 +249,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "DataSet GetList(string[] sysParams)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return dv
     End Function
@@ -265,7 +265,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "DataSet GetList(string[] sysParams,int pageSize,int pageNo)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return dv
     End Function
@@ -280,7 +280,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "DataSet GetStruct(string[] sysParams)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return dv
     End Function
@@ -297,7 +297,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "DataSet Query(string[] sysParams,string sqlWhere)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return dv
     End Function
@@ -311,7 +311,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "DataSet Query(string[] sysParams,string sqlWhere,string[] strCols)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return dv
     End Function
@@ -325,7 +325,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "DataSet Query(string[] sysParams,string sqlWhere,int pageSize,int pageNo)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return dv
     End Function
@@ -339,7 +339,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "bool IsPkExist(string[] sysParams,FieldCollection fldCol)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return flag
     End Function
@@ -353,7 +353,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "bool IsDataValid(string[] sysParams,DataSet ds)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return flag
     End Function
@@ -366,7 +366,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "bool IsCanBeDeleted(string[] sysParams,DataSet ds)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return flag
     End Function
@@ -397,7 +397,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "DataSet Search(string[] sysParams,string sqlWhere,int pageSize,int pageNo)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return dv
     End Function
@@ -430,7 +430,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "DataSet Search(string[] sysParams,string sqlWhere,int pageSize,int pageNo)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return dv
     End Function
@@ -457,7 +457,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "DataSet Search(string[] sysParams,string sqlWhere,string[] strCols)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return dv
     End Function
@@ -479,7 +479,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "DataSet Search(string[] sysParams,ConditionCollection conCol,int pageSize,int pageNo)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
         End Try
         Return dv
     End Function
@@ -492,7 +492,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "int GetRecordCount(string[] sysParams)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
 
         End Try
         Return allCountNum
@@ -506,7 +506,7 @@ Public Class DBase
         Catch ex As Exception
             Dim methodInfo As String = "int GetRecordCount(string[] sysParams,ConditionCollection conCol)"
             PreHandleBllException(sysParams, Me, methodInfo, ex)
-            Throw ex
+            Throw
 
         End Try
         Return allCountNum
@@ -544,6 +544,7 @@ End Class
 ''' Message comes from m_message, not from the base class, so every constructor must set it.
 ''' Each instance records the creating machine's name and its creation time.
 ''' </summary>
+<Serializable()> _
 Public Class ACException
     Inherits ApplicationException
 
