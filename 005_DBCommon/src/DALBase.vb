@@ -204,11 +204,13 @@ Public Class DalBase
         Initialize(sysParams)
         Debug.Assert(m_tableName.Trim() <> "")
         '检测主健是否存在
-        For Each fld As Field In m_pkFileds
-            If fldCol.ContainsField(fld) = False Then
-                Throw New ACException(sysParams, "01.001.00003")
-            End If
-        Next
+        If Not m_pkFileds Is Nothing Then
+            For Each fld As Field In m_pkFileds
+                If fldCol.ContainsField(fld) = False Then
+                    Throw New ACException(sysParams, "01.001.00003")
+                End If
+            Next
+        End If
 
         If Me.IsCanBeDeleted(sysParams, fldCol) = False Then
 
@@ -231,7 +233,7 @@ Public Class DalBase
         Initialize(sysParams)
         AutoFillFieldsByUpdate(sysParams, ds)
         Debug.Assert(Not m_pkFileds Is Nothing)
-        If Me.isKeyChange(sysParams, ds) Then
+        If Me.isKeyChange(sysParams, ds) AndAlso Not m_pkBusinessFileds Is Nothing Then
             If Me.IsPkBusinessExist(sysParams, m_pkBusinessFileds) Then
                 Throw New ACException(sysParams, "01.001.00006")
             End If
@@ -257,11 +259,13 @@ Public Class DalBase
         '2.调用函数前检查参数的有效性
         Debug.Assert(m_tableName.Trim() <> "")
         Dim fld As Field
-        For Each fld In m_pkFileds
-            If fldCol.ContainsField(fld) = False Then
-                Throw New ACException(sysParams, "01.001.00003")
-            End If
-        Next
+        If Not m_pkFileds Is Nothing Then
+            For Each fld In m_pkFileds
+                If fldCol.ContainsField(fld) = False Then
+                    Throw New ACException(sysParams, "01.001.00003")
+                End If
+            Next
+        End If
 
         Dim strSqlGetFild As String = "Select DM_COL From TDM Where DM_ESPECIAL_COL = 'AC' And DM_TABLE = '" & m_tableName & "'"
         Dim ds As DataSet = DbUtil.GetDataSet(sysParams, strSqlGetFild)
@@ -301,11 +305,13 @@ Public Class DalBase
         Initialize(sysParams)
 
         Dim fld As Field
-        For Each fld In m_pkFileds
-            If fldCol.ContainsField(fld) = False Then
-                Throw New ACException(sysParams, "01.001.00003")
-            End If
-        Next
+        If Not m_pkFileds Is Nothing Then
+            For Each fld In m_pkFileds
+                If fldCol.ContainsField(fld) = False Then
+                    Throw New ACException(sysParams, "01.001.00003")
+                End If
+            Next
+        End If
 
         Debug.Assert(m_sqlSelect.Trim() <> "")
 
@@ -418,6 +424,9 @@ Public Class DalBase
     Protected Overridable Function GetSubCheckedCollection(ByVal sysParams As String(), ByVal fieldCollection As FieldCollection) As CheckedCollection
         Dim strSql As String = "SELECT * FROM " & m_tableName & " WHERE " & DbUtil.BuildAndSqlWhere(sysParams, fieldCollection)
         Dim ds As DataSet = DbUtil.GetDataSet(sysParams, strSql, m_tableName)
+        If ds.Tables(0).Rows.Count = 0 Then
+            Return Nothing
+        End If
         Dim dr As DataRow = ds.Tables(0).Rows(0)
 
         Dim strSqlGetTable As String = "Select DM_COL, DM_TABLE, DM_COL_TYPE, DM_CITATION_COL From TDM Where DM_CITATION_TABLE = '" & m_tableName & "'"
@@ -629,6 +638,9 @@ Public Class DalBase
         Dim ds1 As DataSet
         Dim strtmp As String = strField.Trim
         Dim aryfld() As String = strtmp.Split(","c)
+        For i As Integer = 0 To aryfld.Length - 1
+            aryfld(i) = aryfld(i).Trim
+        Next
         strtmp = strField.Trim
         Dim ary() As String = strtmp.Split(","c)
         Dim num As Integer = 0
