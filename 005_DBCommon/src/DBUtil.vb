@@ -195,7 +195,12 @@ Public NotInheritable Class DbUtil
         '打开数据库
         Conn.Open()
         Dim ds As IDataReader
-        ds = Cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Try
+            ds = Cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Catch
+            Conn.Close()
+            Throw
+        End Try
         Return ds
     End Function
 
@@ -244,7 +249,11 @@ Public NotInheritable Class DbUtil
         '创建DataSet
         Dim ds As DataSet = New DataSet
 
-        da.Fill(ds)
+        Try
+            da.Fill(ds)
+        Finally
+            conn.Close()
+        End Try
         Return ds
     End Function
 
@@ -274,7 +283,11 @@ Public NotInheritable Class DbUtil
         Dim ds As DataSet = New DataSet
 
 
-        da.Fill(ds, recordIndex, pageSize, tableName)
+        Try
+            da.Fill(ds, recordIndex, pageSize, tableName)
+        Finally
+            conn.Close()
+        End Try
         Return ds
     End Function
 
@@ -328,6 +341,7 @@ Public NotInheritable Class DbUtil
                 Throw New ACException(sysParams, "01.001.00005") '表{1}的数据已经被其他人更新过，请重新查询后再修改！
             Finally
                 da.Dispose()
+                conn.Close()
             End Try
         Next '针对提交的每个表，都进行数据更新
         '更新成功
