@@ -13,7 +13,7 @@ Public NotInheritable Class DataHandler
     End Function
 
     Public Shared Function DBNullToZero(ByVal columnValue As Object) As Decimal
-        If columnValue Is Nothing Then
+        If columnValue Is Nothing OrElse IsDBNull(columnValue) Then
             Return 0
         Else
             Return CDec(columnValue)
