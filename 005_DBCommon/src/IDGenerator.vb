@@ -12,18 +12,22 @@ Public Class IDGenerator
         Return dbutil.GetDataSet(SysParams, SQL)
     End Function
 
-    Private Shared Sub UpdateData(ByVal SysParams As String(), ByVal ColID As String, ByVal Sequence As Integer)
+    Private Shared Function UpdateData(ByVal SysParams As String(), ByVal ColID As String, ByVal OldSequence As Integer, ByVal Sequence As Integer) As Boolean
         Dim SQL As String
         ' 处理各种关键字情况(新增、已有旧值等)，更新关键字
         SQL = "UPDATE TIDF"
         SQL += " SET IDF_VALUE  = {0} "
         SQL += " WHERE IDF_SITE = '{1}' AND"
-        SQL += " IDF_COL = '{2}'"
-        SQL = String.Format(SQL, Sequence, Replace(SysParams(0), "'", "''"), Replace(ColID, "'", "''"))
-        If DBUtil.ExecuteSql(SysParams, SQL) <> 1 Then
+        SQL += " IDF_COL = '{2}' AND"
+        SQL += " IDF_VALUE = {3}"
+        SQL = String.Format(SQL, Sequence, Replace(SysParams(0), "'", "''"), Replace(ColID, "'", "''"), OldSequence)
+        ' No row changes when another request moved IDF_VALUE on after it was read.
+        Dim iRows As Integer = DBUtil.ExecuteSql(SysParams, SQL)
+        If iRows > 1 Then
             Throw New ACException(sysParams, "01.001.00008") '生成关键字时发生错误！
         End If
-    End Sub
+        Return iRows = 1
+    End Function
 
     '功能：获得指定数据项的关键字
     Public Shared Function GenerateID(ByVal SysParams As String(), ByVal ColID As String) As String
@@ -37,17 +41,21 @@ Public Class IDGenerator
         step1 = 1
         length = 4
         icount = 1
-        ds = GetColIDData(SysParams, ColID)
-        If ds.Tables(0).Rows.Count > 0 Then
-            Dim dr As DataRow = ds.Tables(0).Rows(0)
-            prefix = dr("IDF_PREFIX").ToString().Trim() '关键字前缀
-            suffix = dr("IDF_SUFFIX").ToString().Trim() '关键字后缀
-            step1 = Convert.ToInt32(dr("IDF_STEP").ToString().Trim()) '关键字步伐
-            length = Convert.ToInt32(dr("IDF_LENGTH").ToString().Trim()) '关键字长度
-            icount = Convert.ToInt32(dr("IDF_VALUE").ToString().Trim())
+        Do
+            ds = GetColIDData(SysParams, ColID)
+            If ds.Tables(0).Rows.Count > 0 Then
+                Dim dr As DataRow = ds.Tables(0).Rows(0)
+                prefix = dr("IDF_PREFIX").ToString().Trim() '关键字前缀
+                suffix = dr("IDF_SUFFIX").ToString().Trim() '关键字后缀
+                step1 = Convert.ToInt32(dr("IDF_STEP").ToString().Trim()) '关键字步伐
+                length = Convert.ToInt32(dr("IDF_LENGTH").ToString().Trim()) '关键字长度
+                icount = Convert.ToInt32(dr("IDF_VALUE").ToString().Trim())
 
-            UpdateData(SysParams, ColID, icount + step1)
-        End If
+                If UpdateData(SysParams, ColID, icount, icount + step1) Then Exit Do
+            Else
+                Exit Do
+            End If
+        Loop
 
         Dim result As String = String.Empty
         If prefix.Trim() <> "" Then
