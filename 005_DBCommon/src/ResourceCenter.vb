@@ -67,7 +67,7 @@ Public NotInheritable Class ResourceCenter
             End If
             ' Emits one script line per code, e.g. var _ERROR_00007 = '<message>'; followed by
             ' a line feed.
-            sb.Append("var _ERROR_" + dbErrCode.Substring(CInt(IIf((5 > dbErrCode.Length), 0, dbErrCode.Length - 5))) + " = '" + dgErrMsg + "';" + ControlChars.Lf)
+            sb.Append("var _ERROR_" + dbErrCode.Substring(CInt(IIf((5 > dbErrCode.Length), 0, dbErrCode.Length - 5))) + " = '" + dgErrMsg.Replace("\", "\\").Replace("'", "\'") + "';" + ControlChars.Lf)
         Next
         Return sb.ToString()
     End Function
