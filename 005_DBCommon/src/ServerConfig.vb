@@ -44,18 +44,19 @@ Public NotInheritable Class ServerConfig
         End If
 
         '建立一个XML文本读取器
-        Dim reader As New XmlTextReader(filePath)
-        reader.XmlResolver = Nothing
-        '到达EOF前反复读取系统配置信息中的数据
-        While reader.Read
-            '如果系统配置信息节点文本类型为一般元素类型（非注释、处理指令等类型）
-            '并且读取出的节点名称等于指定的名称
-            If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = sectionName Then
-                '则返回对应配置节点下的配置文本
-                Return reader.ReadString
+        Using reader As New XmlTextReader(filePath)
+            reader.XmlResolver = Nothing
+            '到达EOF前反复读取系统配置信息中的数据
+            While reader.Read
+                '如果系统配置信息节点文本类型为一般元素类型（非注释、处理指令等类型）
+                '并且读取出的节点名称等于指定的名称
+                If reader.NodeType = XmlNodeType.Element AndAlso reader.Name = sectionName Then
+                    '则返回对应配置节点下的配置文本
+                    Return reader.ReadString
 
-            End If
-        End While
+                End If
+            End While
+        End Using
         '如果到文档末尾还没有找到相应的配置节点，则抛出异常
         Throw New ACException(sysParams, "01.001.00002", sectionName, False) '系统配置文件{1}没有配置节点段{2}！
     End Function
