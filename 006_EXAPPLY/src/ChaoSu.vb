@@ -168,25 +168,29 @@ Public Class ChaoSu
             '解析表头字段
             sH = getMidStringTrue(sContent, "<!--表头开始-->", "<!--表头结束-->")
             '查替换变量
+            Dim sHDone As String = ""
             While sH.IndexOf("$") > -1
-                ' Each pass takes the text between the first two "$" and replaces every occurrence
-                ' of that placeholder with the cell from the column of that name. Every "$" in a
+                ' Each pass takes the text between the first two "$" and replaces that placeholder
+                ' with the cell from the column of that name, then continues after it. Every "$" in a
                 ' section must therefore belong to a $column$ pair that names an existing grid
                 ' column.
                 Dim sField As String = getMidStringTrue(sH, "$", "$")
-                sH = sH.Replace("$" & sField & "$", DV.Rows(DV.CurrentCell.RowIndex).Cells(sField).Value.ToString)
+                Dim iAt As Integer = sH.IndexOf("$" & sField & "$")
+                sHDone &= sH.Substring(0, iAt) & DV.Rows(DV.CurrentCell.RowIndex).Cells(sField).Value.ToString
+                sH = sH.Substring(iAt + sField.Length + 2)
             End While
+            sH = sHDone & sH
             Dim sNo As String = DV.Rows(DV.CurrentCell.RowIndex).Cells("单据号").Value.ToString
             ' Passing Nothing makes getSameNo scan the whole grid, so all rows with this bill
             ' number are included, not only adjacent ones.
             Dim sSamNoList() As String = getSameNo(sNo, "单据号", Nothing, DV).Split("|"c)
             ' sDidNoUse collects "index|" entries for rows already printed, so rows emitted in an
             ' earlier group are skipped.
-            sB = "" : Dim sDidNoUse As String = ""
+            sB = "" : Dim sDidNoUse As String = "|"
             '解析大类及明细
             For Each sSamNo In sSamNoList
                 '避免重复循环
-                If sDidNoUse.IndexOf(sSamNo & "|") = -1 Then
+                If sDidNoUse.IndexOf("|" & sSamNo & "|") = -1 Then
                     ' The split list ends with an empty element after the trailing "|"; this check
                     ' skips it.
                     If IsNumeric(sSamNo) Then
@@ -228,11 +232,14 @@ Public Class ChaoSu
                                 Dim sLH As String = sMXH
                                 If IsNumeric([iN]) Then
                                     '查替换明细行变量
+                                    Dim sLHDone As String = ""
                                     While sLH.IndexOf("$") > -1
                                         Dim sField As String = getMidStringTrue(sLH, "$", "$")
-                                        sLH = sLH.Replace("$" & sField & "$", DV.Rows([iN]).Cells(sField).Value.ToString)
+                                        Dim iAt As Integer = sLH.IndexOf("$" & sField & "$")
+                                        sLHDone &= sLH.Substring(0, iAt) & DV.Rows([iN]).Cells(sField).Value.ToString
+                                        sLH = sLH.Substring(iAt + sField.Length + 2)
                                     End While
-                                    sMXHV &= sLH
+                                    sMXHV &= sLHDone & sLH
                                     ' Marks each emitted row so the outer loop does not print it
                                     ' again.
                                     sDidNoUse &= [iN] & "|"
