@@ -69,12 +69,12 @@ Partial Public Class Show_TreeData
             Dim strOutBudget As String = "select * from vbill_content_detail where bill_flag  not in ('no','cancel') and form_code not in ('jkd','bmysbzlr','zply') and year(BILLC_FACT_DATE)=" & sYear & " and SUBJECTB_ID in (SELECT BUDGETD_SUBJECT_BUDGET FROM TBUDGET_DATA WHERE (BUDGETD_YEAR =" & sYear & ") AND (BUDGETD_MONTH> 0))"
             dsOut = DBBase.AppDB.getDataSet(sysParams, strOutBudget)
 
-            Dim strValue As String = ""
+            Dim strValue As String = "|"
             For Each trm As System.Data.DataRow In ds.Tables(0).Rows
                 ' Departments are taken in the order they first appear in ds. The "|"-joined list
                 ' makes each department's subtree be built only once however many budget rows it
                 ' has.
-                If strValue.IndexOf(trm("BUDGETD_DEPARTMENT").ToString() & "|") = -1 Then
+                If strValue.IndexOf("|" & trm("BUDGETD_DEPARTMENT").ToString() & "|") = -1 Then
                     strValue += trm("BUDGETD_DEPARTMENT").ToString() & "|"
                     Dim strBudget As String = getSumResult(ds, "BUDGETD_DEPARTMENT='" & trm("BUDGETD_DEPARTMENT").ToString() & "'", "BUDGETD_AMOUNT", "", "", False)
 
@@ -146,13 +146,13 @@ Partial Public Class Show_TreeData
                     ' row of the department, month 0 included. So month rows need not add up to
                     ' their department when month-0 budget rows exist.
                     Dim strWhereSum As String = "BUDGETD_DEPARTMENT='" & trm("BUDGETD_DEPARTMENT").ToString() & "' and BUDGETD_MONTH>0"
-                    Dim strSumMonth As String = ""
-                    Dim strSumMonthSubject As String = ""
+                    Dim strSumMonth As String = "|"
+                    Dim strSumMonthSubject As String = "|"
                     Dim arrRow() As System.Data.DataRow = ds.Tables(0).Select(strWhereSum)
                     For Each trmSub As System.Data.DataRow In arrRow
                         ' Months are de-duplicated per department because strSumMonth is reset for
                         ' each one.
-                        If strSumMonth.IndexOf(trmSub("BUDGETD_MONTH").ToString() & "|") = -1 Then
+                        If strSumMonth.IndexOf("|" & trmSub("BUDGETD_MONTH").ToString() & "|") = -1 Then
                             strSumMonth += trmSub("BUDGETD_MONTH").ToString() & "|"
                             ' The month budget is summed over all subjects of the department for
                             ' that month.
@@ -174,7 +174,7 @@ Partial Public Class Show_TreeData
                             nodesMonth.Expand()
                             newTreeDataValue.Rows(conRow - 1).Cells(0).Tag = "and budgetd_month=" & trmSub("BUDGETD_MONTH").ToString() & " and DEPARTMENT_ID='" & trm("BUDGETD_DEPARTMENT").ToString() & "' and BDE_YEAR=" & sYear & " and BDE_MONTH=0"
                             newTreeDataValue.Rows(conRow - 1).Cells(0).ToolTipText = "双击查看相关数据"
-                            newTreeDataValue.Rows(conRow - 1).Cells(1).Tag = " and bill_id in (select BUDGETD_BILL_ID from VBUDGET_DATA_NEW where BUDGETD_YEAR=" & sYear & " and  BUDGETD_DEPARTMENT='" & trm("BUDGETD_DEPARTMENT").ToString() & "' and BDE_MONTH='" & trmSub("BUDGETD_SUBJECT_BUDGET").ToString() & "')"
+                            newTreeDataValue.Rows(conRow - 1).Cells(1).Tag = " and bill_id in (select BUDGETD_BILL_ID from VBUDGET_DATA_NEW where BUDGETD_YEAR=" & sYear & " and  BUDGETD_DEPARTMENT='" & trm("BUDGETD_DEPARTMENT").ToString() & "' and BUDGETD_MONTH=" & trmSub("BUDGETD_MONTH").ToString() & ")"
                             newTreeDataValue.Rows(conRow - 1).Cells(1).ToolTipText = "双击查看相关数据"
 
                             newTreeDataValue.Rows(conRow - 1).Cells(2).Tag = "and bill_id in (SELECT BDE_BILL_ID FROM VBUDGET_EXECUTE where bill_flag not in ('CANCEL','NO','CLOSE') and BDE_YEAR=" & sYear & " and BDE_DEPARTMENT='" & trm("BUDGETD_DEPARTMENT").ToString() & "' and BDE_MONTH=" & trmSub("BUDGETD_MONTH").ToString() & ")"
@@ -200,12 +200,12 @@ Partial Public Class Show_TreeData
                             ' name. The name is taken from the first matching row.
                             Dim arrRowSbj As System.Data.DataRow() = ds.Tables(0).Select(strWhereSum1)
                             For Each trmSub1 As System.Data.DataRow In arrRowSbj
-                                ' The key joins the subject id and the month with no separator,
+                                ' The key joins the subject id and the month with a tab between them,
                                 ' and strSumMonthSubject is never reset between months. The month
                                 ' in the key is what lets one subject appear again under each
                                 ' month.
-                                If strSumMonthSubject.IndexOf(trmSub1("BUDGETD_SUBJECT_BUDGET").ToString() & trmSub("BUDGETD_MONTH").ToString() & "|") = -1 Then
-                                    strSumMonthSubject += trmSub1("BUDGETD_SUBJECT_BUDGET").ToString() & trmSub("BUDGETD_MONTH").ToString() & "|"
+                                If strSumMonthSubject.IndexOf("|" & trmSub1("BUDGETD_SUBJECT_BUDGET").ToString() & vbTab & trmSub("BUDGETD_MONTH").ToString() & "|") = -1 Then
+                                    strSumMonthSubject += trmSub1("BUDGETD_SUBJECT_BUDGET").ToString() & vbTab & trmSub("BUDGETD_MONTH").ToString() & "|"
                                     ' The subject row uses the same formulas as the department and
                                     ' month rows, narrowed to one subject in one month.
                                     Dim strBudgetMonthSubject As String = getSumResult(ds, "budgetd_month=" & trmSub("BUDGETD_MONTH").ToString() & " and BUDGETD_SUBJECT_BUDGET='" & trmSub1("BUDGETD_SUBJECT_BUDGET").ToString() & "' and BUDGETD_DEPARTMENT='" & trm("BUDGETD_DEPARTMENT").ToString() & "'", "BUDGETD_AMOUNT", "", "", False)
@@ -261,7 +261,7 @@ Partial Public Class Show_TreeData
             ' every column while the rows were built.
             newTreeDataValue.Columns(0).Width = 120
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
