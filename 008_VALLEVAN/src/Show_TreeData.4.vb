@@ -13,7 +13,7 @@ Partial Public Class Show_TreeData
         newTreeDataValue.Tag = ds
         ' DoEvents lets the emptied grid repaint before the long build below holds the UI thread.
         System.Windows.Forms.Application.DoEvents()
-        ' Any exception stops the build without a message and leaves the grid holding only the
+        ' Any exception stops the build, shows its message, and leaves the grid holding only the
         ' nodes added so far.
         Try
             Dim nodeCount As Integer = 0
@@ -77,7 +77,7 @@ Partial Public Class Show_TreeData
             ' s1 collects every department ID already handled, each followed by "|". This gives
             ' each department exactly one node, in the order its first row appears in the table.
             For Each dr As DataRow In ds.Tables(0).Rows
-                If s1.IndexOf(dr("DEPARTMENT_ID").ToString & "|") = -1 Then
+                If ("|" & s1).IndexOf("|" & dr("DEPARTMENT_ID").ToString & "|") = -1 Then
                     s1 &= dr("DEPARTMENT_ID").ToString & "|"
 
                     Dim fkey As String = "bill_id", fSumColumns As String = "BILLC_AMOUNT"
@@ -255,8 +255,8 @@ Partial Public Class Show_TreeData
                             For Each dr2 In ds.Tables(0).Select(whereStr1)
                                 ' The key joins the subject ID and iMonth, so each subject gets
                                 ' one node per month within this department.
-                                If s3.IndexOf(dr1("SUBJECTF_ID").ToString & dr2("iMonth").ToString & "|") = -1 Then
-                                    s3 &= dr1("SUBJECTF_ID").ToString & dr2("iMonth").ToString & "|"
+                                If ("|" & s3).IndexOf("|" & dr1("SUBJECTF_ID").ToString & vbTab & dr2("iMonth").ToString & "|") = -1 Then
+                                    s3 &= dr1("SUBJECTF_ID").ToString & vbTab & dr2("iMonth").ToString & "|"
                                     '计算科目的每月累计
                                     Dim fkey_11 As String = "bill_id", fSumColumns_11 As String = "BILLC_AMOUNT"
                                     ' The month sums filter on the month of BILLC_FACT_DATE, while
@@ -345,7 +345,7 @@ Partial Public Class Show_TreeData
             ' The first column gets a fixed width once all rows are in.
             newTreeDataValue.Columns(0).Width = 120
         Catch ex As Exception
-
+            System.Windows.Forms.MessageBox.Show(ex.Message)
         End Try
 
     End Sub
