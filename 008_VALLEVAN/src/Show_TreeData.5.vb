@@ -62,11 +62,11 @@ Partial Public Class Show_TreeData
 
             'HTJY
             Dim sPidStr As String
-            sPidStr = ""
+            sPidStr = "|"
             ' Each project can have several HTJYSD records. The "|"-terminated list of PROJECT_IDs
             ' lets only the first one create a project node.
             For Each row In ds.Tables(0).Select("form_code='HTJYSD'")
-                If (sPidStr.IndexOf(row("PROJECT_ID").ToString() & "|") = -1) Then '防止重复
+                If (sPidStr.IndexOf("|" & row("PROJECT_ID").ToString() & "|") = -1) Then '防止重复
                     sPidStr += row("PROJECT_ID").ToString() & "|"
                     '项目预算
                     Dim prtsumSD As String
@@ -145,19 +145,20 @@ Partial Public Class Show_TreeData
 
                     sSqlHT = "PROJECT_ID='" & row("PROJECT_ID").ToString & "' and form_code='HTJYSD'"
 
-                    bill_id_ht = ""
-                    ' Both lists are reset per project, not per contract. bill_id_praxis is shared
-                    ' by the two subject loops below, so a subject id is listed at most once in
-                    ' the whole project.
-                    bill_id_praxis = ""
+                    bill_id_ht = "|"
+                    ' bill_id_ht is reset per project and bill_id_praxis per contract. bill_id_praxis is shared
+                    ' by the two subject loops below, so a subject id is listed at most once per
+                    ' contract.
+                    bill_id_praxis = "|"
 
                     Dim row1 As DataRow
 
                     For Each row1 In ds.Tables(0).Select(sSqlHT)
                         ' Only the first row of each contract bill_id makes a node. Later rows of
                         ' the same contract are skipped.
-                        If (bill_id_ht.IndexOf(row1("BILL_ID").ToString() & "|") = -1) Then '防止重复
+                        If (bill_id_ht.IndexOf("|" & row1("BILL_ID").ToString() & "|") = -1) Then '防止重复
                             bill_id_ht += row1("BILL_ID").ToString() & "|"
+                            bill_id_praxis = "|"
                             '项目预算
                             Dim prtsumSD1 As String
                             '计算预算
@@ -223,7 +224,7 @@ Partial Public Class Show_TreeData
                             ' First pass: subjects that have expense records against this
                             ' contract, drawn in black.
                             For Each row2 In ds.Tables(0).Select(sSqlHT)
-                                If (bill_id_praxis.IndexOf(row2("SUBJECTF_ID").ToString() & "|") = -1) Then '防止重复
+                                If (bill_id_praxis.IndexOf("|" & row2("SUBJECTF_ID").ToString() & "|") = -1) Then '防止重复
                                     bill_id_praxis += row2("SUBJECTF_ID").ToString() & "|"
                                     Dim prtsumC2 As String
                                     '计算签约金额
@@ -288,7 +289,7 @@ Partial Public Class Show_TreeData
                             ' expense under this contract was already listed above, so subjects
                             ' added here have none. They are drawn OrangeRed after the black ones.
                             For Each row3 In ds.Tables(0).Select(sSqlHT)
-                                If (bill_id_praxis.IndexOf(row3("SUBJECTF_ID").ToString() & "|") = -1) Then '防止重复
+                                If (bill_id_praxis.IndexOf("|" & row3("SUBJECTF_ID").ToString() & "|") = -1) Then '防止重复
                                     bill_id_praxis += row3("SUBJECTF_ID").ToString() & "|"
                                     Dim prtsumC3 As String
                                     '计算签约金额
