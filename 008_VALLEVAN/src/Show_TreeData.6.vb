@@ -15,8 +15,8 @@ Partial Public Class Show_TreeData
         ' begins.
         Application.DoEvents()
         ' Any exception ends the fill where it is. Rows already added stay in the grid, and
-        ' nothing reports the error. One way this happens is CSng failing on a sum that is not
-        ' numeric.
+        ' the error message is shown to the user. One way this happens is CSng failing on a sum
+        ' that is not numeric.
         Try
 
             Dim j As Integer
@@ -111,7 +111,7 @@ Partial Public Class Show_TreeData
             For Each tempRow In tempRows
                 ' Keys are kept as one "|"-terminated string, and a project is handled only on the
                 ' first row that carries it. Later rows of the same project add nothing.
-                If cate1.IndexOf(tempRow("PROJECT_ID").ToString & "|") = -1 Then
+                If ("|" & cate1).IndexOf("|" & tempRow("PROJECT_ID").ToString & "|") = -1 Then
 
                     cate1 &= tempRow("PROJECT_ID").ToString & "|"
 
@@ -182,16 +182,16 @@ Partial Public Class Show_TreeData
                     newTreeDataValue.Rows(j - 1).Cells(3).Tag = "  and bill_id in (" & usedSubjectfID & ") " '&   当前的条件
                     newTreeDataValue.Rows(j - 1).Cells(3).ToolTipText = "双击查看相关数据"
                     newTreeDataValue.Rows(j - 1).Cells(3).Style.BackColor = Color.LightYellow
-                    newTreeDataValue.Rows(j - 1).Cells(4).Tag = "  and bill_id in (" & closedSubjectfID & ") " '&   当前的条件
+                    newTreeDataValue.Rows(j - 1).Cells(4).Tag = "  and bill_id in (" & hjsjtotal & ") " '&   当前的条件
                     newTreeDataValue.Rows(j - 1).Cells(4).ToolTipText = "双击查看相关数据"
                     newTreeDataValue.Rows(j - 1).Cells(4).Style.BackColor = Color.OldLace
-                    newTreeDataValue.Rows(j - 1).Cells(5).Tag = "  and bill_id in (" & closedSubjectfID & ") " '&   当前的条件
+                    newTreeDataValue.Rows(j - 1).Cells(5).Tag = "  and bill_id in (" & sqncaiItems & ") " '&   当前的条件
                     newTreeDataValue.Rows(j - 1).Cells(5).ToolTipText = "双击查看相关数据"
                     newTreeDataValue.Rows(j - 1).Cells(5).Style.BackColor = Color.AliceBlue
                     newTreeDataValue.Rows(j - 1).Cells(6).Tag = "  and bill_id in (" & closedSubjectfID & ") " '&   当前的条件
                     newTreeDataValue.Rows(j - 1).Cells(6).ToolTipText = "双击查看相关数据"
                     newTreeDataValue.Rows(j - 1).Cells(6).Style.BackColor = Color.LightYellow
-                    newTreeDataValue.Rows(j - 1).Cells(7).Tag = "  and bill_id in (" & closedSubjectfID & ") " '&   当前的条件
+                    newTreeDataValue.Rows(j - 1).Cells(7).Tag = "  and bill_id in (" & usedSubjectfID & ") " '&   当前的条件
                     newTreeDataValue.Rows(j - 1).Cells(7).ToolTipText = "双击查看相关数据"
                     newTreeDataValue.Rows(j - 1).Cells(7).Style.BackColor = Color.AliceBlue
                     newTreeDataValue.Rows(j - 1).Cells(8).Tag = "  and bill_id in (" & closedSubjectfID & ") " '&   当前的条件
@@ -202,9 +202,8 @@ Partial Public Class Show_TreeData
                     TempCon5 = "PROJECT_ID='" & tempRow("PROJECT_ID").ToString & "' and form_code='HTSZYSD'"
                     Dim tempRows2cate As String
                     tempRows2cate = ""
-                    ' The list of subjects already shown is reset per project, not per contract. A
-                    ' subject gets a row only under the first contract of the project where it
-                    ' shows up, and later contracts of that project skip it.
+                    ' The list of subjects already shown is reset for each contract, so a subject
+                    ' gets one row under every contract where it shows up.
                     Dim SUBJECTF_ID As String
                     SUBJECTF_ID = ""
                     tempRows2 = ds.Tables(0).Select(TempCon5)
@@ -214,8 +213,9 @@ Partial Public Class Show_TreeData
                         ' The same contract can appear on several budget rows. Only its first row
                         ' is read, so the amounts taken straight from that row below must be
                         ' complete on it.
-                        If tempRows2cate.IndexOf(tempRow2("BILL_ID").ToString & "|") = -1 Then
+                        If ("|" & tempRows2cate).IndexOf("|" & tempRow2("BILL_ID").ToString & "|") = -1 Then
                             tempRows2cate &= tempRow2("BILL_ID").ToString & "|"
+                            SUBJECTF_ID = ""
 
                             ID = "bill_id"
                             ' Contract budget income and budget expense are read from this one
@@ -226,7 +226,7 @@ Partial Public Class Show_TreeData
                             ' BILL_TITLE_FEE, which holds the contract's bill_id.
                             hjsjqnc = getSumResult(ds, "BILL_TITLE_FEE='" & tempRow2("bill_id").ToString & "' and form_type='T-I'", "BILLC_AMOUNT", hjsjtotal, "", False)
                             jfclhjzb = ""
-                            If CSng(qncaiItems) > 0 Then
+                            If IsNumeric(qncaiItems) AndAlso CSng(qncaiItems) > 0 Then
                                 ' At contract level, jfclhjzb is the income rate and ncbl is the
                                 ' expense rate. The project row uses them the other way round, and
                                 ' the argument order below puts each in its proper column.
@@ -263,7 +263,7 @@ Partial Public Class Show_TreeData
                             ' contract row itself.
                             newTreeDataValue.Rows(j - 1).Cells(0).Tag = " and BILL_TITLE_FEE='" & tempRow2("bill_id").ToString & "'" '&   当前的条件
                             newTreeDataValue.Rows(j - 1).Cells(0).ToolTipText = "双击查看相关数据"
-                            newTreeDataValue.Rows(j - 1).Cells(1).Tag = "  and bill_id in (" & ID & ") " '&   当前的条件
+                            newTreeDataValue.Rows(j - 1).Cells(1).Tag = "  and bill_id in ('" & tempRow2("bill_id").ToString & "') " '&   当前的条件
                             newTreeDataValue.Rows(j - 1).Cells(1).ToolTipText = "双击查看相关数据"
                             newTreeDataValue.Rows(j - 1).Cells(2).Tag = "  and bill_id in (" & hjsjtotal & ") " '&   当前的条件
                             newTreeDataValue.Rows(j - 1).Cells(2).ToolTipText = "双击查看相关数据"
@@ -278,7 +278,7 @@ Partial Public Class Show_TreeData
                             Dim tempRows3() As DataRow
                             tempRows3 = ds.Tables(0).Select(TempCon)
                             For Each tempRow3 In tempRows3
-                                If SUBJECTF_ID.IndexOf(tempRow3("SUBJECTF_ID").ToString & "|") = -1 Then
+                                If ("|" & SUBJECTF_ID).IndexOf("|" & tempRow3("SUBJECTF_ID").ToString & "|") = -1 Then
                                     SUBJECTF_ID &= tempRow3("SUBJECTF_ID").ToString & "|"
 
                                     ID = "bill_id"
@@ -362,7 +362,7 @@ Partial Public Class Show_TreeData
                             Dim tempRows4() As DataRow
                             tempRows4 = ds.Tables(0).Select(TempCon)
                             For Each tempRow4 In tempRows4
-                                If SUBJECTF_ID.IndexOf(tempRow4("SUBJECTF_ID").ToString & "|") = -1 Then
+                                If ("|" & SUBJECTF_ID).IndexOf("|" & tempRow4("SUBJECTF_ID").ToString & "|") = -1 Then
                                     SUBJECTF_ID &= tempRow4("SUBJECTF_ID").ToString & "|"
 
                                     ID = "bill_id"
@@ -437,6 +437,7 @@ Partial Public Class Show_TreeData
             ' never set when the fill stops partway.
             Me.newTreeDataValue.Columns(0).Width = 300
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
         End Try
 
 
