@@ -42,7 +42,7 @@ Partial Public Class Show_TreeData
 
 
                         For Each rowPrent In ds.Tables(0).Select(FieldParent & "='" & partentChild & "'")
-                            aFeeText &= "'" & rowPrent(FieldID).ToString & "',"
+                            aFeeText &= "'" & rowPrent(FieldID).ToString & "'," & getChildFeeText(ds, FieldParent, FieldID, rowPrent(FieldID).ToString)
                             Dim aNextPartent As String = rowPrent(FieldID).ToString
 
                             While ds.Tables(0).Select(FieldParent & "='" & aNextPartent & "'").Length > 0
@@ -101,7 +101,7 @@ Partial Public Class Show_TreeData
 
 
                         For Each rowPrent In ds.Tables(0).Select(FieldParent & "='" & partentChild & "'")
-                            aFeeText &= "'" & rowPrent(FieldID).ToString & "',"
+                            aFeeText &= "'" & rowPrent(FieldID).ToString & "'," & getChildFeeText(ds, FieldParent, FieldID, rowPrent(FieldID).ToString)
                             Dim aNextPartent As String = rowPrent(FieldID).ToString
 
                             While ds.Tables(0).Select(FieldParent & "='" & aNextPartent & "'").Length > 0
@@ -137,6 +137,13 @@ Partial Public Class Show_TreeData
             Next
         End With
     End Sub
+    Private Function getChildFeeText(ByVal ds As DataSet, ByVal FieldParent As String, ByVal FieldID As String, ByVal ParentID As String) As String
+        Dim sText As String = ""
+        For Each aChild As DataRow In ds.Tables(0).Select(FieldParent & "='" & ParentID & "'")
+            sText &= "'" & aChild(FieldID).ToString & "'," & getChildFeeText(ds, FieldParent, FieldID, aChild(FieldID).ToString)
+        Next
+        Return sText
+    End Function
     ''' <summary>
     ''' Adds one drill-down level under the current row and always returns "". sType "Dept" treats
     ''' the row Tag as a subject ID. "Fee" treats it as a department ID. A "nextFee|..." or
@@ -161,7 +168,7 @@ Partial Public Class Show_TreeData
                     With CType(newTreeDataValue.Tag, DataSet)
                         Dim aDept As String = ""
                         For Each aRow As DataRow In .Tables(0).Select("BUDGETD_SUBJECT_BUDGET='" & pNode.Tag.ToString & "'")
-                            If aDept.IndexOf(aRow("BUDGETD_DEPARTMENT").ToString & "|") = -1 Then
+                            If ("|" & aDept).IndexOf("|" & aRow("BUDGETD_DEPARTMENT").ToString & "|") = -1 Then
                                 aDept &= aRow("BUDGETD_DEPARTMENT").ToString & "|"
                                 Dim aDataRow As String = ""
                                 For j As Integer = 1 To newTreeDataValue.ColumnCount - 1
@@ -193,7 +200,7 @@ Partial Public Class Show_TreeData
                         Dim aFee As String = ""
                         ' Only detail rows booked directly on this ID are listed.
                         For Each aRow As DataRow In .Tables(0).Select("BUDGETD_DEPARTMENT='" & pNode.Tag.ToString & "'")
-                            If aFee.IndexOf(aRow("BUDGETD_SUBJECT_BUDGET").ToString & "|") = -1 Then
+                            If ("|" & aFee).IndexOf("|" & aRow("BUDGETD_SUBJECT_BUDGET").ToString & "|") = -1 Then
                                 aFee &= aRow("BUDGETD_SUBJECT_BUDGET").ToString & "|"
                                 Dim aDataRow As String = ""
                                 For j As Integer = 1 To newTreeDataValue.ColumnCount - 1
@@ -227,7 +234,7 @@ Partial Public Class Show_TreeData
                             With CType(newTreeDataValue.Tag, DataSet)
                                 Dim aBill As String = ""
                                 For Each aRow As DataRow In .Tables(0).Select("BUDGETD_DEPARTMENT='" & BillTemp(1) & "' and BUDGETD_SUBJECT_BUDGET='" & BillTemp(2) & "'")
-                                    If aBill.IndexOf(aRow("BILL_NO").ToString & "|") = -1 Then
+                                    If ("|" & aBill).IndexOf("|" & aRow("BILL_NO").ToString & "|") = -1 Then
                                         aBill &= aRow("BILL_NO").ToString & "|"
                                         Dim aDataRow As String = ""
                                         For j As Integer = 1 To newTreeDataValue.ColumnCount - 1
@@ -255,7 +262,7 @@ Partial Public Class Show_TreeData
                             With CType(newTreeDataValue.Tag, DataSet)
                                 Dim aBill As String = ""
                                 For Each aRow As DataRow In .Tables(0).Select("BUDGETD_DEPARTMENT='" & BillTemp(2) & "' and BUDGETD_SUBJECT_BUDGET='" & BillTemp(1) & "'")
-                                    If aBill.IndexOf(aRow("BILL_NO").ToString & "|") = -1 Then
+                                    If ("|" & aBill).IndexOf("|" & aRow("BILL_NO").ToString & "|") = -1 Then
                                         aBill &= aRow("BILL_NO").ToString & "|"
                                         Dim aDataRow As String = ""
                                         For j As Integer = 1 To newTreeDataValue.ColumnCount - 1
