@@ -81,20 +81,19 @@ Partial Public Class Show_TreeData
         Dim oneDr As DataRow
         Dim dr As DataRow
         Dim strValue As String = ""
-        ' The total is a Single, so large or many-decimal sums lose precision.
-        Dim fltValue As Single = 0.0
+        ' The total is a Double, so large or many-decimal sums keep their precision.
+        Dim fltValue As Double = 0.0
         Dim strID As String = ""
-        Dim reValue As String = ""
+        Dim reValue As String = "|"
         Try
-            ' Any exception, such as a bad filter or column name, is swallowed, and whatever
-            ' sum was built so far is returned.
+            ' Any exception, such as a bad filter or column name, is passed on to the caller.
             If ds.Tables(0).Select(sQuery).Length > 0 Then
                 If sReField = "" Then
                     For Each oneDr In ds.Tables(0).Select(sQuery)
                         ' Rows whose field is not numeric add nothing, and their IDs are not
                         ' collected.
                         If IsNumeric(oneDr.Item(sField).ToString) Then
-                            fltValue += CSng(oneDr.Item(sField).ToString)
+                            fltValue += CDbl(oneDr.Item(sField).ToString)
                             If Bill_ID <> "" Then
                                 strID += "'" + oneDr.Item(Bill_ID).ToString + "',"
                             End If
@@ -105,10 +104,10 @@ Partial Public Class Show_TreeData
                         ' Each row's sReField value plus "|" is kept in reValue. A row whose
                         ' entry is already in that text is skipped, even if the earlier row
                         ' was not numeric.
-                        If reValue.IndexOf(dr.Item(sReField).ToString + "|") = -1 Then
+                        If reValue.IndexOf("|" + dr.Item(sReField).ToString + "|") = -1 Then
                             reValue += dr.Item(sReField).ToString + "|"
                             If IsNumeric(dr.Item(sField).ToString) Then
-                                fltValue += CSng(dr.Item(sField).ToString)
+                                fltValue += CDbl(dr.Item(sField).ToString)
                                 If Bill_ID <> "" Then
                                     strID += "'" + dr.Item(Bill_ID).ToString + "',"
                                 End If
@@ -118,7 +117,7 @@ Partial Public Class Show_TreeData
                 End If
             End If
         Catch ex As Exception
-
+            Throw
         End Try
 
         If strID <> "" Then
