@@ -47,9 +47,10 @@ Public Class AutoBill
                 Select Case yyyy.LocalName.Trim.ToUpper
                     Case "TBILL_CONTENT"
                         Dim old_xml As String = old_Content
+                        BC_CurrAmountValue = ""
                         For Each xxxx As XmlNode In yyyy.ChildNodes
                             If xxxx.LocalName.Trim.ToUpper = "BILLC_USER" Then
-                                old_xml = old_xml.Replace("$BILL_USER$", xxxx.InnerText)
+                                old_xml = old_xml.Replace("$BILL_USER$", System.Security.SecurityElement.Escape(xxxx.InnerText))
                                 BC_CurrCreateUserValue = xxxx.InnerText
                             End If
                             If xxxx.LocalName.Trim.ToUpper = "BILLC_CURR_AMOUNT" Then
@@ -57,8 +58,8 @@ Public Class AutoBill
                             End If
                         Next
 
-                        old_xml = old_xml.Replace("$BILL_AMOUNT$", BC_CurrAmountValue)
-                        old_xml = old_xml.Replace("$BILL_ACC_AMOUNT$", BC_CurrAmountValue)
+                        old_xml = old_xml.Replace("$BILL_AMOUNT$", System.Security.SecurityElement.Escape(BC_CurrAmountValue))
+                        old_xml = old_xml.Replace("$BILL_ACC_AMOUNT$", System.Security.SecurityElement.Escape(BC_CurrAmountValue))
                         ' This depends on the literal closing tag in the serialized text. Each
                         ' bill ends up with only its own content line.
                         old_xml = old_xml.Replace("</SaveTable>", yyyy.OuterXml + "</SaveTable>")
