@@ -412,9 +412,9 @@ Public Class BillDowith
                     '加入单据主档的数据
                     BillDS.Tables.Add(MainBillDS.Tables(0).Copy())
                     '如果是修改，则先将原内容全部删除，然后重新添加
-                    If AuditSubmit = True Then
+                    If AuditSubmit = True AndAlso confirm = True Then
                         ' On AuditSubmit the child rows are cleared before the rows rebuilt from
-                        ' XML are added. These deletes run even when confirm is False or later
+                        ' XML are added. These deletes run only when confirm is True, even if later
                         ' checks fail. TBILL_LOAN_PAY_TEMP and TBUDGET_EXECUTE are kept here, and
                         ' SetLoanPay reads the temp rows later.
                         Dim sqlstr As String
@@ -1061,7 +1061,19 @@ Public Class BillDowith
                         ' boo_TBUDGET_EXECUTE returns True when over budget, hence the Not. It
                         ' runs only when every other check passed and booBudget is "Y", and it
                         ' replaces TipMessage.
+                        Dim ExecBeforeDS As DataSet = Nothing
+                        If confirm = False Then
+                            ExecBeforeDS = AppDB.getDataSet(SysParams, "select BDE_ID from TBUDGET_EXECUTE where BDE_BILL_ID='" & QuoteSql(BillID) & "'", G_WS)
+                        End If
                         isSuccess = Not (boo_TBUDGET_EXECUTE(SysParams, TBILL_OUTGO_DS, user_hss, TipMessage, G_WS))
+                        If confirm = False AndAlso isSuccess = True Then
+                            ' A check without confirm keeps only the execute rows stored before it.
+                            Dim ExecDelSql As String = "delete TBUDGET_EXECUTE where BDE_BILL_ID='" & QuoteSql(BillID) & "'"
+                            For Each rowExec As DataRow In ExecBeforeDS.Tables(0).Rows
+                                ExecDelSql += " and BDE_ID<>'" & QuoteSql(rowExec.Item("BDE_ID").ToString) & "'"
+                            Next
+                            AppDB.ExecuteSql(SysParams, ExecDelSql)
+                        End If
                     End If
                 End If
 
@@ -1122,7 +1134,7 @@ Public Class BillDowith
                             ' The department passes leave BDE_PROJECT empty and the project passes
                             ' leave BDE_DEPARTMENT empty, so each execute row counts against only
                             ' one of the two budgets.
-                            For Each drcst As DataRow In budgetFactDs.Tables(0).Select("BUDGETD_DEPARTMENT='" & dr.Item("BILLO_DEPARTMENT").ToString & "' and BUDGETD_MONTH=0")
+                            For Each drcst As DataRow In budgetFactDs.Tables(0).Select("BUDGETD_DEPARTMENT='" & QuoteSql(dr.Item("BILLO_DEPARTMENT").ToString) & "' and BUDGETD_MONTH=0")
                                 If drcst.Item("BC_OBJECT").ToString = "DPT" Then
                                     ' Within one outgo row every match shares the same sub budget,
                                     ' so the StrDept guard lets each of the four passes add at
@@ -1154,7 +1166,7 @@ Public Class BillDowith
                             Next
 
                             StrDept = ""
-                            For Each drcst As DataRow In budgetFactDs.Tables(0).Select("BUDGETD_PROJECT='" & dr.Item("BILLO_PROJECT").ToString & "' and BUDGETD_MONTH=0")
+                            For Each drcst As DataRow In budgetFactDs.Tables(0).Select("BUDGETD_PROJECT='" & QuoteSql(dr.Item("BILLO_PROJECT").ToString) & "' and BUDGETD_MONTH=0")
                                 If drcst.Item("BC_OBJECT").ToString = "PRJ" Then
                                     If StrDept.IndexOf(fee.Item("SUBJECTF_SUB_BUDGET").ToString & "|") = -1 Then
                                         StrDept += fee.Item("SUBJECTF_SUB_BUDGET").ToString & "|"
@@ -1176,7 +1188,7 @@ Public Class BillDowith
                             Next
 
                             StrDept = ""
-                            For Each drcst As DataRow In budgetFactDs.Tables(0).Select("BUDGETD_DEPARTMENT='" & dr.Item("BILLO_DEPARTMENT").ToString & "' and BUDGETD_MONTH>0")
+                            For Each drcst As DataRow In budgetFactDs.Tables(0).Select("BUDGETD_DEPARTMENT='" & QuoteSql(dr.Item("BILLO_DEPARTMENT").ToString) & "' and BUDGETD_MONTH>0")
                                 If drcst.Item("BC_OBJECT").ToString = "DPT" Then
                                     If StrDept.IndexOf(fee.Item("SUBJECTF_SUB_BUDGET").ToString & "|") = -1 Then
                                         StrDept += fee.Item("SUBJECTF_SUB_BUDGET").ToString & "|"
@@ -1201,7 +1213,7 @@ Public Class BillDowith
                             Next
 
                             StrDept = ""
-                            For Each drcst As DataRow In budgetFactDs.Tables(0).Select("BUDGETD_PROJECT='" & dr.Item("BILLO_PROJECT").ToString & "' and BUDGETD_MONTH>0")
+                            For Each drcst As DataRow In budgetFactDs.Tables(0).Select("BUDGETD_PROJECT='" & QuoteSql(dr.Item("BILLO_PROJECT").ToString) & "' and BUDGETD_MONTH>0")
                                 If drcst.Item("BC_OBJECT").ToString = "PRJ" Then
                                     If StrDept.IndexOf(fee.Item("SUBJECTF_SUB_BUDGET").ToString & "|") = -1 Then
                                         StrDept += fee.Item("SUBJECTF_SUB_BUDGET").ToString & "|"
@@ -1254,14 +1266,13 @@ Public Class BillDowith
                         '如果有预算控制则进行预算控制
                         If budgetFactDs.Tables(0).Rows.Count > 0 Then
                             Dim BUDGETD_DEPARTMENT As String = ""
-                            ' Budget and execution totals are Single, which holds about seven
-                            ' significant digits, so large amounts are rounded before they are
-                            ' compared.
-                            Dim BUDGETD_DEPTA As Single = 0
+                            ' Budget and execution totals are Double, which holds about fifteen
+                            ' significant digits, so amounts with cents keep them when compared.
+                            Dim BUDGETD_DEPTA As Double = 0
                             Dim BUDGETD_DEPTA_MONTH As String = ""
 
-                            Dim BUDGETD_DEPTA_month2 As Single = 0
-                            For Each budgetF As DataRow In budgetFactDs.Tables(0).Select("BUDGETD_DEPARTMENT='" & drcst.Item("BILLO_DEPARTMENT").ToString & "' and BUDGETD_MONTH=0")
+                            Dim BUDGETD_DEPTA_month2 As Double = 0
+                            For Each budgetF As DataRow In budgetFactDs.Tables(0).Select("BUDGETD_DEPARTMENT='" & QuoteSql(drcst.Item("BILLO_DEPARTMENT").ToString) & "' and BUDGETD_MONTH=0")
                                 If BUDGETD_DEPARTMENT = "" Then
                                     ' The header is taken from the first selected row, before the
                                     ' DPT test, so BC_YEAR_MODE may come from a row of another
@@ -1271,7 +1282,7 @@ Public Class BillDowith
                                     BUDGETD_DEPARTMENT = Format(CType(drcst.Item("BILLO_FACT_DATE").ToString, Date), "yyyy") & "|0|" & budgetF.Item("BC_YEAR_MODE").ToString & "|" & drcst.Item("BILLO_DEPARTMENT").ToString & "|" & budgetF.Item("DEPARTMENT_NAME").ToString & "|" & budgetF.Item("BUDGETD_SUBJECT_BUDGET").ToString & "|" & budgetF.Item("SUBJECTB_NAME").ToString
                                 End If
                                 If budgetF.Item("BC_OBJECT").ToString = "DPT" Then
-                                    BUDGETD_DEPTA += CType(budgetF.Item("BUDGETD_AMOUNT").ToString, Single)
+                                    BUDGETD_DEPTA += CType(budgetF.Item("BUDGETD_AMOUNT").ToString, Double)
                                 End If
                             Next
                             ' A segment whose budgets sum to zero or less is cleared, so that
@@ -1284,12 +1295,12 @@ Public Class BillDowith
                             End If
 
 
-                            For Each budgetF As DataRow In budgetFactDs.Tables(0).Select("BUDGETD_DEPARTMENT='" & drcst.Item("BILLO_DEPARTMENT").ToString & "' and BUDGETD_MONTH=" & CInt(Format(CType(drcst.Item("BILLO_FACT_DATE").ToString, Date), "MM")))
+                            For Each budgetF As DataRow In budgetFactDs.Tables(0).Select("BUDGETD_DEPARTMENT='" & QuoteSql(drcst.Item("BILLO_DEPARTMENT").ToString) & "' and BUDGETD_MONTH=" & CInt(Format(CType(drcst.Item("BILLO_FACT_DATE").ToString, Date), "MM")))
                                 If budgetF.Item("BC_OBJECT").ToString = "DPT" Then
                                     If BUDGETD_DEPTA_MONTH = "" Then
                                         BUDGETD_DEPTA_MONTH = Format(CType(drcst.Item("BILLO_FACT_DATE").ToString, Date), "yyyy") & "|" & CInt(Format(CType(drcst.Item("BILLO_FACT_DATE").ToString, Date), "MM")) & "|" & budgetF.Item("BC_MONTH_MODE").ToString & "|" & drcst.Item("BILLO_DEPARTMENT").ToString & "|" & budgetF.Item("DEPARTMENT_NAME").ToString & "|" & budgetF.Item("BUDGETD_SUBJECT_BUDGET").ToString & "|" & budgetF.Item("SUBJECTB_NAME").ToString
                                     End If
-                                    BUDGETD_DEPTA_month2 += CType(budgetF.Item("BUDGETD_AMOUNT").ToString, Single)
+                                    BUDGETD_DEPTA_month2 += CType(budgetF.Item("BUDGETD_AMOUNT").ToString, Double)
                                 End If
                             Next
 
@@ -1300,15 +1311,15 @@ Public Class BillDowith
                             End If
                             Dim BUDGETD_PRJA_year As String = ""
                             Dim BUDGETD_PRJA_M As String = ""
-                            Dim BUDGETD_PRJA_year2 As Single = 0
-                            Dim BUDGETD_PRJA_M2 As Single = 0
+                            Dim BUDGETD_PRJA_year2 As Double = 0
+                            Dim BUDGETD_PRJA_M2 As Double = 0
 
-                            For Each budgetF As DataRow In budgetFactDs.Tables(0).Select("BUDGETD_PROJECT='" & drcst.Item("BILLO_PROJECT").ToString & "' and BUDGETD_MONTH=0")
+                            For Each budgetF As DataRow In budgetFactDs.Tables(0).Select("BUDGETD_PROJECT='" & QuoteSql(drcst.Item("BILLO_PROJECT").ToString) & "' and BUDGETD_MONTH=0")
                                 If budgetF.Item("BC_OBJECT").ToString = "PRJ" Then
                                     If BUDGETD_PRJA_year = "" Then
                                         BUDGETD_PRJA_year = Format(CType(drcst.Item("BILLO_FACT_DATE").ToString, Date), "yyyy") & "|0|" & budgetF.Item("BC_YEAR_MODE").ToString & "|" & drcst.Item("BILLO_PROJECT").ToString & "|" & budgetF.Item("PROJECT_NAME").ToString & "|" & budgetF.Item("BUDGETD_SUBJECT_BUDGET").ToString & "|" & budgetF.Item("SUBJECTB_NAME").ToString
                                     End If
-                                    BUDGETD_PRJA_year2 += CType(budgetF.Item("BUDGETD_AMOUNT").ToString, Single)
+                                    BUDGETD_PRJA_year2 += CType(budgetF.Item("BUDGETD_AMOUNT").ToString, Double)
                                 End If
                             Next
 
@@ -1318,12 +1329,12 @@ Public Class BillDowith
                                 BUDGETD_PRJA_year = ""
                             End If
 
-                            For Each budgetF As DataRow In budgetFactDs.Tables(0).Select("BUDGETD_PROJECT='" & drcst.Item("BILLO_PROJECT").ToString & "' and BUDGETD_MONTH=" & CInt(Format(CType(drcst.Item("BILLO_FACT_DATE").ToString, Date), "MM")))
+                            For Each budgetF As DataRow In budgetFactDs.Tables(0).Select("BUDGETD_PROJECT='" & QuoteSql(drcst.Item("BILLO_PROJECT").ToString) & "' and BUDGETD_MONTH=" & CInt(Format(CType(drcst.Item("BILLO_FACT_DATE").ToString, Date), "MM")))
                                 If budgetF.Item("BC_OBJECT").ToString = "PRJ" Then
                                     If BUDGETD_PRJA_M = "" Then
                                         BUDGETD_PRJA_M = Format(CType(drcst.Item("BILLO_FACT_DATE").ToString, Date), "yyyy") & "|" & CInt(Format(CType(drcst.Item("BILLO_FACT_DATE").ToString, Date), "MM")) & "|" & budgetF.Item("BC_MONTH_MODE").ToString & "|" & drcst.Item("BILLO_PROJECT").ToString & "|" & budgetF.Item("PROJECT_NAME").ToString & "|" & budgetF.Item("BUDGETD_SUBJECT_BUDGET").ToString & "|" & budgetF.Item("SUBJECTB_NAME").ToString
                                     End If
-                                    BUDGETD_PRJA_M2 += CType(budgetF.Item("BUDGETD_AMOUNT").ToString, Single)
+                                    BUDGETD_PRJA_M2 += CType(budgetF.Item("BUDGETD_AMOUNT").ToString, Double)
                                 End If
                             Next
                             If BUDGETD_PRJA_M2 > 0 Then
@@ -1344,17 +1355,21 @@ Public Class BillDowith
                 If BudgetMsg <> "" Then
                     Dim dr As DataRow
                     dr = dso.Tables(0).Rows(0)
+                    Dim factYears As String = Format(CType(dr.Item("BILLO_FACT_DATE").ToString, Date), "yyyy")
+                    For Each drYear As DataRow In dso.Tables(0).Rows
+                        factYears += "," & Format(CType(drYear.Item("BILLO_FACT_DATE").ToString, Date), "yyyy")
+                    Next
 
-                    ' Execution rows are read only for the fact year of the first outgo row. The
+                    ' Execution rows are read for the fact years of all outgo rows. The
                     ' filters below select within this set.
                     Dim strSQL As String = "SELECT " & _
                     " BDE_ID, BDE_BC_ID, BDE_BILL_ID, BDE_FEE, BDE_BUDGET, BDE_AMOUNT, BDE_USER, BDE_DEPARTMENT, BDE_PROJECT, BDE_YEAR, " & _
                     " BDE_MONTH, BILL_NO, BILL_FLAG" & _
                     " FROM  VBUDGET_EXECUTE" & _
-                    " where BDE_YEAR=" & Format(CType(dr.Item("BILLO_FACT_DATE").ToString, Date), "yyyy")
+                    " where BDE_YEAR in (" & factYears & ")"
                     Dim TBUDGET_EXECUTEDS As DataSet
                     TBUDGET_EXECUTEDS = AppDB.getDataSet(SysParams, strSQL, G_WS)
-                    ' With no execution rows for that year, nothing is checked and result stays
+                    ' With no execution rows for those years, nothing is checked and result stays
                     ' False.
                     If TBUDGET_EXECUTEDS.Tables(0).Rows.Count > 0 Then
                         Dim B_strRowsBudget() As String = BudgetMsg.Split("■")
@@ -1373,23 +1388,23 @@ Public Class BillDowith
                                 StrMsgs = strRowsBudget(0)
                                 If StrMsgs.Trim <> "" Then
                                     strYear = StrMsgs.Split("|")
-                                    Dim factYear As Single = 0
-                                    Dim factMonth As Single = 0
-                                    Dim factTempMonth As Single = 0
+                                    Dim factYear As Double = 0
+                                    Dim factMonth As Double = 0
+                                    Dim factTempMonth As Double = 0
                                     ' Rows of CLOSE bills go to factTempMonth and all others to
                                     ' factMonth; both go into factYear, which the limit uses.
                                     ' Example: budget 5000, open rows 3200 and closed rows 2000
                                     ' give factYear 5200 and afterMonth -200.
-                                    For Each cstF As DataRow In TBUDGET_EXECUTEDS.Tables(0).Select("BDE_YEAR=" & strYear(0) & " and BDE_MONTH=0 and BDE_DEPARTMENT='" & strYear(3) & "' and BDE_BUDGET='" & strYear(5) & "'")
+                                    For Each cstF As DataRow In TBUDGET_EXECUTEDS.Tables(0).Select("BDE_YEAR=" & strYear(0) & " and BDE_MONTH=0 and BDE_DEPARTMENT='" & QuoteSql(strYear(3)) & "' and BDE_BUDGET='" & strYear(5) & "'")
                                         If cstF.Item("BILL_FLAG").ToString.ToUpper = "CLOSE" Then
-                                            factTempMonth += CType(cstF.Item("BDE_AMOUNT").ToString, Single)
+                                            factTempMonth += CType(cstF.Item("BDE_AMOUNT").ToString, Double)
                                         Else
-                                            factMonth += CType(cstF.Item("BDE_AMOUNT").ToString, Single)
+                                            factMonth += CType(cstF.Item("BDE_AMOUNT").ToString, Double)
                                         End If
-                                        factYear += CType(cstF.Item("BDE_AMOUNT").ToString, Single)
+                                        factYear += CType(cstF.Item("BDE_AMOUNT").ToString, Double)
                                     Next
-                                    Dim afterMonth As Single = 0
-                                    afterMonth = CType(strYear(7), Single) - factYear
+                                    Dim afterMonth As Double = 0
+                                    afterMonth = CType(strYear(7), Double) - factYear
                                     ' Only mode "1" blocks the bill. Other modes just report their
                                     ' figures in msgCst.
                                     If strYear(2) = "1" Then
@@ -1406,19 +1421,19 @@ Public Class BillDowith
                                 StrMsgs = strRowsBudget(1)
                                 If StrMsgs.Trim <> "" Then
                                     strDeptMonth = StrMsgs.Split("|")
-                                    Dim factYear As Single = 0
-                                    Dim factMonth As Single = 0
-                                    Dim factTempMonth As Single = 0
-                                    For Each cstF As DataRow In TBUDGET_EXECUTEDS.Tables(0).Select("BDE_YEAR=" & strDeptMonth(0) & " and BDE_MONTH=" & strDeptMonth(1) & " and BDE_DEPARTMENT='" & strDeptMonth(3) & "' and BDE_BUDGET='" & strDeptMonth(5) & "'")
+                                    Dim factYear As Double = 0
+                                    Dim factMonth As Double = 0
+                                    Dim factTempMonth As Double = 0
+                                    For Each cstF As DataRow In TBUDGET_EXECUTEDS.Tables(0).Select("BDE_YEAR=" & strDeptMonth(0) & " and BDE_MONTH=" & strDeptMonth(1) & " and BDE_DEPARTMENT='" & QuoteSql(strDeptMonth(3)) & "' and BDE_BUDGET='" & strDeptMonth(5) & "'")
                                         If cstF.Item("BILL_FLAG").ToString.ToUpper = "CLOSE" Then
-                                            factTempMonth += CType(cstF.Item("BDE_AMOUNT").ToString, Single)
+                                            factTempMonth += CType(cstF.Item("BDE_AMOUNT").ToString, Double)
                                         Else
-                                            factMonth += CType(cstF.Item("BDE_AMOUNT").ToString, Single)
+                                            factMonth += CType(cstF.Item("BDE_AMOUNT").ToString, Double)
                                         End If
-                                        factYear += CType(cstF.Item("BDE_AMOUNT").ToString, Single)
+                                        factYear += CType(cstF.Item("BDE_AMOUNT").ToString, Double)
                                     Next
-                                    Dim afterMonth As Single = 0
-                                    afterMonth = CType(strDeptMonth(7), Single) - factYear
+                                    Dim afterMonth As Double = 0
+                                    afterMonth = CType(strDeptMonth(7), Double) - factYear
 
                                     If strDeptMonth(2) = "1" Then
                                         If afterMonth < 0 Then
@@ -1432,19 +1447,19 @@ Public Class BillDowith
                                 StrMsgs = strRowsBudget(2)
                                 If StrMsgs.Trim <> "" Then
                                     strPrjYear = StrMsgs.Split("|")
-                                    Dim factYear As Single = 0
-                                    Dim factMonth As Single = 0
-                                    Dim factTempMonth As Single = 0
-                                    For Each cstF As DataRow In TBUDGET_EXECUTEDS.Tables(0).Select("BDE_YEAR=" & strPrjYear(0) & " and BDE_MONTH=0 and BDE_PROJECT='" & strPrjYear(3) & "' and BDE_BUDGET='" & strPrjYear(5) & "'")
+                                    Dim factYear As Double = 0
+                                    Dim factMonth As Double = 0
+                                    Dim factTempMonth As Double = 0
+                                    For Each cstF As DataRow In TBUDGET_EXECUTEDS.Tables(0).Select("BDE_YEAR=" & strPrjYear(0) & " and BDE_MONTH=0 and BDE_PROJECT='" & QuoteSql(strPrjYear(3)) & "' and BDE_BUDGET='" & strPrjYear(5) & "'")
                                         If cstF.Item("BILL_FLAG").ToString.ToUpper = "CLOSE" Then
-                                            factTempMonth += CType(cstF.Item("BDE_AMOUNT").ToString, Single)
+                                            factTempMonth += CType(cstF.Item("BDE_AMOUNT").ToString, Double)
                                         Else
-                                            factMonth += CType(cstF.Item("BDE_AMOUNT").ToString, Single)
+                                            factMonth += CType(cstF.Item("BDE_AMOUNT").ToString, Double)
                                         End If
-                                        factYear += CType(cstF.Item("BDE_AMOUNT").ToString, Single)
+                                        factYear += CType(cstF.Item("BDE_AMOUNT").ToString, Double)
                                     Next
-                                    Dim afterMonth As Single = 0
-                                    afterMonth = CType(strPrjYear(7), Single) - factYear
+                                    Dim afterMonth As Double = 0
+                                    afterMonth = CType(strPrjYear(7), Double) - factYear
                                     If strPrjYear(2) = "1" Then
                                         If afterMonth < 0 Then
                                             result = True
@@ -1456,19 +1471,19 @@ Public Class BillDowith
                                 StrMsgs = strRowsBudget(3)
                                 If StrMsgs.Trim <> "" Then
                                     Dim strPrjMonthdate() As String = StrMsgs.Split("|")
-                                    Dim factYear As Single = 0
-                                    Dim factMonth As Single = 0
-                                    Dim factTempMonth As Single = 0
-                                    For Each cstF As DataRow In TBUDGET_EXECUTEDS.Tables(0).Select("BDE_YEAR=" & strPrjMonthdate(0) & " and BDE_MONTH=" & strPrjMonthdate(1) & " and BDE_PROJECT='" & strPrjMonthdate(3) & "' and BDE_BUDGET='" & strPrjMonthdate(5) & "'")
+                                    Dim factYear As Double = 0
+                                    Dim factMonth As Double = 0
+                                    Dim factTempMonth As Double = 0
+                                    For Each cstF As DataRow In TBUDGET_EXECUTEDS.Tables(0).Select("BDE_YEAR=" & strPrjMonthdate(0) & " and BDE_MONTH=" & strPrjMonthdate(1) & " and BDE_PROJECT='" & QuoteSql(strPrjMonthdate(3)) & "' and BDE_BUDGET='" & strPrjMonthdate(5) & "'")
                                         If cstF.Item("BILL_FLAG").ToString.ToUpper = "CLOSE" Then
-                                            factTempMonth += CType(cstF.Item("BDE_AMOUNT").ToString, Single)
+                                            factTempMonth += CType(cstF.Item("BDE_AMOUNT").ToString, Double)
                                         Else
-                                            factMonth += CType(cstF.Item("BDE_AMOUNT").ToString, Single)
+                                            factMonth += CType(cstF.Item("BDE_AMOUNT").ToString, Double)
                                         End If
-                                        factYear += CType(cstF.Item("BDE_AMOUNT").ToString, Single)
+                                        factYear += CType(cstF.Item("BDE_AMOUNT").ToString, Double)
                                     Next
-                                    Dim afterMonth As Single = 0
-                                    afterMonth = CType(strPrjMonthdate(7), Single) - factYear
+                                    Dim afterMonth As Double = 0
+                                    afterMonth = CType(strPrjMonthdate(7), Double) - factYear
                                     If strPrjMonthdate(2) = "1" Then
                                         If afterMonth < 0 Then
                                             result = True
@@ -1487,10 +1502,10 @@ Public Class BillDowith
             Msg = msgCst
 
         Catch ex As Exception
-            ' The exception is shown and not rethrown, and result keeps its value. A failure
-            ' before any exceeded limit is found returns False, so the bill passes this check, and
-            ' Msg keeps its earlier text.
+            ' The exception is shown and not rethrown. Any failure returns True, so the bill
+            ' fails this check, and Msg keeps its earlier text.
             modBasic.ShowStandardError(ex, "boo_TBUDGET_EXECUTE")
+            result = True
         End Try
 
         Return result
