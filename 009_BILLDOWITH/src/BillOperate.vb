@@ -29,10 +29,12 @@ Public Class BillNoGenerator
         strSql = "UPDATE TBILLNO_FACTORY"
         strSql &= " SET BILLNOF_VALUE = {0} "
         strSql &= " WHERE BILLNOF_SITE = '{1}' AND"
-        strSql &= " BILLNOF_HS_SYSTEM = '{2}'"
-        strSql = String.Format(strSql, Sequence, Replace(SysParams(0), "'", "''"), Replace(HSsystem, "'", "''"))
+        strSql &= " BILLNOF_HS_SYSTEM = '{2}' AND"
+        strSql &= " BILLNOF_VALUE = {3}"
+        strSql = String.Format(strSql, Sequence, Replace(SysParams(0), "'", "''"), Replace(HSsystem, "'", "''"), Sequence - 1)
 
-        ' Exactly one row must change. No matching site/system row, or several, throws.
+        ' Exactly one row must change. No matching site/system row, several, or a stored
+        ' value no longer equal to Sequence - 1 because another request advanced it, throws.
         If DBBase.AppDB.ExecuteSql(SysParams, strSql) <> 1 Then
             Throw New DBCommon.ACException(SysParams, "01.001.00008")
         End If
