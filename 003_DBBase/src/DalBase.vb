@@ -490,6 +490,9 @@ Public Class DalBase
 
         Dim sql As String = "SELECT * FROM " & m_tableName & " WHERE " & DbUtil.BuildAndSqlWhere(sysParams, fieldCollection)
         Dim ds As DataSet = AppDB.getDataSet(sysParams, sql, m_tableName, "", "", "", Nothing)
+        If ds.Tables(0).Rows.Count = 0 Then
+            Return Nothing
+        End If
         Dim dr As DataRow = ds.Tables(0).Rows(0)
 
         Dim cc As New CheckedCollection()
