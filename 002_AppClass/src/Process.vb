@@ -337,9 +337,8 @@ Public Class Process : Inherits DBase
         ' PROCESS_IMAGE, keep whatever the new row holds by default.
         dRow = itemDataSet.Tables(0).NewRow
         ' PROCESS_CODE is 17 digits: 14 from the clock, then 3 from Next(100, 999), which returns
-        ' 100 to 998. Because "hh" is the 12-hour hour (01 to 12), a morning hour and an afternoon
-        ' hour give the same digits, so the time part alone does not order codes across noon.
-        dRow.Item("PROCESS_CODE") = Format(Now, "yyyyMMddhhmmss") & Item.next(100, 999).ToString
+        ' 100 to 998.
+        dRow.Item("PROCESS_CODE") = Format(Now, "yyyyMMddHHmmss") & Item.next(100, 999).ToString
 
         dRow.Item("PROCESS_NAME") = BPROCESS_NAME
         dRow.Item("PROCESS_TYPE") = BPROCESS_TYPE

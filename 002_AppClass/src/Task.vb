@@ -32,7 +32,7 @@ Public Class Task
         newRow = DS.Tables(0).NewRow()
         ' Random.Next excludes its upper bound, so the suffix is always three digits, 100 to 998.
         ' With the 14-digit time stamp the code is 17 characters long.
-        newRow("TASK_CODE") = Format(Now(), "yyyyMMddhhmmss") & oRd.next(100, 999).ToString
+        newRow("TASK_CODE") = Format(Now(), "yyyyMMddHHmmss") & oRd.next(100, 999).ToString
         newRow("TASK_PROCESS_ID") = TASK_PROCESS_ID
         newRow("TASK_CONDTION_G_ID") = TASK_CONDTION_G_ID
         newRow("TASK_CONDTION_R_ID") = TASK_CONDTION_R_ID
