@@ -217,10 +217,14 @@ Public Class ChaoSu
                             '大类
                             Dim sBLV As String = getMidStringTrue(sContent, "<!--大类开始-->", "<!--大类结束-->")
                             '查替换大类变量
+                            Dim sBLVDone As String = ""
                             While sBLV.IndexOf("$") > -1
                                 Dim sField As String = getMidStringTrue(sBLV, "$", "$")
-                                sBLV = sBLV.Replace("$" & sField & "$", DV.Rows(sSamNo).Cells(sField).Value.ToString)
+                                Dim iAt As Integer = sBLV.IndexOf("$" & sField & "$")
+                                sBLVDone &= sBLV.Substring(0, iAt) & DV.Rows(sSamNo).Cells(sField).Value.ToString
+                                sBLV = sBLV.Substring(iAt + sField.Length + 2)
                             End While
+                            sBLV = sBLVDone & sBLV
 
                             '明细
                             '先解析出明细行
@@ -256,16 +260,24 @@ Public Class ChaoSu
                             ' section filled from its own cells.
                             Dim sBLV As String = getMidStringTrue(sContent, "<!--大类开始-->", "<!--大类结束-->")
                             '查替换大类变量
+                            Dim sBLVDone As String = ""
                             While sBLV.IndexOf("$") > -1
                                 Dim sField As String = getMidStringTrue(sBLV, "$", "$")
-                                sBLV = sBLV.Replace("$" & sField & "$", DV.Rows(sSamNo).Cells(sField).Value.ToString)
+                                Dim iAt As Integer = sBLV.IndexOf("$" & sField & "$")
+                                sBLVDone &= sBLV.Substring(0, iAt) & DV.Rows(sSamNo).Cells(sField).Value.ToString
+                                sBLV = sBLV.Substring(iAt + sField.Length + 2)
                             End While
+                            sBLV = sBLVDone & sBLV
 
                             Dim sMX As String = getMidStringTrue(sContent, "<!--明细开始-->", "<!--明细结束-->")
+                            Dim sMXDone As String = ""
                             While sMX.IndexOf("$") > -1
                                 Dim sField As String = getMidStringTrue(sMX, "$", "$")
-                                sMX = sMX.Replace("$" & sField & "$", DV.Rows(sSamNo).Cells(sField).Value.ToString)
+                                Dim iAt As Integer = sMX.IndexOf("$" & sField & "$")
+                                sMXDone &= sMX.Substring(0, iAt) & DV.Rows(sSamNo).Cells(sField).Value.ToString
+                                sMX = sMX.Substring(iAt + sField.Length + 2)
                             End While
+                            sMX = sMXDone & sMX
                             sDidNoUse &= sSamNo & "|"
                             sB &= sBLV & sMX
                         End If
@@ -275,10 +287,14 @@ Public Class ChaoSu
             '解析表尾
             sF = "" : sF = getMidStringTrue(sContent, "<!--表尾开始-->", "<!--表尾结束-->")
             '查替换表尾变量
+            Dim sFDone As String = ""
             While sF.IndexOf("$") > -1
                 Dim sField As String = getMidStringTrue(sF, "$", "$")
-                sF = sF.Replace("$" & sField & "$", DV.Rows(DV.CurrentCell.RowIndex).Cells(sField).Value.ToString)
+                Dim iAt As Integer = sF.IndexOf("$" & sField & "$")
+                sFDone &= sF.Substring(0, iAt) & DV.Rows(DV.CurrentCell.RowIndex).Cells(sField).Value.ToString
+                sF = sF.Substring(iAt + sField.Length + 2)
             End While
+            sF = sFDone & sF
             ' Each section is located by its current template text and replaced. Every marker pair
             ' must therefore exist with non-empty content, since String.Replace throws on an empty
             ' old value. The category section is blanked because the category blocks are already
