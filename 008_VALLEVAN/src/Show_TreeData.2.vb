@@ -116,7 +116,7 @@ Partial Public Class Show_TreeData
                 ' sl holds the department ids already shown, joined with "|". Each department
                 ' gets one parent row, in the order it first appears in ds.
                 For Each dr As DataRow In ds.Tables(0).Rows
-                    If sl.IndexOf(dr("BUDGETD_DEPARTMENT").ToString & "|") = -1 Then
+                    If ("|" & sl).IndexOf("|" & dr("BUDGETD_DEPARTMENT").ToString & "|") = -1 Then
                         sl = sl & dr("BUDGETD_DEPARTMENT").ToString & "|"
                         ' The quote-doubled id goes only into the drill-down SQL fragments.
                         ' The in-memory Select filters use the raw value.
@@ -192,7 +192,7 @@ Partial Public Class Show_TreeData
                         sl1 = ""
                         arr = ds.Tables(0).Select(sYSWFY)
                         For Each dr1 As DataRow In arr
-                            If sl1.IndexOf(dr1("BUDGETD_SUBJECT_BUDGET").ToString & "|") = -1 Then
+                            If ("|" & sl1).IndexOf("|" & dr1("BUDGETD_SUBJECT_BUDGET").ToString & "|") = -1 Then
                                 sl1 = sl1 & dr1("BUDGETD_SUBJECT_BUDGET").ToString & "|"
                                 Dim sSubjectId As String = dr1("BUDGETD_SUBJECT_BUDGET").ToString.Replace("'", "''")
                                 ' The subject budget sums every ds row for this subject and

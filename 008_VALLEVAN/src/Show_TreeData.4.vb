@@ -180,7 +180,7 @@ Partial Public Class Show_TreeData
                     ' Only this department's rows are scanned for subjects, so a subject appears
                     ' under a department only if that department has rows for it.
                     For Each dr1 In ds.Tables(0).Select(xmWhere1)
-                        If s2.IndexOf(dr1("SUBJECTF_ID").ToString & "|") = -1 Then
+                        If ("|" & s2).IndexOf("|" & dr1("SUBJECTF_ID").ToString & "|") = -1 Then
                             s2 &= dr1("SUBJECTF_ID").ToString & "|"
 
                             Dim fkey_02 As String = "bill_id", fSumColumns_02 As String = "BILLC_AMOUNT"

@@ -203,7 +203,7 @@ Partial Public Class Show_TreeData
             For Each rowHT As DataRow In ds.Tables(0).Select("form_code ='HTMXD'")
                 ' A contract is listed once, at its first HTMXD row. Later HTMXD rows with the
                 ' same BILL_NO are skipped through the "|"-separated list of numbers already seen.
-                If vSUBJECTF_001.IndexOf(rowHT.Item("BILL_NO").ToString & "|") = -1 Then
+                If ("|" & vSUBJECTF_001).IndexOf("|" & rowHT.Item("BILL_NO").ToString & "|") = -1 Then
                     '===有了目录
                     vSUBJECTF_001 = vSUBJECTF_001 & rowHT.Item("BILL_NO").ToString & "|"
 
@@ -283,7 +283,7 @@ Partial Public Class Show_TreeData
                     ' Every row with the contract's BILL_NO becomes at most one item, keyed by
                     ' SUBJECTF_ID. Repeated IDs are skipped.
                     For Each row As DataRow In ds.Tables(0).Select(sFilter_SUBJECTF_ID)
-                        If vALLSUBJECTF_ID.IndexOf(row.Item("SUBJECTF_ID").ToString & "|") = -1 Then
+                        If ("|" & vALLSUBJECTF_ID).IndexOf("|" & row.Item("SUBJECTF_ID").ToString & "|") = -1 Then
 
                             vALLSUBJECTF_ID = vALLSUBJECTF_ID & row.Item("SUBJECTF_ID").ToString & "|"
                             Dim vDM_GC_HT_GZ As String = ""
