@@ -45,8 +45,9 @@ Public Class BillNoGenerator
         strSql = "UPDATE TBILLNO_FACTORY"
         strSql &= " SET BILLNOF_APPLY_VALUE = {0} "
         strSql &= " WHERE BILLNOF_SITE = '{1}' AND"
-        strSql &= " BILLNOF_HS_SYSTEM = '{2}'"
-        strSql = String.Format(strSql, Sequence, Replace(SysParams(0), "'", "''"), Replace(HSsystem, "'", "''"))
+        strSql &= " BILLNOF_HS_SYSTEM = '{2}' AND"
+        strSql &= " BILLNOF_APPLY_VALUE = {3}"
+        strSql = String.Format(strSql, Sequence, Replace(SysParams(0), "'", "''"), Replace(HSsystem, "'", "''"), Sequence - 1)
 
         If DBBase.AppDB.ExecuteSql(SysParams, strSql) <> 1 Then
             Throw New DBCommon.ACException(SysParams, "01.001.00008")
