@@ -365,6 +365,9 @@ Public Class AdministrationTests
         Assert.Equal("1 2", Menu("admin", "0", "Y"))
         Assert.True(New AC.AppBase().PrivilegeByPage(Flow.AsUser("U0002"), "1.2"))
         Assert.False(New AC.AppBase().PrivilegeByPage(Flow.AsUser("U0001"), "1.2"))
+        ' U0003 holds no role, so no page is his.
+        Assert.Equal("", Menu("U0003", "0", "Y"))
+        Assert.False(New AC.AppBase().PrivilegeByPage(Flow.AsUser("U0003"), "1.2"))
         ' The module itself and every entry below it but fields and lists.
         Assert.Equal("1 1.1 1.1.2 1.2", String.Join(" ", New AC.AppBase().GetAllSonPart(Sys.Params(), "1").Tables(0).Select("", "UI_SID").Select(Function(r) r("UI_SID").ToString())))
         Assert.Throws(Of DBCommon.ACException)(Function() New AC.AppBase().GetSonPart(Sys.Params(), "0", "Q"))

@@ -213,6 +213,20 @@ Public Class BillRuleTests
     End Sub
 
     <Fact>
+    Public Sub ACheckWithoutConfirmLeavesTheStoredBillAsItIs()
+        AddBudget("TSBQ", "TFQ", "Y", "D01", 1000)
+        Dim saved As String = "", tip As String = "", ok As Boolean
+        Dim id As String = Draft(BillXml("D01", "U0001", "HSS01", "TFQ", 300), saved)
+        Submit(id, saved, "Y", tip, ok)
+        Assert.True(ok, tip)
+        Dim executed As Integer = Count("TBUDGET_EXECUTE", "BDE_BILL_ID", id)
+        Call New BillDowith().BillSubmit(Sys.Params(), id, saved, True, False, tip, ok, "", "T-C", "Y", "NEW", "", Nothing)
+        Assert.True(ok, tip)
+        Assert.Equal(1, Count("TBILL_CONTENT", "BILLC_BILL_ID", id))
+        Assert.Equal(executed, Count("TBUDGET_EXECUTE", "BDE_BILL_ID", id))
+    End Sub
+
+    <Fact>
     Public Sub SubmitInClientServerModeGoesThroughTheWebService()
         AddBudget("TSBC", "TFC", "Y", "D01", 1000)
         Dim saved As String = "", tip As String = "", ok As Boolean
