@@ -1,4 +1,4 @@
-' AppClass's jobs A1-A12 (shared/PLAN.md) on rows this module puts in: a template process of two
+' AppClass's jobs A1-A12 on rows this module puts in: a template process of two
 ' approval steps (data/appclass/flow.svg), bills of this run's own type for it, and the reference rows of
 ' db/10_appclass.sql (users zhangsan/lisi/wangwu, password 123456; headships H3 -> H2 -> H1).
 Imports System.Windows.Forms

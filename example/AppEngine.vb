@@ -1,4 +1,4 @@
-' AppEngine's jobs E1-E5 (shared/PLAN.md). E1-E3: the host loop that keeps calling the engine
+' AppEngine's jobs E1-E5. E1-E3: the host loop that keeps calling the engine
 ' (Engine.getFormTask, getTaskImage, getTaskList), over template processes and bills this module
 ' puts in, the handlers acting between the cycles as a front end would (WFEApi's TaskModStatus).
 ' E4 and E5 run makeFreeTask and getMemberUserMail on their own input. Users and headships are

@@ -1,5 +1,5 @@
 ' The example host: plays the part of the program that loads the libraries.
-' Usage: Example <job> [input...]; the jobs are those of shared/PLAN.md (X1, X2, ...).
+' Usage: Example <job> [input...]; the jobs (X1, X2, ...) are listed in the README.
 Module Program
 
     Function Main(ByVal args() As String) As Integer

@@ -1,4 +1,4 @@
-' WFEApi's jobs W1-W4 (shared/PLAN.md): the calls a front end makes on one task, run on bills whose
+' WFEApi's jobs W1-W4: the calls a front end makes on one task, run on bills whose
 ' tasks AppClass's engine made (AppClassJobs.MakeTemplate, MakeBill, MakeFormProcess, then
 ' Common.getFormTask): the first task waits on the department step for lisi (U0002, H2); wangwu
 ' (U0003, H1) has the next step; zhangsan (U0001, H3) filled in the bill.
