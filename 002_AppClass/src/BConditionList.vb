@@ -9,7 +9,7 @@ Imports DBCommon
 ''' </summary>
 Public Class BConditionList
     Inherits DBase
-    Private Shared ReadOnly rdmShared As New Random()
+    Private Shared ReadOnly m_codeRandom As New Random()
 #Region "初始化"
     ''' <summary>
     ''' 初始化数据库服务
@@ -193,14 +193,13 @@ Public Class BConditionList
 
         Dim dstResult As DataSet
         Dim drNew As DataRow
-        Dim rdmTemp = rdmShared
 
         dstResult = Me.GetStruct(sysParams)
         drNew = dstResult.Tables(0).NewRow()
         ' Same code scheme as condition groups: a 14-character timestamp plus a value from 100 to
         ' 998, 17 characters in all.
-        SyncLock rdmTemp
-            drNew("BCONDITION_L_CODE") = Format(Now, "yyyyMMddHHmmss") + rdmTemp.next(100, 999).ToString()
+        SyncLock m_codeRandom
+            drNew("BCONDITION_L_CODE") = Format(Now, "yyyyMMddHHmmss") + m_codeRandom.Next(100, 999).ToString()
         End SyncLock
         drNew("BCONDITION_L_CG_ID") = CONDITION_L_CG_ID
         drNew("BCONDITION_L_NAME") = CONDITION_L_NAME

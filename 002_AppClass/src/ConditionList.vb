@@ -6,7 +6,7 @@ Imports System.Transactions
 ''' </summary>
 Public Class ConditionList
     Inherits DBase
-    Private Shared ReadOnly m_objRan As New Random
+    Private Shared ReadOnly m_codeRandom As New Random
     Public Sub New()
         MyBase.New("TWFE_CONDITION_LIST")
     End Sub
@@ -195,14 +195,13 @@ Public Class ConditionList
 
         Dim newRow As System.Data.DataRow
         Dim myDataSet As DataSet
-        Dim objRan As Object = m_objRan
         myDataSet = MyBase.GetStruct(sysParams)
         newRow = myDataSet.Tables(0).NewRow()
 
         ' Same 17-character code as for groups: a 14-digit timestamp followed by three random
         ' digits from 100 to 998.
-        SyncLock m_objRan
-            newRow("CONDITION_L_CODE") = Format(Now, "yyyyMMddHHmmss") & objRan.next(100, 999).ToString
+        SyncLock m_codeRandom
+            newRow("CONDITION_L_CODE") = Format(Now, "yyyyMMddHHmmss") & m_codeRandom.Next(100, 999).ToString
         End SyncLock
         newRow("CONDITION_L_CG_ID") = CONDITION_L_CG_ID
         newRow("CONDITION_L_NAME") = CONDITION_L_NAME

@@ -4,7 +4,7 @@
 Public Class MailReceiveLsit
     Inherits DBCommon.DBase
 
-    Private Shared ReadOnly _codeRandom As New Random
+    Private Shared ReadOnly m_codeRandom As New Random
 
     Public Sub New()
         MyBase.new("TWFE_MAIL_RESEIVE_LIST")
@@ -73,15 +73,12 @@ Public Class MailReceiveLsit
 
 
         Dim st As DataSet = MyBase.GetStruct(sysParams)
-        Dim ra As Random = _codeRandom
         Dim dr As DataRow = st.Tables(0).NewRow
         ' The code is 14 digits of the current time followed by three random digits from 100 to
         ' 998, giving 17 characters in all.
-        Dim rn As Integer
-        SyncLock ra
-            rn = ra.Next(100, 999)
+        SyncLock m_codeRandom
+            dr.Item("MAIL_RL_CODE") = Format(Now, "yyyyMMddHHmmss") & m_codeRandom.Next(100, 999).ToString
         End SyncLock
-        dr.Item("MAIL_RL_CODE") = Format(Now, "yyyyMMddHHmmss") & rn.ToString
         dr("MAIL_RL_FROM") = MAIL_RL_FROM
         dr("MAIL_RL_FROM_NAME") = MAIL_RL_FROM_NAME
         dr("MAIL_RL_TO") = MAIL_RL_TO

@@ -4,7 +4,7 @@
 Public Class Mail_Sendlist
     Inherits DBCommon.DBase
 
-    Private Shared ReadOnly codeRandom As New Random
+    Private Shared ReadOnly m_codeRandom As New Random
 
     Public Sub New()
         MyBase.new("TWFE_MAIL_SENDLIST")
@@ -123,12 +123,11 @@ Public Class Mail_Sendlist
 
 
         Dim st As DataSet = MyBase.GetStruct(sysParams)
-        Dim ra As Random = codeRandom
         Dim dr As DataRow = st.Tables(0).NewRow
         ' The code is 14 digits of the current time followed by three random digits from 100 to
         ' 998, giving 17 characters in all.
-        SyncLock ra
-            dr.Item("MAIL_SL_CODE") = Format(Now, "yyyyMMddHHmmss") & ra.Next(100, 999).ToString
+        SyncLock m_codeRandom
+            dr.Item("MAIL_SL_CODE") = Format(Now, "yyyyMMddHHmmss") & m_codeRandom.Next(100, 999).ToString
         End SyncLock
         dr("MAIL_SL_FORM") = MAIL_SL_FORM
         dr("MAIL_SL_TO") = MAIL_SL_TO
