@@ -334,10 +334,8 @@ Public NotInheritable Class DbUtil
                 conn.Open()
                 da.Update(changeDs, tName)
                 '更新成功
-                conn.Close()
             Catch ex As DBConcurrencyException
                 dbError = ex
-                conn.Close()
                 Throw New ACException(sysParams, "01.001.00005") '表{1}的数据已经被其他人更新过，请重新查询后再修改！
             Finally
                 da.Dispose()
