@@ -85,40 +85,36 @@ Partial Public Class Show_TreeData
         Dim fltValue As Double = 0.0
         Dim strID As String = ""
         Dim reValue As String = "|"
-        Try
-            ' Any exception, such as a bad filter or column name, is passed on to the caller.
-            If ds.Tables(0).Select(sQuery).Length > 0 Then
-                If sReField = "" Then
-                    For Each oneDr In ds.Tables(0).Select(sQuery)
-                        ' Rows whose field is not numeric add nothing, and their IDs are not
-                        ' collected.
-                        If IsNumeric(oneDr.Item(sField).ToString) Then
-                            fltValue += CDbl(oneDr.Item(sField).ToString)
+        ' Any exception, such as a bad filter or column name, is passed on to the caller.
+        If ds.Tables(0).Select(sQuery).Length > 0 Then
+            If sReField = "" Then
+                For Each oneDr In ds.Tables(0).Select(sQuery)
+                    ' Rows whose field is not numeric add nothing, and their IDs are not
+                    ' collected.
+                    If IsNumeric(oneDr.Item(sField).ToString) Then
+                        fltValue += CDbl(oneDr.Item(sField).ToString)
+                        If Bill_ID <> "" Then
+                            strID += "'" + oneDr.Item(Bill_ID).ToString + "',"
+                        End If
+                    End If
+                Next
+            Else
+                For Each dr In ds.Tables(0).Select(sQuery)
+                    ' Each row's sReField value plus "|" is kept in reValue. A row whose
+                    ' entry is already in that text is skipped, even if the earlier row
+                    ' was not numeric.
+                    If reValue.IndexOf("|" + dr.Item(sReField).ToString + "|") = -1 Then
+                        reValue += dr.Item(sReField).ToString + "|"
+                        If IsNumeric(dr.Item(sField).ToString) Then
+                            fltValue += CDbl(dr.Item(sField).ToString)
                             If Bill_ID <> "" Then
-                                strID += "'" + oneDr.Item(Bill_ID).ToString + "',"
+                                strID += "'" + dr.Item(Bill_ID).ToString + "',"
                             End If
                         End If
-                    Next
-                Else
-                    For Each dr In ds.Tables(0).Select(sQuery)
-                        ' Each row's sReField value plus "|" is kept in reValue. A row whose
-                        ' entry is already in that text is skipped, even if the earlier row
-                        ' was not numeric.
-                        If reValue.IndexOf("|" + dr.Item(sReField).ToString + "|") = -1 Then
-                            reValue += dr.Item(sReField).ToString + "|"
-                            If IsNumeric(dr.Item(sField).ToString) Then
-                                fltValue += CDbl(dr.Item(sField).ToString)
-                                If Bill_ID <> "" Then
-                                    strID += "'" + dr.Item(Bill_ID).ToString + "',"
-                                End If
-                            End If
-                        End If
-                    Next
-                End If
+                    End If
+                Next
             End If
-        Catch ex As Exception
-            Throw
-        End Try
+        End If
 
         If strID <> "" Then
             If Right(strID, 1) = "," Then
