@@ -321,13 +321,15 @@ Public Class Application
     End Function
     ''' <summary>
     ''' Caller values override the defaults by position. A longer array lets later defaults stand,
-    ''' an array of more than eight entries throws, and Nothing throws.
+    ''' an array of more than eight entries throws, and Nothing throws. With no connection string
+    ''' from the caller, the one in SysConfig.config under the root folder (slot 3) is used.
     ''' </summary>
     Private Function getSysParams(ByVal SysParams As String()) As String()
-        Dim strReturn As String() = New String() {"S0001", "admin", "server=192.168.1.188;Enlist=False;uid=sa;pwd=;database=AC_TALTANOR", "\\192.168.1.160\", "GB", "HSS01", "0", "http://ws.workflow.example/"}
+        Dim strReturn As String() = New String() {"S0001", "admin", Nothing, "\\192.168.1.160\", "GB", "HSS01", "0", "http://ws.workflow.example/"}
         For i As Integer = 0 To SysParams.Length - 1
             strReturn(i) = SysParams(i)
         Next
+        If strReturn(2) Is Nothing Then strReturn(2) = ServerConfig.GetBaseDbConStr(strReturn)
         Return strReturn
     End Function
     ''' <summary>
