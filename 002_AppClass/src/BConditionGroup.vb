@@ -140,7 +140,7 @@ Public Class BConditionGroup
             oCond.LogicOp = LogicOp.And
             oCondColl.Add(oCond)
 
-            dstResult = Me.Search(sysParams, oCondColl)
+            dstResult = New KeyData().Search(sysParams, oCondColl)
 
             ' Only the first matching row is read. With no match the method returns an empty
             ' string.

@@ -119,7 +119,7 @@ Public Class BProcess_Content
 
             ' Only the first matching row is read. An empty string is returned when nothing
             ' matches.
-            DS = MyBase.Search(sysParams, conds)
+            DS = New KeyData().Search(sysParams, conds)
             If DS.Tables(0).Rows.Count > 0 Then
                 strValue = DS.Tables(0).Rows(0).Item("KEYDATA_VALUE").ToString()
             End If

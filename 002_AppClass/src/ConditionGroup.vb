@@ -118,7 +118,7 @@ Public Class ConditionGroup
             objConditionColl.Add(objCondition)
 
             Dim dsReturn As DataSet
-            dsReturn = MyBase.Search(sysParams, objConditionColl)
+            dsReturn = New KeyData().Search(sysParams, objConditionColl)
 
             If dsReturn.Tables(0).Rows.Count > 0 Then
                 strValue = dsReturn.Tables(0).Rows(0).Item("KEYDATA_VALUE").ToString

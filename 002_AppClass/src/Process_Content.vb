@@ -111,7 +111,7 @@ Public Class Process_Content
             aCondition.LogicOp = LogicOp.And
             Conditions.Add(aCondition)
 
-            aDset = Search(sysParams, Conditions)
+            aDset = New KeyData().Search(sysParams, Conditions)
             ' An unknown ID returns "" rather than throwing.
             If aDset.Tables(0).Rows.Count > 0 Then
                 strValue = aDset.Tables(0).Rows(0).Item("KEYDATA_VALUE").ToString()
