@@ -87,6 +87,15 @@ Public Class OtherAction
                 conCollection.Add(conItem)
             End If
             
+            If TASK_FORM_ID <> "" Then
+                conItem = New ConditionItem
+                conItem.FldName = "TASK_FORM_ID"
+                conItem.FldDataType = FieldDataType.FldString
+                conItem.FldValue = TASK_FORM_ID
+                conItem.CompareOp = CompareOp.Equal
+                conItem.LogicOp = LogicOp.And
+                conCollection.Add(conItem)
+            End If
 
             Return Search(sysParams, conCollection)
         Catch ex As Exception
