@@ -66,22 +66,24 @@ Partial Public Class Show_TreeData
                         If Weekday(newTreeDataValue.Columns(i).Name) = 1 Or Weekday(newTreeDataValue.Columns(i).Name) = 7 Then
                             newTreeDataValue.Rows(intRow - 1).Cells(i).Style.BackColor = Color.WhiteSmoke
                         End If
-                        ' Any row of this user whose from/to range covers the day marks the cell.
-                        ' The column name is the date used in the filter.
-                        If ds.Tables(0).Select("USER_ID='" & row("USER_ID").ToString & "' and BILLCE_TO_DATE >='" & newTreeDataValue.Columns(i).Name & "' and BILLCE_FROM_DATE<='" & newTreeDataValue.Columns(i).Name & "'").Length > 0 Then
+                        ' Any row of this user whose from/to range covers the day marks the cell,
+                        ' and the first such row gives its colour and tip. The column name is the
+                        ' date used in the filter.
+                        Dim dayRows() As DataRow = ds.Tables(0).Select("USER_ID='" & row("USER_ID").ToString & "' and BILLCE_TO_DATE >='" & newTreeDataValue.Columns(i).Name & "' and BILLCE_FROM_DATE<='" & newTreeDataValue.Columns(i).Name & "'")
+                        If dayRows.Length > 0 Then
                             ' Confirmed bookings are orange even on weekends. Unconfirmed ones are
                             ' light green on weekends and green-yellow on weekdays, which replaces
                             ' the WhiteSmoke weekend shade.
-                            If row("BILL_FLAG").ToString = "CLOSE" Then
+                            If dayRows(0)("BILL_FLAG").ToString = "CLOSE" Then
                                 newTreeDataValue.Rows(intRow - 1).Cells(i).Style.BackColor = Color.Orange
-                                newTreeDataValue.Rows(intRow - 1).Cells(i).ToolTipText = "已确定" & vbCrLf & row("PROJECT_NAME").ToString() & vbCrLf & row("BILLCE_REMARK").ToString & vbCrLf & row("USER_NAME_S").ToString()
+                                newTreeDataValue.Rows(intRow - 1).Cells(i).ToolTipText = "已确定" & vbCrLf & dayRows(0)("PROJECT_NAME").ToString() & vbCrLf & dayRows(0)("BILLCE_REMARK").ToString & vbCrLf & dayRows(0)("USER_NAME_S").ToString()
                             Else
                                 If Weekday(newTreeDataValue.Columns(i).Name) = 1 Or Weekday(newTreeDataValue.Columns(i).Name) = 7 Then
                                     newTreeDataValue.Rows(intRow - 1).Cells(i).Style.BackColor = Color.LightGreen
                                 Else
                                     newTreeDataValue.Rows(intRow - 1).Cells(i).Style.BackColor = Color.GreenYellow
                                 End If
-                                newTreeDataValue.Rows(intRow - 1).Cells(i).ToolTipText = "未确定" & vbCrLf & row("PROJECT_NAME").ToString() & vbCrLf & row("BILLCE_REMARK").ToString & vbCrLf & row("USER_NAME_S").ToString()
+                                newTreeDataValue.Rows(intRow - 1).Cells(i).ToolTipText = "未确定" & vbCrLf & dayRows(0)("PROJECT_NAME").ToString() & vbCrLf & dayRows(0)("BILLCE_REMARK").ToString & vbCrLf & dayRows(0)("USER_NAME_S").ToString()
                             End If
                         End If
 
@@ -227,7 +229,7 @@ Partial Public Class Show_TreeData
 
                         rrow = ds.Tables(0).Select("DEPARTMENT_PARENT_DEPT='" & sID & "'")
                         For Each rw In rrow
-                            InDeptID = InDeptID & "'" & rw(FieldID).ToString() & "',"
+                            InDeptID = InDeptID & "'" & rw(FieldID).ToString() & "'," & getChildFeeText(ds, FieldParent, FieldID, rw(FieldID).ToString())
                             Dim sID2 As String = rw(FieldID).ToString()
                             Do While ds.Tables(0).Select("DEPARTMENT_PARENT_DEPT='" & sID2 & "'").Length > 0
                                 For Each rw1 As DataRow In ds.Tables(0).Select("DEPARTMENT_PARENT_DEPT='" & sID2 & "'")
@@ -281,7 +283,7 @@ Partial Public Class Show_TreeData
 
                         rowv = ds.Tables(0).Select("DEPARTMENT_PARENT_DEPT='" & sID & "'")
                         For Each rw As DataRow In rowv
-                            sInprojetID = sInprojetID & "'" & rw(FieldID).ToString() & "',"
+                            sInprojetID = sInprojetID & "'" & rw(FieldID).ToString() & "'," & getChildFeeText(ds, FieldParent, FieldID, rw(FieldID).ToString())
                             Dim sID2 As String = rw(FieldID).ToString()
                             Do While ds.Tables(0).Select("DEPARTMENT_PARENT_DEPT='" & sID2 & "'").Length > 0
                                 For Each rw1 As DataRow In ds.Tables(0).Select("DEPARTMENT_PARENT_DEPT='" & sID2 & "'")

@@ -11,7 +11,7 @@ Partial Public Class Show_TreeData
         ' Lets the cleared grid repaint before the long fill below.
         Application.DoEvents()
 
-        ' Any exception ends the fill silently. Rows added so far stay, and no error is shown.
+        ' Any exception ends the fill. Rows added so far stay, and the error is shown in a message box.
         Try
             Dim row As DataRow
             Dim newRow As AdvancedDataGridView.TreeGridNode
@@ -353,6 +353,7 @@ Partial Public Class Show_TreeData
             newTreeDataValue.Columns(0).Width = 320
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
         End Try
 
 

@@ -16,8 +16,8 @@ Partial Public Class Show_TreeData
 
         ' Lets pending messages run, so the emptied grid repaints before the queries start.
         Application.DoEvents()
-        ' Any exception ends the build where it stands. Rows already added stay in the grid and no
-        ' message is shown.
+        ' Any exception ends the build where it stands. Rows already added stay in the grid, and the
+        ' error is shown in a message box.
         Try
             Dim iRows As Integer = 0
             Dim boldFont As Font = New System.Drawing.Font(newTreeDataValue.DefaultCellStyle.Font, FontStyle.Bold)
@@ -188,7 +188,7 @@ Partial Public Class Show_TreeData
             Dim tds_Content As DataSet = Nothing
             Dim strSQLContent As String
             '  明细费用行合计
-            strSQLContent = "select form_code,BILL_ID ,SUBJECTF_ID,SUBJECTF_NAME,BILLC_CURR_AMOUNT,bill_apply from VBILL_CONTENT_TITLE where bill_flag  not in ('no','cancel') and form_code in ('LWRGFBX','CLFK') "
+            strSQLContent = "select form_code,BILL_ID ,SUBJECTF_ID,SUBJECTF_NAME,BILLC_CURR_AMOUNT,bill_apply from VBILL_CONTENT_TITLE where bill_flag  not in ('no','cancel') and form_code in ('LWRGFBX','CLFK','GC_QTBX') "
 
 
             ' Expense lines are loaded once for all contracts, leaving out bills flagged no or
@@ -358,7 +358,7 @@ Partial Public Class Show_TreeData
                             Dim vBILL_LINE_ID_GC_QTBX As String
                             vBILL_LINE_ID_GC_QTBX = "bill_id"
                             Dim vTotal_BILLC_CURR_AMOUNT_GC_QTBX As String
-                            ' tds_Content was loaded with LWRGFBX and CLFK lines only, so this
+                            ' tds_Content holds the LWRGFBX, CLFK and GC_QTBX lines, so this
                             ' filter runs against that set.
                             vTotal_BILLC_CURR_AMOUNT_GC_QTBX = getSumResult(tds_Content, "SUBJECTF_ID='" & row.Item("SUBJECTF_ID").ToString & "' and bill_apply ='" & vHT_BILLID & "' and form_code='GC_QTBX'", "BILLC_CURR_AMOUNT", vBILL_LINE_ID_GC_QTBX, "bill_id", False)
 
@@ -490,7 +490,7 @@ Partial Public Class Show_TreeData
             Next
             newTreeDataValue.AllowUserToResizeColumns = True
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
 
     End Sub
