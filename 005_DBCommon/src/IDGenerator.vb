@@ -53,7 +53,16 @@ Public Class IDGenerator
 
                 If UpdateData(SysParams, ColID, icount, icount + step1) Then Exit Do
             Else
-                Exit Do
+                ' A column without a rule gets one, with the table's default length and step, so
+                ' the next call goes on from this value. When another request stored it first,
+                ' nothing is inserted and the loop reads that row.
+                Using conn As New SqlClient.SqlConnection(SysParams(2)), cmd As New SqlClient.SqlCommand("INSERT INTO TIDF (IDF_SITE, IDF_COL, IDF_VALUE) SELECT @site, @col, @value WHERE NOT EXISTS (SELECT 1 FROM TIDF WHERE IDF_SITE = @site AND IDF_COL = @col)", conn)
+                    cmd.Parameters.AddWithValue("@site", SysParams(0))
+                    cmd.Parameters.AddWithValue("@col", ColID)
+                    cmd.Parameters.AddWithValue("@value", icount + step1)
+                    conn.Open()
+                    If cmd.ExecuteNonQuery() = 1 Then Exit Do
+                End Using
             End If
         Loop
 
