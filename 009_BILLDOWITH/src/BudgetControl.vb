@@ -428,7 +428,7 @@ Public Class BudgetControl
 
         End Select
         ' The period code picks the date range of the spending. For RollType 1 the range runs from
-        ' the first month of the quarter to the start of the current month. May gives (5 - 1) \ 3
+        ' the first month of the quarter to the start of the current month. May gives ((5 - 1) \ 3)
         ' * 3 + 1 = 4, so the range is April 1 to May 1. RollType 2 starts at January 1. A
         ' combination not listed adds no date condition.
         Select Case month
@@ -438,7 +438,7 @@ Public Class BudgetControl
                 If RollType = 0 Then
                     strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-" & month.ToString & "-01' and BILL_BUDGET_DATE<='" & year.ToString & "-" & (month + 1).ToString & "-01'"
                 ElseIf RollType = 1 Then
-                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-" & ((month - 1) \ 3 * 3 + 1).ToString & "-01' and BILL_BUDGET_DATE<='" & year.ToString & "-" & month.ToString & "-01'"
+                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-" & (((month - 1) \ 3) * 3 + 1).ToString & "-01' and BILL_BUDGET_DATE<='" & year.ToString & "-" & month.ToString & "-01'"
                 ElseIf RollType = 2 Then
                     strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-01-01' and BILL_BUDGET_DATE<='" & year.ToString & "-" & month.ToString & "-01'"
 
@@ -533,27 +533,27 @@ Public Class BudgetControl
             Case "4"    '按照跨期-季度
                 strsql = strsql & " and BUDGETD_YEAR=" & BudgetDate.Year.ToString
                 If Not Roll Then
-                    strsql = strsql & " or (BUDGETD_MONTH=" & BudgetDate.Month.ToString
+                    strsql = strsql & " and (BUDGETD_MONTH=" & BudgetDate.Month.ToString
                 Else
-                    strsql = strsql & " and ((BUDGETD_MONTH=" & ((BudgetDate.Month - 1) / 3 + 1).ToString & " or BUDGETD_MONTH=" & BudgetDate.Month.ToString & ")"
+                    strsql = strsql & " and ((BUDGETD_MONTH=" & (((BudgetDate.Month - 1) \ 3) * 3 + 1).ToString & " or BUDGETD_MONTH=" & BudgetDate.Month.ToString & ")"
                 End If
-                strsql = strsql & " and BUDGETD_MONTH=" & ((BudgetDate.Month - 1) \ 3 + 13).ToString & ")"
+                strsql = strsql & " or BUDGETD_MONTH=" & ((BudgetDate.Month - 1) \ 3 + 13).ToString & ")"
             Case "5"    '按照跨期-月份
                 strsql = strsql & " and BUDGETD_YEAR=" & BudgetDate.Year.ToString
                 If Not Roll Then
-                    strsql = strsql & " or (BUDGETD_MONTH=" & BudgetDate.Year.ToString
+                    strsql = strsql & " and (BUDGETD_MONTH=" & BudgetDate.Month.ToString
                 Else
-                    strsql = strsql & " or (BUDGETD_MONTH=1) or BUDGETD_MONTH=" & BudgetDate.Month.ToString & ")"
+                    strsql = strsql & " and ((BUDGETD_MONTH=1 or BUDGETD_MONTH=" & BudgetDate.Month.ToString & ")"
                 End If
-                strsql = strsql & " or (BUDGETD_MONTH=0)"
+                strsql = strsql & " or BUDGETD_MONTH=0)"
             Case "6"    '跨期-年度
-                strsql = strsql & " and (BUDGETD_YEAR=" & BudgetDate.Year.ToString
+                strsql = strsql & " and BUDGETD_YEAR=" & BudgetDate.Year.ToString
                 If Not Roll Then
-                    strsql = strsql & " or (BUDGETD_MONTH=" & ((BudgetDate.Month - 1) \ 3 + 13).ToString
+                    strsql = strsql & " and (BUDGETD_MONTH=" & ((BudgetDate.Month - 1) \ 3 + 13).ToString
                 Else
-                    strsql = strsql & " and (BUDGETD_MONTH=13) or BUDGETD_MONTH" & ((BudgetDate.Month - 1) \ 3 + 13).ToString & ")"
+                    strsql = strsql & " and ((BUDGETD_MONTH=13 or BUDGETD_MONTH=" & ((BudgetDate.Month - 1) \ 3 + 13).ToString & ")"
                 End If
-                strsql = strsql & " and BUDGETD_MONTH=0) "
+                strsql = strsql & " or BUDGETD_MONTH=0) "
         End Select
 
         dsReturn = DBBase.AppDB.getDataSet(sysParams, strsql, G_WS)
