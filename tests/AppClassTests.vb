@@ -269,6 +269,7 @@ Public Class WorkflowTests
         Dim id As String = t.Get_Task_ID(p, bill)
         Assert.Equal("N", t.Get_FormIDTaskStatus(p, bill))
         Assert.Equal(pid, New AC.VWEF_TASK_PROCESS().Get_TaskList(p, "", "N", bill, "").Tables(0).Rows(0)("PROCESS_ID").ToString())
+        Assert.Equal({id}, New AC.OtherAction().Get_TaskList(p, "", "", bill).Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) r("TASK_ID").ToString()))
         Dim info As DataRow = New AC.VTaskInfo().Get_TaskDetail(p, id).Tables(0).Rows(0)
         Assert.Equal({bill, "部门审批", "Y"}, {info("BILL_ID").ToString(), info("PROCESS_C_NAME").ToString(), info("CONDITION_R_MAIL_AUDIT").ToString()})
         Assert.True(t.modify_CG_Status(Flow.AsUser("U0002"), id, "A", "同意"))
@@ -429,6 +430,8 @@ Public Class AdministrationTests
         Dim k As String = kd.AddKeyData(p, name, "V", "T", "", "", "", "", "", "", "", "", "", "").Tables(0).Rows(0)("KEYDATA_ID").ToString()
         Assert.Equal(k, kd.Get_KEYDATA_ID(p, name))
         Assert.Equal("V", kd.Get_KEYDATA_VALUE(p, k))
+        ' The process and condition tables look key data up in the key-data table too.
+        Assert.Equal({"V", "V", "V", "V"}, {New AC.Process_Content().Get_KEYDATA_VALUE(p, k), New AC.BProcess_content().Get_KEYDATA_VALUE(p, k), New AC.ConditionGroup().Get_KEYDATA_VALUE(p, k), New AC.BConditionGroup().Get_KEYDATA_VALUE(p, k)})
         Assert.Contains("BILL", kd.Get_KEYDATA(p).Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) r("KEYDATA_TYPE").ToString()))
         Assert.Equal({"记账凭证", "收款凭证"}, New AC.TSYS_DATA_DEFINITION().Get_SYS_DATA(p, "VOUCHER_TYPE").Tables(0).Select("", "SDD_VALUE").Select(Function(r) r("SDD_NAME").ToString()).ToArray())
         Assert.Equal(2, New AC.Pctype().Get_Pctype(p).Tables(0).Rows.Count)

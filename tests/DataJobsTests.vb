@@ -10,7 +10,7 @@ Public Class DataJobsTests
     Public Sub New()
         Assert.True(AppDB.ExecuteGoSql(sp, "DROP TABLE IF EXISTS TTEST" & vbLf & "GO" & vbLf &
             "CREATE TABLE TTEST (TT_ID varchar(20) NOT NULL PRIMARY KEY, TT_CODE varchar(20) NOT NULL, TT_QTY int NULL, TT_ACTIVE char(1) NULL)" & vbLf & "go" & vbLf &
-            "DELETE FROM TDM WHERE DM_TABLE = 'TTEST'; DELETE FROM TIDF WHERE IDF_COL = 'TT_ID'" & vbLf & " GO " & vbLf &
+            "DELETE FROM TDM WHERE DM_TABLE = 'TTEST'; DELETE FROM TIDF WHERE IDF_COL IN ('TT_ID', 'NO_SUCH_COL')" & vbLf & " GO " & vbLf &
             "INSERT INTO TDM (DM_TABLE, DM_COL, DM_COL_TYPE, DM_KEY, DM_BUSINESS_KEY, DM_ESPECIAL_COL) VALUES ('TTEST', 'TT_ID', 'S', 1, 0, NULL), ('TTEST', 'TT_CODE', 'S', 0, 1, NULL), ('TTEST', 'TT_ACTIVE', 'S', 0, 0, 'AC')" & vbLf &
             "INSERT INTO TIDF (IDF_SITE, IDF_COL, IDF_TABLE, IDF_PREFIX, IDF_SUFFIX, IDF_LENGTH, IDF_VALUE, IDF_STEP) VALUES ('S0001', 'TT_ID', 'TTEST', 'T', 'X', 5, 7, 3)"))
     End Sub
@@ -46,8 +46,9 @@ Public Class DataJobsTests
     Public Sub IdsTakePrefixPaddingStepAndSuffix()
         Assert.Equal("T00010X", IDGenerator.GenerateID(sp, "TT_ID"))
         Assert.Equal("T00013X", IDGenerator.GenerateID(sp, "TT_ID"))
-        ' A column without a rule gets the step after 1, padded to four.
+        ' A column without a rule gets the step after 1, padded to four, and goes on from there.
         Assert.Equal("0002", IDGenerator.GenerateID(sp, "NO_SUCH_COL"))
+        Assert.Equal("0003", IDGenerator.GenerateID(sp, "NO_SUCH_COL"))
     End Sub
 
     <Fact>

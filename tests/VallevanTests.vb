@@ -100,12 +100,14 @@ Public Class VallevanTests
                       "L2 2月|50|0|0|0|50|0", "L3 差旅|50|0|0|0|50|0"}, New Report(ds, "TreeData_YSSJTJYD", "2032", "").Lines())
     End Sub
 
-    ' Departments Q0 > Q1, Q2 > Q3 and subjects KQ0 > KQ1, KQ2 (put in once); budget rows by month (0 = the year).
+    ' Departments Q0 > Q1, Q2 > Q3, Q4 > Q5, Q6 > Q7 and subjects KQ0 > KQ1, KQ2 (put in once); budget rows by
+    ' month (0 = the year).
     Private Shared qPut As Boolean
     Private Shared Function QBudgets() As DataSet
         ' Inactive, so that lists of active departments stay as other tests expect; the tree lists all.
         If Not qPut Then Put("TDEPARTMENT", "DEPARTMENT_ID DEPARTMENT_CODE DEPARTMENT_NAME DEPARTMENT_PARENT_DEPT DEPARTMENT_ACTIVE",
-            "Q0|90|Q总部||N", "Q1|91|Q一部|Q0|N", "Q2|92|Q二部|Q0|N", "Q3|93|Q二部一组|Q2|N")
+            "Q0|90|Q总部||N", "Q1|91|Q一部|Q0|N", "Q2|92|Q二部|Q0|N", "Q3|93|Q二部一组|Q2|N",
+            "Q4|94|Q二部二组|Q2|N", "Q5|95|Q二部二组A|Q4|N", "Q6|96|Q二部二组B|Q4|N", "Q7|97|Q二部二组B甲|Q6|N")
         If Not qPut Then Put("TSUBJECT_BUDGET", "SUBJECTB_ID SUBJECTB_CODE SUBJECTB_NAME SUBJECTB_PARENT_SUBJECT", "KQ0|80|Q费用||", "KQ1|81|QA差旅|KQ0", "KQ2|82|QB办公|KQ0")
         qPut = True
         Return Table("BUDGETD_DEPARTMENT DEPARTMENT_NAME BUDGETD_SUBJECT_BUDGET SUBJECTB_NAME BUDGETD_MONTH:n BUDGETD_AMOUNT:n BILL_NO BILL_REMARK",
@@ -126,6 +128,9 @@ Public Class VallevanTests
         Assert.Equal({"L1 Q总部(90) 1700/150/40", "L2 Q一部(91) 1000/150/0", "L2 Q二部(92) 700/0/40", "L3 Q二部一组(93) 400/0/40"},
                      {"Q总部", "Q一部", "Q二部(", "Q二部一组"}.Select(Function(n) Sums(d.Row(n))).ToArray())
         Assert.Equal("Fee", d.Button.Tag)
+        ' A department below second children counts in the sums of each of its ancestors.
+        Dim deep As New Report(Table("BUDGETD_DEPARTMENT BUDGETD_MONTH:n BUDGETD_AMOUNT:n", "Q7|0|5"), "TreeData_YSSJTJ", "2033", "", "Dept")
+        Assert.Equal({"5", "5", "5", "5"}, {"Q总部", "Q二部(", "Q二部二组(", "Q二部二组B("}.Select(Function(n) deep.Row(n).Cells(1).Value.ToString()))
         ' The button's tag is the other view: the host builds it in the same grid.
         d.Tree.ShowTreeData(Sys.Params(), ds, "TreeData_YSSJTJ", "2033", "", d.Button.Tag.ToString())
         Assert.Equal({"L1 Q费用(80) 1700/150/40", "L2 QA差旅(81) 1300/150/0", "L2 QB办公(82) 400/0/40"},
@@ -194,7 +199,8 @@ Public Class VallevanTests
     Public Sub V7_CarBookingsMarkTheirDaysOfThisMonth()
         Dim m As String = Format(Today, "yyyy-MM-")
         Dim ds As DataSet = Table("USER_ID USER_NAME BILLCE_FROM_DATE:d BILLCE_TO_DATE:d BILL_FLAG PROJECT_NAME BILLCE_REMARK USER_NAME_S",
-                                  "U1|张三|" & m & "03|" & m & "05|CLOSE|光明|现场|王五", "U2|李四|" & m & "10|" & m & "10|SUBMIT|滨江|验收|王五")
+                                  "U1|张三|" & m & "03|" & m & "05|CLOSE|光明|现场|王五", "U2|李四|" & m & "10|" & m & "10|SUBMIT|滨江|验收|王五",
+                                  "U1|张三|" & m & "12|" & m & "12|SUBMIT|滨江|复查|王五")
         Dim r As New Report(ds, "TreeData_GWCQJH", "2024", "")
         Assert.Equal(Date.DaysInMonth(Today.Year, Today.Month) + 1, r.Grid.ColumnCount)
         Assert.Equal({"L1 张三", "L1 李四"}, r.Lines(1))
@@ -204,15 +210,18 @@ Public Class VallevanTests
         Dim weekend As Boolean = Weekday(New Date(Today.Year, Today.Month, 10)) Mod 6 = 1
         Assert.Equal(If(weekend, Drawing.Color.LightGreen, Drawing.Color.GreenYellow), r.Grid.Rows(1).Cells(10).Style.BackColor)
         Assert.StartsWith("未确定", r.Grid.Rows(1).Cells(10).ToolTipText)
+        ' Each day takes its own booking's state and tip, not the person's first booking.
+        Assert.Equal("未确定" & vbCrLf & "滨江" & vbCrLf & "复查" & vbCrLf & "王五", r.Grid.Rows(0).Cells(12).ToolTipText)
+        Assert.NotEqual(Drawing.Color.Orange, r.Grid.Rows(0).Cells(12).Style.BackColor)
     End Sub
 
     <Fact>
     Public Sub V8_ContractProfitTreeSumsItemsPlannedAndActualCosts()
         Put("TBILL", "BILL_ID BILL_NO FORM_CODE BILL_FLAG BILL_APPLY BILL_EX_NUM003", "T8S|CS-T8|CBCSB-HZ|CLOSE|HT-T8|0.1")
         Put("TBILL", "BILL_ID BILL_NO FORM_CODE BILL_FLAG BILL_APPLY", "T8L1|T8-1|LWRGFBX|CLOSE|CS-T8", "T8L2|T8-2|CLFK|CLOSE|CS-T8", "T8L3|T8-3|LWRGFBX|SUBMIT|CS-T8",
-            "T8L4|T8-4|CLFK|CLOSE|CS-T8", "T8L5|T8-5|CLFK|NO|CS-T8")
+            "T8L4|T8-4|CLFK|CLOSE|CS-T8", "T8L5|T8-5|CLFK|NO|CS-T8", "T8L6|T8-6|GC_QTBX|CLOSE|CS-T8")
         Put("TBILL_CONTENT", "BILLC_ID BILLC_BILL_ID BILLC_SUBJECT_FEE BILLC_CURR_AMOUNT",
-            "T8C1|T8L1|G1|400", "T8C2|T8L2|G1|300", "T8C3|T8L3|G2|600", "T8C4|T8L4|G2|900", "T8C5|T8L5|G2|777")
+            "T8C1|T8L1|G1|400", "T8C2|T8L2|G1|300", "T8C3|T8L3|G2|600", "T8C4|T8L4|G2|900", "T8C5|T8L5|G2|777", "T8C6|T8L6|G1|50")
         Dim ds As DataSet = Table("form_code BILL_NO BILL_APPLY BILL_EX_STR001 BILL_EX_STR007 BILL_EX_STR008 SUBJECTF_ID SUBJECTF_CODE SUBJECTF_NAME SUBJECTF_03 SUBJECTF_04 EX_GC_HT_GZ EX_GC_HT_DW EX_GC_HT_GCL EX_GC_HT_CLDJ EX_GC_HT_CLSH ZJZHDJ CLHJ EX_GC_HT_REMARK EX_GC_HT_FEE_ID",
                                   "HTMXD|HT-T8||一标|甲方|2024|G1|01|土方|人工|按实|普工|m3|10|100|0.1|110|1100|无|",
                                   "HTMXD|HT-T8||一标|甲方|2024|G2|02|浇筑|C30|按图|砼工|m3|5|300|0.05|315|1575||",
@@ -224,9 +233,9 @@ Public Class VallevanTests
         Dim cols = Function(n As TreeGridNode) String.Join("|", Enumerable.Range(9, 16).Select(Function(i) n.Cells(i).Value.ToString()))
         Dim rows = r.Grid.Rows.Cast(Of TreeGridNode)().ToArray()
         Assert.Equal({"L1 合同：1", "L2 1", "L2 2"}, rows.Select(Function(n) "L" & n.Level & " " & n.Cells(0).Value.ToString()))
-        Assert.Equal("100.00|0.10|110.00|1100.00|90|0.1|99|990|400|300|0|700|-11|-110|-|-400", cols(rows(1)))
+        Assert.Equal("100.00|0.10|110.00|1100.00|90|0.1|99|990|400|300|50|750|-11|-110|-|-350", cols(rows(1)))
         Assert.Equal("300.00|0.05|315.00|1575.00|250|0.1|275|1375|600|900|0|1500|-40|-200|-|-75", cols(rows(2)))
-        Assert.Equal("400|0.15|425|2675|340|0.1|374|2365|1000|1200|0|2200|-51|-310|-|-475", cols(rows(0)))
+        Assert.Equal("400|0.15|425|2675|340|0.1|374|2365|1000|1200|50|2250|-51|-310|-|-425", cols(rows(0)))
     End Sub
 
 End Class

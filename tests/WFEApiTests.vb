@@ -46,6 +46,10 @@ Public Class WFEApiTests
         ' Only the S task's headships join the bill's current ones.
         Assert.Equal("▓H2▓▓H3▓", Flow.BillRow(p, bill)("BILL_CURRENT_HEADSHIP").ToString())
         Assert.Equal("", api.TaskDoAction(p, WF.Application.EnumTaskAction.AddSign, "NO-SUCH-TASK", "", "▓H1▓"))
+        ' Without a connection string from the caller, the root folder's SysConfig.config gives it.
+        Dim noDb() As String = Sys.Params()
+        noDb(2) = Nothing
+        Assert.Equal("", api.TaskDoAction(noDb, WF.Application.EnumTaskAction.AddSign, "NO-SUCH-TASK", "", "▓H1▓", "DEPT"))
     End Sub
 
     <Fact>
