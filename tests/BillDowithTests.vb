@@ -50,6 +50,11 @@ Module Bills
         Exec("insert into TBUDGET_DATA (BUDGETD_HSS, BUDGETD_DEPARTMENT, BUDGETD_PROJECT, BUDGETD_YEAR, BUDGETD_MONTH, BUDGETD_SUBJECT_BUDGET, BUDGETD_AMOUNT, BUDGETD_FLAG, BUDGETD_BUDGET) values ('HSS01', '" & dept & "', 'PJ01', 2024, 0, '" & subject & "', " & amount & ", '', 'BC01')")
     End Sub
 
+    ' One DPT budget row of dept for a month of 2024 (0 the year, 13-16 the quarters).
+    Sub BudgetRow(ByVal subject As String, ByVal dept As String, ByVal month As Integer, ByVal amount As Decimal)
+        Exec("insert into TBUDGET_DATA (BUDGETD_HSS, BUDGETD_DEPARTMENT, BUDGETD_YEAR, BUDGETD_MONTH, BUDGETD_SUBJECT_BUDGET, BUDGETD_AMOUNT, BUDGETD_FLAG) values ('HSS01', '" & dept & "', 2024, " & month & ", '" & subject & "', " & amount & ", 'DPT')")
+    End Sub
+
     ' A submitted bill (flag NEW) of dept with one stored budget line, as the host stores them.
     Sub BillWithLine(ByVal id As String, ByVal flag As String, ByVal subject As String, ByVal dept As String, ByVal amount As Decimal)
         Exec("insert into TBILL (BILL_ID, BILL_SITE, BILL_HS_SYSTEM, BILL_FLAG, BILL_USER, BILL_DEPARTMENT, BILL_BUDGET_DATE) values ('" & id & "', 'S0001', 'HSS01', '" & flag & "', 'U0001', '" & dept & "', '2024-03-15')")
@@ -191,19 +196,19 @@ Public Class BillJobTests
         Assert.Equal("DPT", ds.Tables(0).Rows(0)("BUDGETD_FLAG"))
         ' Cross-period modes 4-6 take the bill's month or quarter with the quarter or year row, from
         ' the first month of the quarter or year (the first quarter for mode 6) when rolling.
-        For Each m As String In {"0", "1", "4", "5", "6", "13", "14"}
-            Exec("insert into TBUDGET_DATA (BUDGETD_HSS, BUDGETD_DEPARTMENT, BUDGETD_YEAR, BUDGETD_MONTH, BUDGETD_SUBJECT_BUDGET, BUDGETD_AMOUNT, BUDGETD_FLAG) values ('HSS01', 'D01', 2024, " & m & ", 'TSB7P', 10, 'DPT')")
+        For Each m As Integer In {0, 1, 4, 5, 6, 13, 14}
+            BudgetRow("TSB7P", "D01", m, 10)
         Next
-        Exec("insert into TBUDGET_DATA (BUDGETD_HSS, BUDGETD_DEPARTMENT, BUDGETD_YEAR, BUDGETD_MONTH, BUDGETD_SUBJECT_BUDGET, BUDGETD_AMOUNT, BUDGETD_FLAG) values ('HSS01', 'D02', 2024, 6, 'TSB7P', 10, 'DPT')")
+        BudgetRow("TSB7P", "D02", 6, 10)
         Dim months = Function(mode As String, roll As Boolean) String.Join(",", New BudgetControl().GetBudgetData(Sys.Params(), "HSS01", "1", mode, #6/10/2024#, "TSB7P", "D01", "", "", roll, Nothing).
             Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("BUDGETD_MONTH"))).OrderBy(Function(x) x))
         Assert.Equal({"6,14", "4,6,14", "0,6", "0,1,6", "0,14", "0,13,14"}, {months("4", False), months("4", True), months("5", False), months("5", True), months("6", False), months("6", True)})
         ' Rolling within the quarter (roll 1, mode 4): June's 100 and what April's 300 left after
         ' April's bill; the January bill is outside the quarter.
         Exec("insert into TSUBJECT_BUDGET (SUBJECTB_ID, SUBJECTB_NAME, SUBJECTB_TYPE, SUBJECTB_RIGID, SUBJECTB_ROLL, SUBJECTB_CONTROL_MODE) values ('TSB7R', 'TSB7R科目', '1', 'N', 1, '4')")
-        For Each m As String() In {({"4", "300"}), ({"6", "100"}), ({"14", "1000"})}
-            Exec("insert into TBUDGET_DATA (BUDGETD_HSS, BUDGETD_DEPARTMENT, BUDGETD_YEAR, BUDGETD_MONTH, BUDGETD_SUBJECT_BUDGET, BUDGETD_AMOUNT, BUDGETD_FLAG) values ('HSS01', 'D01', 2024, " & m(0) & ", 'TSB7R', " & m(1) & ", 'DPT')")
-        Next
+        BudgetRow("TSB7R", "D01", 4, 300)
+        BudgetRow("TSB7R", "D01", 6, 100)
+        BudgetRow("TSB7R", "D01", 14, 1000)
         For Each b As String() In {({"B-T7R1", "2024-01-10", "200"}), ({"B-T7R2", "2024-04-10", "50"}), ({"B-T7R3", "2024-06-10", "10"})}
             BillWithLine(b(0), "NEW", "TSB7R", "D01", CDec(b(2)))
             Exec("update TBILL set BILL_BUDGET_DATE='" & b(1) & "' where BILL_ID='" & b(0) & "'")
