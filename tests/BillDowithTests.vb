@@ -203,19 +203,22 @@ Public Class BillJobTests
         Dim months = Function(mode As String, roll As Boolean) String.Join(",", New BudgetControl().GetBudgetData(Sys.Params(), "HSS01", "1", mode, #6/10/2024#, "TSB7P", "D01", "", "", roll, Nothing).
             Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("BUDGETD_MONTH"))).OrderBy(Function(x) x))
         Assert.Equal({"6,14", "4,6,14", "0,6", "0,1,6", "0,14", "0,13,14"}, {months("4", False), months("4", True), months("5", False), months("5", True), months("6", False), months("6", True)})
-        ' Rolling within the quarter (roll 1, mode 4): June's 100 and what April's 300 left after
-        ' April's bill; the January bill is outside the quarter.
-        Exec("insert into TSUBJECT_BUDGET (SUBJECTB_ID, SUBJECTB_NAME, SUBJECTB_TYPE, SUBJECTB_RIGID, SUBJECTB_ROLL, SUBJECTB_CONTROL_MODE) values ('TSB7R', 'TSB7R科目', '1', 'N', 1, '4')")
-        BudgetRow("TSB7R", "D01", 4, 300)
-        BudgetRow("TSB7R", "D01", 6, 100)
-        BudgetRow("TSB7R", "D01", 14, 1000)
-        For Each b As String() In {({"B-T7R1", "2024-01-10", "200"}), ({"B-T7R2", "2024-04-10", "50"}), ({"B-T7R3", "2024-06-10", "10"})}
-            BillWithLine(b(0), "NEW", "TSB7R", "D01", CDec(b(2)))
-            Exec("update TBILL set BILL_BUDGET_DATE='" & b(1) & "' where BILL_ID='" & b(0) & "'")
+        ' Rolling within the quarter (roll 1): June's 100 and what April's 300 left after April's
+        ' bill (mode 5 fetches no April row); the January bill and budget are outside the quarter,
+        ' and the June 1 bill counts in June only.
+        For Each s As String() In {({"TSB7R", "4", "350.00"}), ({"TSB7Y", "5", "50.00"})}
+            Exec("insert into TSUBJECT_BUDGET (SUBJECTB_ID, SUBJECTB_NAME, SUBJECTB_TYPE, SUBJECTB_RIGID, SUBJECTB_ROLL, SUBJECTB_CONTROL_MODE) values ('" & s(0) & "', '" & s(0) & "科目', '1', 'N', 1, '" & s(1) & "')")
+            For Each m As Integer() In {({1, 500}), ({4, 300}), ({6, 100}), ({14, 1000})}
+                BudgetRow(s(0), "D01", m(0), m(1))
+            Next
+            For Each b As String() In {({"1", "2024-01-10", "200"}), ({"2", "2024-04-10", "50"}), ({"4", "2024-06-01", "5"}), ({"3", "2024-06-10", "10"})}
+                BillWithLine(s(0) & b(0), "NEW", s(0), "D01", CDec(b(2)))
+                Exec("update TBILL set BILL_BUDGET_DATE='" & b(1) & "' where BILL_ID='" & s(0) & b(0) & "'")
+            Next
+            note = ""
+            Assert.True(New BudgetControl().BudgetControlJudge(Sys.Params(), s(0) & "3", note, Nothing), note)
+            Assert.Contains("预算金额：" & s(2), note)
         Next
-        note = ""
-        Assert.True(New BudgetControl().BudgetControlJudge(Sys.Params(), "B-T7R3", note, Nothing), note)
-        Assert.Contains("预算金额：350.00", note)
     End Sub
 
 End Class

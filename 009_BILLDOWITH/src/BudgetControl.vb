@@ -216,7 +216,9 @@ Public Class BudgetControl
                         TotalAccountBudgect = TotalAccountBudgect + BudgetDataDR("BUDGETD_AMOUNT")
                     Next
                 Else
-                    For Each BudgetDataDR As DataRow In ds.Tables(0).Select("BUDGETD_MONTH <> 0 and BUDGETD_MONTH < " & CDate(billbudgetDR("BILL_BUDGET_DATE")).Month)
+                    ' Quarter rolling (RollType 1) takes only the earlier months of the quarter, as
+                    ' its spending below runs from the quarter's first month.
+                    For Each BudgetDataDR As DataRow In ds.Tables(0).Select("BUDGETD_MONTH <> 0 and BUDGETD_MONTH < " & CDate(billbudgetDR("BILL_BUDGET_DATE")).Month & If(RollType = 1, " and BUDGETD_MONTH >= " & ((CDate(billbudgetDR("BILL_BUDGET_DATE")).Month - 1) \ 3) * 3 + 1, ""))
                         TotalAccountBudgect = TotalAccountBudgect + BudgetDataDR("BUDGETD_AMOUNT")
                     Next
                 End If
@@ -427,47 +429,48 @@ Public Class BudgetControl
                 strsql = strsql & " and BILLB_BUDGET_PROJECT='" & SqlText(prj) & "' and BILLB_USER='" & SqlText(user) & "' and BILLB_BUDGET_DEPARTMENT='" & SqlText(dpt) & "'"
 
         End Select
-        ' The period code picks the date range of the spending. For RollType 1 the range runs from
-        ' the first month of the quarter to the start of the current month. May gives ((5 - 1) \ 3)
-        ' * 3 + 1 = 4, so the range is April 1 to May 1. RollType 2 starts at January 1. A
-        ' combination not listed adds no date condition.
+        ' The period code picks the date range of the spending; each range ends before the first day
+        ' of the next period, so a bill dated on that day counts in one period only. For RollType 1
+        ' the range runs from the first month of the quarter to the start of the current month. May
+        ' gives ((5 - 1) \ 3) * 3 + 1 = 4, so the range is April 1 up to May 1. RollType 2 starts at
+        ' January 1. A combination not listed adds no date condition.
         Select Case month
             Case 0
-                strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-01-01' and BILL_BUDGET_DATE<='" & (year + 1).ToString & "-01-01'"
+                strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-01-01' and BILL_BUDGET_DATE<'" & (year + 1).ToString & "-01-01'"
             Case 1 To 11
                 If RollType = 0 Then
-                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-" & month.ToString & "-01' and BILL_BUDGET_DATE<='" & year.ToString & "-" & (month + 1).ToString & "-01'"
+                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-" & month.ToString & "-01' and BILL_BUDGET_DATE<'" & year.ToString & "-" & (month + 1).ToString & "-01'"
                 ElseIf RollType = 1 Then
-                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-" & (((month - 1) \ 3) * 3 + 1).ToString & "-01' and BILL_BUDGET_DATE<='" & year.ToString & "-" & month.ToString & "-01'"
+                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-" & (((month - 1) \ 3) * 3 + 1).ToString & "-01' and BILL_BUDGET_DATE<'" & year.ToString & "-" & month.ToString & "-01'"
                 ElseIf RollType = 2 Then
-                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-01-01' and BILL_BUDGET_DATE<='" & year.ToString & "-" & month.ToString & "-01'"
+                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-01-01' and BILL_BUDGET_DATE<'" & year.ToString & "-" & month.ToString & "-01'"
 
                 End If
             ' December is handled apart because month + 1 would be 13. Its range ends at January 1
             ' of the next year.
             Case 12
                 If RollType = 0 Then
-                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-" & month.ToString & "-01' and BILL_BUDGET_DATE<='" & (year + 1).ToString & "-01-01'"
+                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-" & month.ToString & "-01' and BILL_BUDGET_DATE<'" & (year + 1).ToString & "-01-01'"
                 ElseIf RollType = 1 Then
-                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-10-01' and BILL_BUDGET_DATE<='" & year.ToString & "-" & month.ToString & "-01'"
+                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-10-01' and BILL_BUDGET_DATE<'" & year.ToString & "-" & month.ToString & "-01'"
                 ElseIf RollType = 2 Then
-                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-01-01' and BILL_BUDGET_DATE<='" & year.ToString & "-" & month.ToString & "-01'"
+                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-01-01' and BILL_BUDGET_DATE<'" & year.ToString & "-" & month.ToString & "-01'"
 
                 End If
             ' Quarter q = month - 12 starts in month 3q - 2. Quarter two (code 14) covers April 1
             ' to July 1. RollType 3 takes the year up to the first month of the quarter.
             Case 13 To 15
                 If RollType = 0 Then
-                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-" & ((month - 12) * 3 - 2).ToString & "-01' and BILL_BUDGET_DATE<='" & year.ToString & "-" & ((month - 12) * 3 + 1).ToString & "-01'"
+                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-" & ((month - 12) * 3 - 2).ToString & "-01' and BILL_BUDGET_DATE<'" & year.ToString & "-" & ((month - 12) * 3 + 1).ToString & "-01'"
                 ElseIf RollType = 3 Then
-                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-01-01' and BILL_BUDGET_DATE<='" & year.ToString & "-" & ((month - 12) * 3 - 2).ToString & "-01'"
+                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-01-01' and BILL_BUDGET_DATE<'" & year.ToString & "-" & ((month - 12) * 3 - 2).ToString & "-01'"
                 End If
             ' Quarter four is handled apart because its end would be month 13.
             Case 16
                 If RollType = 0 Then
-                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-10-01' and BILL_BUDGET_DATE<='" & (year + 1).ToString & "-01-01'"
+                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-10-01' and BILL_BUDGET_DATE<'" & (year + 1).ToString & "-01-01'"
                 ElseIf RollType = 3 Then
-                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-01-01' and BILL_BUDGET_DATE<='" & year.ToString & "-10-01'"
+                    strsql = strsql & " and BILL_BUDGET_DATE>='" & year.ToString & "-01-01' and BILL_BUDGET_DATE<'" & year.ToString & "-10-01'"
                 End If
 
         End Select
