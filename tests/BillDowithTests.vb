@@ -56,8 +56,8 @@ Module Bills
     End Sub
 
     ' A submitted bill (flag NEW) of dept with one stored budget line, as the host stores them.
-    Sub BillWithLine(ByVal id As String, ByVal flag As String, ByVal subject As String, ByVal dept As String, ByVal amount As Decimal)
-        Exec("insert into TBILL (BILL_ID, BILL_SITE, BILL_HS_SYSTEM, BILL_FLAG, BILL_USER, BILL_DEPARTMENT, BILL_BUDGET_DATE) values ('" & id & "', 'S0001', 'HSS01', '" & flag & "', 'U0001', '" & dept & "', '2024-03-15')")
+    Sub BillWithLine(ByVal id As String, ByVal flag As String, ByVal subject As String, ByVal dept As String, ByVal amount As Decimal, Optional ByVal budgetDate As String = "2024-03-15")
+        Exec("insert into TBILL (BILL_ID, BILL_SITE, BILL_HS_SYSTEM, BILL_FLAG, BILL_USER, BILL_DEPARTMENT, BILL_BUDGET_DATE) values ('" & id & "', 'S0001', 'HSS01', '" & flag & "', 'U0001', '" & dept & "', '" & budgetDate & "')")
         Exec("insert into TBILL_BUDGET (BILLB_ID, BILLB_BILL_ID, BILLB_USER, BILLB_DEPARTMENT, BILLB_PROJECT, BILLB_SUBJECT_BUDGET, BILLB_AMOUNT) values ('" & id & "-1', '" & id & "', 'U0001', '" & dept & "', 'PJ01', '" & subject & "', " & amount & ")")
     End Sub
 
@@ -212,8 +212,7 @@ Public Class BillJobTests
                 BudgetRow(s(0), "D01", m(0), m(1))
             Next
             For Each b As String() In {({"1", "2024-01-10", "200"}), ({"2", "2024-04-10", "50"}), ({"4", "2024-06-01", "5"}), ({"3", "2024-06-10", "10"})}
-                BillWithLine(s(0) & b(0), "NEW", s(0), "D01", CDec(b(2)))
-                Exec("update TBILL set BILL_BUDGET_DATE='" & b(1) & "' where BILL_ID='" & s(0) & b(0) & "'")
+                BillWithLine(s(0) & b(0), "NEW", s(0), "D01", CDec(b(2)), b(1))
             Next
             note = ""
             Assert.True(New BudgetControl().BudgetControlJudge(Sys.Params(), s(0) & "3", note, Nothing), note)
